@@ -1,0 +1,53 @@
+Namespace App
+Partial Friend Class ConnectionAnalyser
+
+    Implements IDisposable
+
+#Region "Declarations"
+
+    Private Const strName As String = "clsAnalyseConnections"
+
+    Private arrVariables, arrFunctions, arrDelegates As ArrayList
+    Private bModuleItemValid, xReset, isInRegion As Boolean
+    Private intStartMeasure, intEndMeasure As Integer
+    Private blnVariabelesAree As Boolean
+
+#End Region 'Declarations
+
+#Region "Methods"
+
+    ''' <summary>
+    ''' Lists and flags are set to a fresh state before Initialize runs, so Initialize never sees
+    ''' leftovers.
+    ''' </summary>
+    Friend Sub New()
+
+        blnVariabelesAree = False
+        xReset = True
+        bModuleItemValid = False
+        intStartMeasure = 0
+        intEndMeasure = 0
+        isInRegion = False
+        arrVariables = New ArrayList
+        arrFunctions = New ArrayList
+        arrDelegates = New ArrayList
+        Call Initialize()
+
+    End Sub
+
+    ''' <summary>
+    ''' Standard IDisposable pattern: explicit disposal runs Dispose(True) and then skips
+    ''' finalization.
+    ''' </summary>
+    Friend Sub Dispose() Implements IDisposable.Dispose
+
+        Dispose(True)
+        GC.SuppressFinalize(Me)
+
+    End Sub
+
+
+#End Region 'Methods
+
+End Class
+End Namespace

@@ -1,0 +1,26 @@
+Namespace App
+    ''' <summary>
+    ''' Pairs a culture code with the text shown for it.
+    ''' </summary>
+    Friend Class CultureTag
+        Private ReadOnly _code As String
+        Private ReadOnly _displayText As String
+
+        Public Sub New(ByVal displayText As String, ByVal code As String)
+            _displayText = displayText
+            _code = code
+        End Sub
+
+        Friend ReadOnly Property Code() As String
+            Get
+                Return _code
+            End Get
+        End Property
+
+        Public Overrides Function ToString() As String
+            ' List controls display ToString, so the user sees the text while Code carries the
+            ' value.
+            Return _displayText
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,18 @@
+Namespace App
+Friend Class MainWindowOwner
+    Implements System.Windows.Forms.IWin32Window
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Fetches the host IDE main window handle on each access, for use as a dialog owner.
+    ''' </summary>
+    Public ReadOnly Property Handle As IntPtr Implements System.Windows.Forms.IWin32Window.Handle
+        Get
+            Return New IntPtr(CLng(CType(AddInGlobals.HostDte.MainWindow.HWnd, IntPtr)))
+        End Get
+    End Property
+
+End Class
+End Namespace

@@ -1,0 +1,51 @@
+Imports System.ComponentModel
+Imports System.Windows.Forms
+Namespace App
+Friend Class SharpParser
+    Private Const ModuleName As String = "clsParseSharp"
+
+    Private mDetail As Boolean
+    Private mCursor As CharCursor
+    Private mLineIndex As Integer
+    Private mInComment As Boolean
+    Private mHasErrors As Boolean
+    Private mHasWarnings As Boolean
+
+    Private mLines() As String
+    Private mLineCount As Integer
+
+    ''' <summary>
+    ''' Starts with no lines loaded, the line index at zero, detail off, outside any comment, and
+    ''' with both the error and warning flags clear.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+
+        mLineIndex = 0
+
+        mHasErrors = False
+        mHasWarnings = False
+
+        mDetail = False
+        mInComment = False
+
+        mLineCount = 0
+        mLineIndex = 0
+    End Sub
+
+    ''' <summary>
+    ''' Exposes mHasErrors read-only, so only this class can change it.
+    ''' </summary>
+    Friend ReadOnly Property HasErrors As Boolean
+        Get
+            HasErrors = mHasErrors
+        End Get
+    End Property
+
+    Friend ReadOnly Property HasWarnings As Boolean
+        Get
+            HasWarnings = mHasWarnings
+        End Get
+    End Property
+End Class
+End Namespace

@@ -1,0 +1,15 @@
+Namespace App
+Friend Class TokenList
+    Inherits CollectionBase
+
+    ''' <summary>
+    ''' Items are held as Object; a non-String entry fails the DirectCast.
+    ''' </summary>
+    Default Public ReadOnly Property Item(ByVal index As Integer) As String
+        Get
+            Return DirectCast(List(index), String)
+        End Get
+    End Property
+
+End Class
+End Namespace

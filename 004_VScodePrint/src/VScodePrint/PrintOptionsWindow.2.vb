@@ -1,0 +1,423 @@
+Imports System.ComponentModel
+Namespace VScodePrint
+Partial Public Class PrintOptionsWindow
+    Inherits System.Windows.Window
+
+    Friend WithEvents grpHeader As System.Windows.Controls.GroupBox
+    Friend WithEvents lblHeaderLeft As System.Windows.Controls.Label
+    Friend WithEvents cboHeaderLeft As System.Windows.Controls.ComboBox
+    Friend WithEvents lblHeaderCenter As System.Windows.Controls.Label
+    Friend WithEvents cboHeaderCenter As System.Windows.Controls.ComboBox
+    Friend WithEvents lblHeaderRight As System.Windows.Controls.Label
+    Friend WithEvents grpFooter As System.Windows.Controls.GroupBox
+    Friend WithEvents lblFooterLeft As System.Windows.Controls.Label
+    Friend WithEvents cboFooterLeft As System.Windows.Controls.ComboBox
+    Friend WithEvents lblFooterCenter As System.Windows.Controls.Label
+    Friend WithEvents cboFooterCenter As System.Windows.Controls.ComboBox
+    Friend WithEvents lblFooterRight As System.Windows.Controls.Label
+    Friend WithEvents cboFooterRight As System.Windows.Controls.ComboBox
+    Friend WithEvents chkOutputTOC As System.Windows.Controls.CheckBox
+    Friend WithEvents chkTocIncludeMethods As System.Windows.Controls.CheckBox
+    Friend WithEvents chkTocIncludeProperties As System.Windows.Controls.CheckBox
+    Friend WithEvents chkTOCSortMethodsAndProperties As System.Windows.Controls.CheckBox
+    Friend WithEvents chkOutputTaskList As System.Windows.Controls.CheckBox
+    Friend WithEvents chkOutputWatermark As System.Windows.Controls.CheckBox
+    Friend WithEvents lblWatermarkFilename As System.Windows.Controls.Label
+    Friend WithEvents btnBrowseWatermarkFilename As System.Windows.Controls.Button
+    Friend WithEvents txtWatermarkFilename As System.Windows.Controls.TextBox
+    Friend WithEvents grdPrintPreview As System.Windows.Controls.Grid
+
+#Region " Windows API calls "
+    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SetWindowLong")> _
+    Private Shared Function SetWindowLong(ByVal hwnd As IntPtr, _
+                                          ByVal nIndex As Integer, _
+                                          ByVal dwNewLong As Integer) As Integer
+    End Function
+    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SendMessage")> _
+    Public Shared Function SendMessage(ByVal hwnd As IntPtr, _
+                                       ByVal wMsg As Integer, _
+                                       ByVal wParam As Integer, _
+                                       ByVal lParam As Integer) As Integer
+    End Function
+#End Region
+
+    ''' <summary>
+    ''' Fills the six header/footer combo boxes, loads their text from the saved page layout and
+    ''' only then attaches the change handlers, so loading does not write back into the settings.
+    ''' Run once per window: the item lists are cleared on each call, but the sort descriptions and
+    ''' handlers are added again each time.
+    ''' </summary>
+    Private Sub InitializeHeaderFooter()
+        Dim strProcedureName As String = ""
+
+        Try
+            Call App.AddInGlobals.ControlBinder.Localize(Me, cboHeaderLeft, cboHeaderCenter, cboHeaderRight, grpHeader, grpFooter, cboFooterLeft, cboFooterCenter, cboFooterRight, lblHeaderLeft, lblHeaderCenter, lblHeaderRight, _
+                                  lblFooterLeft, lblFooterCenter, lblFooterRight)
+
+            With cboHeaderLeft
+                .Items.Clear()
+                Dim MenuItem As App.ListItem
+                Dim descHeader As New System.ComponentModel.SortDescription _
+                                        (App.StringTable.GetString(11721), ListSortDirection.Ascending)
+                .DisplayMemberPath = App.StringTable.GetString(11721)
+                Dim x As Integer = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16453)), App.StringTable.GetString(16453)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16718)), App.StringTable.GetString(16718)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39882)), App.StringTable.GetString(39882)))
+                ' Unlike most rows, the two arguments here come from different string entries, so
+                ' this item's shown text and its stored value need not match. The same holds for
+                ' the other rows that pass two different keys.
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39961)), App.StringTable.GetString(52221)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40305)), App.StringTable.GetString(40305)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16844)), App.StringTable.GetString(16844)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40042)), App.StringTable.GetString(40042)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40129)), App.StringTable.GetString(52304)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40218)), App.StringTable.GetString(52395)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(17108)), App.StringTable.GetString(17108)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40384)), App.StringTable.GetString(40384)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40429)), App.StringTable.GetString(40429)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16982)), App.StringTable.GetString(16982)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40661)), App.StringTable.GetString(40661)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16604)), App.StringTable.GetString(16604)))
+                cboHeaderCenter.Items.Clear()
+                cboHeaderRight.Items.Clear()
+                cboFooterLeft.Items.Clear()
+                cboFooterCenter.Items.Clear()
+                cboFooterRight.Items.Clear()
+
+                ' The other five boxes take the very same ListItem instances as cboHeaderLeft, in
+                ' the same order, so the left header list is the one place to add or remove a
+                ' choice.
+                For i As Integer = 0 To cboHeaderLeft.Items.Count - 1
+                    MenuItem = CType(cboHeaderLeft.Items(i), App.ListItem)
+                    Dim descHeader2 As New System.ComponentModel.SortDescription _
+                                        (App.StringTable.GetString(11721), ListSortDirection.Ascending)
+                    cboHeaderCenter.DisplayMemberPath = App.StringTable.GetString(11721)
+                    x = cboHeaderCenter.Items.Add(MenuItem)
+                    cboHeaderRight.DisplayMemberPath = App.StringTable.GetString(11721)
+                    x = cboHeaderRight.Items.Add(MenuItem)
+                    cboFooterLeft.DisplayMemberPath = App.StringTable.GetString(11721)
+                    x = cboFooterLeft.Items.Add(MenuItem)
+                    cboFooterCenter.DisplayMemberPath = App.StringTable.GetString(11721)
+                    x = cboFooterCenter.Items.Add(MenuItem)
+                    cboFooterRight.DisplayMemberPath = App.StringTable.GetString(11721)
+                    x = cboFooterRight.Items.Add(MenuItem)
+                Next
+                Dim desc As New System.ComponentModel.SortDescription _
+                                (App.StringTable.GetString(11721), ListSortDirection.Ascending)
+
+                ' Sorting is applied after all items are added and sorts the view by the property
+                ' named in DisplayMemberPath. Every item must expose that property. The indexes
+                ' returned by Items.Add give insertion order, not the sorted order shown.
+                Me.cboHeaderLeft.Items.SortDescriptions.Add(desc)
+                Me.cboHeaderCenter.Items.SortDescriptions.Add(desc)
+                Me.cboHeaderRight.Items.SortDescriptions.Add(desc)
+                Me.cboFooterLeft.Items.SortDescriptions.Add(desc)
+                Me.cboFooterCenter.Items.SortDescriptions.Add(desc)
+                Me.cboFooterRight.Items.SortDescriptions.Add(desc)
+            End With
+
+            ' Header and footer settings are different types, RangeSet and PositionSet, with
+            ' different member names for the three positions.
+            Dim ReportPage As App.AddInGlobals.RangeSet = App.AddInGlobals.AppSettings.PageLayout.Header
+
+            ' The text is set before any handler is attached below, so these assignments do not
+            ' raise HeaderTextChanged or FooterTextChanged.
+            cboHeaderLeft.Text = ReportPage.RangeMiddle.Text
+            cboHeaderCenter.Text = ReportPage.RangeStart.Text
+            cboHeaderRight.Text = ReportPage.RangeEnd.Text
+            Dim FooterReportPage As App.AddInGlobals.PositionSet = App.AddInGlobals.AppSettings.PageLayout.Footer
+            cboFooterLeft.Text = FooterReportPage.Middle.Text
+            cboFooterCenter.Text = FooterReportPage.Start.Text
+            cboFooterRight.Text = FooterReportPage.End.Text
+            AddHandler cboFooterCenter.SelectionChanged, AddressOf FooterTextChanged
+            AddHandler cboFooterLeft.SelectionChanged, AddressOf FooterTextChanged
+            AddHandler cboFooterRight.SelectionChanged, AddressOf FooterTextChanged
+
+            AddHandler cboHeaderCenter.SelectionChanged, AddressOf HeaderTextChanged
+            AddHandler cboHeaderLeft.SelectionChanged, AddressOf HeaderTextChanged
+            AddHandler cboHeaderRight.SelectionChanged, AddressOf HeaderTextChanged
+
+            ' TextChanged bubbles up from the editable combo box's inner text box, so typed text
+            ' reaches the handler too, not only list picks. One pick from the list can raise both
+            ' SelectionChanged and TextChanged, so the handler can run twice.
+            cboHeaderLeft.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf HeaderTextChanged))
+            cboHeaderCenter.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf HeaderTextChanged))
+            cboHeaderRight.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf HeaderTextChanged))
+            cboFooterLeft.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf FooterTextChanged))
+            cboFooterCenter.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf FooterTextChanged))
+            cboFooterRight.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf FooterTextChanged))
+
+            cboHeaderLeft.Focus()
+        Catch ex As Exception
+
+            Call App.AddInGlobals.HandleException(ex, strProcedureName)
+        End Try
+    End Sub
+    Private Sub InitializeTaskListOption()
+        Call App.AddInGlobals.ControlBinder.Localize(Me, chkOutputTaskList)
+        ' The saved value is applied before the Checked and Unchecked handlers are attached, so
+        ' this load does not write back.
+        chkOutputTaskList.IsChecked = App.AddInGlobals.AppSettings.TaskList.Output
+        AddHandler chkOutputTaskList.Checked, AddressOf chkOutputTaskList_Changed
+        AddHandler chkOutputTaskList.Unchecked, AddressOf chkOutputTaskList_Changed
+        chkOutputTaskList.Focus()
+    End Sub
+
+    Private Sub cboTaskListOutputAfter_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
+        Dim strProcedureName As String = ""
+        ' While a preview is running, control changes are not copied into the settings.
+        If Not App.AddInGlobals.IsPreviewing Then
+            Try
+                ' A selected item that is not a LanguageItem throws here and goes to
+                ' HandleException. With no selection the result is Nothing and the setting is left
+                ' as it is.
+                Dim selectedItem As LanguageItem =
+                CType(DirectCast(sender, System.Windows.Controls.ComboBox).SelectedItem, LanguageItem)
+                If selectedItem IsNot Nothing Then
+                    App.AddInGlobals.AppSettings.TaskList.OutputAfter = CType(CType(selectedItem.Value, App.AddInGlobals.BorderStyle2), App.AddInGlobals.BorderStyle2)
+                End If
+            Catch ex As Exception
+                App.AddInGlobals.HandleException(ex, strProcedureName)
+
+            End Try
+        End If
+    End Sub
+
+    Private Sub cboTaskListSortOrder_SelectionChanged(sender As Object, e As System.Windows.Controls.SelectionChangedEventArgs)
+        Dim strProcedureName As String = ""
+        If Not App.AddInGlobals.IsPreviewing Then
+            Try
+                Dim selectedItem As LanguageItem =
+                CType(DirectCast(sender, System.Windows.Controls.ComboBox).SelectedItem, LanguageItem)
+                If selectedItem IsNot Nothing Then
+                    App.AddInGlobals.AppSettings.TaskList.SortOrder = CType(CType(selectedItem.Value, App.AddInGlobals.AnchorMode), App.AddInGlobals.AnchorMode)
+                End If
+            Catch ex As Exception
+                App.AddInGlobals.HandleException(ex, strProcedureName)
+            End Try
+        End If
+    End Sub
+    ''' <summary>
+    ''' IsChecked is a nullable Boolean, and .Value throws if the box is ever in the indeterminate
+    ''' state. The exception is passed to HandleException.
+    ''' </summary>
+    Private Sub chkOutputTaskList_Changed(sender As Object, e As System.Windows.RoutedEventArgs)
+        Dim strProcedureName = ""
+        If Not App.AddInGlobals.IsPreviewing Then
+            Try
+                App.AddInGlobals.AppSettings.TaskList.Output = chkOutputTaskList.IsChecked.Value
+            Catch ex As Exception
+                App.AddInGlobals.HandleException(ex, strProcedureName)
+            End Try
+        End If
+    End Sub
+    Private Sub ApplyTaskListOutput(value As App.AddInGlobals.BorderStyle2)
+    End Sub
+
+    Private Sub ApplySortOrder(value As App.AddInGlobals.AnchorMode)
+    End Sub
+    ''' <summary>
+    ''' The three dependent TOC boxes are enabled only while TOC output is on. chkOutputTOC_Changed
+    ''' keeps the same rule after load.
+    ''' </summary>
+    Private Sub InitializeTocOptions()
+        Call App.AddInGlobals.ControlBinder.Localize(Me, chkOutputTOC, chkTocIncludeMethods, _
+                                  chkTocIncludeProperties, chkTOCSortMethodsAndProperties)
+
+        ' All checked states are set before the handlers are attached, so loading raises no change
+        ' events and writes nothing back.
+        chkOutputTOC.IsChecked = App.AddInGlobals.AppSettings.TableOfContents.Output
+        Me.chkTocIncludeMethods.IsChecked = App.AddInGlobals.AppSettings.TableOfContents.IncludeMethods
+        Me.chkTocIncludeProperties.IsChecked = App.AddInGlobals.AppSettings.TableOfContents.IncludeProperties
+        Me.chkTOCSortMethodsAndProperties.IsChecked = App.AddInGlobals.AppSettings.TableOfContents.SortMethodsAndProperties
+
+        ' Enabling is set here directly because chkOutputTOC_Changed is not yet attached and will
+        ' not run for the initial value.
+        chkTocIncludeMethods.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
+        Me.chkTocIncludeProperties.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
+        Me.chkTOCSortMethodsAndProperties.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
+
+        AddHandler chkOutputTOC.Checked, AddressOf chkOutputTOC_Changed
+        AddHandler chkOutputTOC.Unchecked, AddressOf chkOutputTOC_Changed
+
+        AddHandler chkTocIncludeMethods.Checked, AddressOf chkTOCIncludeMethods_Changed
+        AddHandler chkTocIncludeMethods.Unchecked, AddressOf chkTOCIncludeMethods_Changed
+        AddHandler chkTocIncludeProperties.Checked, AddressOf chkTOCIncludeProperties_Changed
+        AddHandler chkTocIncludeProperties.Unchecked, AddressOf chkTOCIncludeProperties_Changed
+        AddHandler chkTOCSortMethodsAndProperties.Checked, AddressOf chkTOCSortMethodsAndProperties_Changed
+        AddHandler chkTOCSortMethodsAndProperties.Unchecked, AddressOf chkTOCSortMethodsAndProperties_Changed
+        chkOutputTOC.Focus()
+    End Sub
+
+    ''' <summary>
+    ''' The setting is written first, and the dependent boxes are then enabled from the stored
+    ''' value, so the controls and the settings cannot disagree.
+    ''' </summary>
+    Private Sub chkOutputTOC_Changed(sender As Object, e As System.Windows.RoutedEventArgs)
+        Dim strProcedureName = ""
+        If Not App.AddInGlobals.IsPreviewing Then
+            Try
+                App.AddInGlobals.AppSettings.TableOfContents.Output = chkOutputTOC.IsChecked.Value
+                chkTocIncludeMethods.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
+                chkTocIncludeProperties.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
+                chkTOCSortMethodsAndProperties.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
+            Catch ex As Exception
+                App.AddInGlobals.HandleException(ex, strProcedureName)
+            End Try
+        End If
+    End Sub
+
+    Private Sub chkTOCIncludeMethods_Changed(sender As Object, e As System.Windows.RoutedEventArgs)
+        Dim strProcedureName = ""
+        If Not App.AddInGlobals.IsPreviewing Then
+            Try
+                App.AddInGlobals.AppSettings.TableOfContents.IncludeMethods = chkTocIncludeMethods.IsChecked.Value
+            Catch ex As Exception
+                App.AddInGlobals.HandleException(ex, strProcedureName)
+
+            End Try
+        End If
+    End Sub
+    Private Sub chkTOCIncludeProperties_Changed(sender As Object, e As System.Windows.RoutedEventArgs)
+        Dim strProcedureName = ""
+        If Not App.AddInGlobals.IsPreviewing Then
+            Try
+                App.AddInGlobals.AppSettings.TableOfContents.IncludeProperties = chkTocIncludeProperties.IsChecked.Value
+            Catch ex As Exception
+                App.AddInGlobals.HandleException(ex, strProcedureName)
+            End Try
+        End If
+    End Sub
+
+    Private Sub chkTOCSortMethodsAndProperties_Changed(sender As Object, e As System.Windows.RoutedEventArgs)
+        Dim strProcedureName = ""
+        If Not App.AddInGlobals.IsPreviewing Then
+            Try
+                App.AddInGlobals.AppSettings.TableOfContents.SortMethodsAndProperties = chkTOCSortMethodsAndProperties.IsChecked.Value
+            Catch ex As Exception
+                App.AddInGlobals.HandleException(ex, strProcedureName)
+
+            End Try
+        End If
+
+    End Sub
+
+#Region " WaterMark Combobox Handlers "
+
+    ''' <summary>
+    ''' Unlike the checkbox handlers, this one is not blocked by IsPreviewing. Choosing a file
+    ''' updates the setting at any time.
+    ''' </summary>
+    Private Sub btnBrowseWatermark_Click(sender As Object, e As System.Windows.RoutedEventArgs)
+        Dim strMessage As String = ""
+        Dim strProcedureName = App.StringTable.GetString(52482)
+        Try
+            App.AddInGlobals.Logger.Write(App.StringTable.GetString(12689), strProcedureName, "")
+            Dim myOpenFileDialog As New System.Windows.Forms.OpenFileDialog
+            myOpenFileDialog.ReadOnlyChecked = True
+            myOpenFileDialog.Filter = App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(52531))
+            ' FilterIndex is one-based, so this selects the second entry of the localized filter
+            ' string. That string must hold at least two filter pairs.
+            myOpenFileDialog.FilterIndex = 2
+            myOpenFileDialog.Title = App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(52572))
+            myOpenFileDialog.FileName = ""
+            myOpenFileDialog.RestoreDirectory = True
+
+            ' If the dialog is cancelled, both the stored filename and the text box keep their
+            ' previous value.
+            If myOpenFileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                App.AddInGlobals.AppSettings.Watermark.Filename = myOpenFileDialog.FileName
+                txtWatermarkFilename.Text = myOpenFileDialog.FileName
+            End If
+        Catch ex As Exception
+            App.AddInGlobals.HandleException(ex, strMessage)
+        End Try
+    End Sub
+
+    Private Sub chkOutputWatermark_Changed(sender As Object, e As System.Windows.RoutedEventArgs)
+        Dim strProcedureName As String = ""
+        If Not App.AddInGlobals.IsPreviewing Then
+            Try
+                App.AddInGlobals.AppSettings.Watermark.Output = chkOutputWatermark.IsChecked.Value
+                ' The filename label, text box and browse button are enabled only while watermark
+                ' output is on.
+                lblWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
+                txtWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
+                btnBrowseWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
+            Catch ex As Exception
+                App.AddInGlobals.HandleException(ex, strProcedureName)
+
+            End Try
+        End If
+    End Sub
+    ''' <summary>
+    ''' The browse button handler is attached here, alongside the checkbox handlers.
+    ''' </summary>
+    Private Sub InitializeWatermarkOptions()
+        Call App.AddInGlobals.ControlBinder.Localize(Me, chkOutputWatermark, lblWatermarkFilename)
+        ' The enabled state is set directly because the checkbox's Checked handler is attached
+        ' only after IsChecked is assigned, so it does not run for the loaded value.
+        lblWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
+        txtWatermarkFilename.Text = App.AddInGlobals.AppSettings.Watermark.Filename
+        chkOutputWatermark.IsChecked = App.AddInGlobals.AppSettings.Watermark.Output
+        txtWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
+        btnBrowseWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
+        AddHandler chkOutputWatermark.Checked, AddressOf chkOutputWatermark_Changed
+        AddHandler chkOutputWatermark.Unchecked, AddressOf chkOutputWatermark_Changed
+        AddHandler btnBrowseWatermarkFilename.Click, AddressOf btnBrowseWatermark_Click
+        ' Each Initialize method ends by moving focus to its own first control, so whichever of
+        ' them runs last decides where focus starts.
+        chkOutputWatermark.Focus()
+    End Sub
+
+#End Region
+
+    ''' <summary>
+    ''' BeginInvoke returns at once and queues ShowPrintPreview on this window's dispatcher. It runs
+    ''' only after the current dispatcher work, such as the rest of window setup, has finished. The
+    ''' returned operation is not kept or awaited.
+    ''' </summary>
+    Public Sub QueueInitialization()
+        Dim test As System.Windows.Threading.DispatcherOperation = Dispatcher.BeginInvoke(New App.UpdateCallback(AddressOf ShowPrintPreview))
+    End Sub
+
+    ''' <summary>
+    ''' The preview is a Windows Forms control, so it is wrapped in a WindowsFormsHost before it can
+    ''' be placed in the WPF grid.
+    ''' </summary>
+    Private Sub CreatePrintPreviewHost()
+        Dim WindowsFormHost As New System.Windows.Forms.Integration.WindowsFormsHost
+        m_S1PrintPreviewControl = New BelveNex.PrintPreview.S1PrintPreviewControl
+        ' Printing and saving are turned off, so this preview is for viewing only.
+        m_S1PrintPreviewControl.AllowPrint = False
+        m_S1PrintPreviewControl.AllowSave = False
+        ' BorderStyle is set through a cast to the Windows Forms UserControl type, so the base
+        ' class member is the one assigned.
+        CType(m_S1PrintPreviewControl, System.Windows.Forms.UserControl).BorderStyle = System.Windows.Forms.BorderStyle.None
+        m_S1PrintPreviewControl.ColorMode = False
+        ' The control starts with no document, print document or multi-document attached.
+        m_S1PrintPreviewControl.Document = Nothing
+        m_S1PrintPreviewControl.ExportDirectory = Nothing
+        m_S1PrintPreviewControl.ExportFileName = Nothing
+        m_S1PrintPreviewControl.Landscape = False
+        CType(m_S1PrintPreviewControl, System.Windows.Forms.Control).Name = App.StringTable.GetString(12034)
+        m_S1PrintPreviewControl.NavigationPanel = True
+        ' PaperKind.Custom means the page size is not taken from a standard paper size.
+        m_S1PrintPreviewControl.PaperKind = System.Drawing.Printing.PaperKind.Custom
+        m_S1PrintPreviewControl.PrintDocument = Nothing
+        m_S1PrintPreviewControl.S1MultiDocument = Nothing
+        m_S1PrintPreviewControl.ShowToolBars = True
+        m_S1PrintPreviewControl.ZoomFactor = 0.31678358!
+        m_S1PrintPreviewControl.ZoomMode = CType(3, C1.Win.C1Preview.ZoomModeEnum)
+        m_S1PrintPreviewControl.AvailablePreviewActions = CType(40894496L, C1.Win.C1Preview.C1PreviewActionFlags)
+        m_S1PrintPreviewControl.ShowNavigationPanel = False
+        m_S1PrintPreviewControl.ShowPrintableArea = False
+        CType(m_S1PrintPreviewControl, System.Windows.Forms.Control).Padding = New System.Windows.Forms.Padding(0, 0, 0, 0)
+        ' The control becomes the host's child before the host is added to grdPrintPreview. The
+        ' child index returned by Add is not used.
+        WindowsFormHost.Child = m_S1PrintPreviewControl
+        Dim index As Integer = grdPrintPreview.Children.Add(WindowsFormHost)
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,391 @@
+Imports EnvDTE
+Imports System.Windows
+Imports Forms = System.Windows.Forms
+
+Namespace VScodePrint
+Partial Friend Class PrintOptionsWindow
+
+    Inherits Window
+    ''' <summary>
+    ''' The message parameters are declared as Integer, so only 32-bit values can be passed.
+    ''' </summary>
+    Public Declare Function SendMessage Lib "user32.dll" (ByVal Hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
+    ''' <summary>
+    ''' dwNewLong is declared as Integer, so only 32-bit values can be written.
+    ''' </summary>
+    Private Declare Function SetWindowLong Lib "user32.dll" (ByVal Hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
+
+    Friend Sub RefreshPreview(Optional bShowDuringCoding As Boolean = False, Optional eCodeToPreview As App.PrintState.FontWeight = CType(3, App.PrintState.FontWeight))
+        Dim sOptionName As String = ""
+        ' If no language item is selected, the value stays 0 and the 0 sample is previewed.
+        Dim eCodePreview As App.PrintState.FontWeight = CType(0, App.PrintState.FontWeight)
+        Dim oCodeToPreview As LanguageItem = Nothing
+        Dim oPreviewDoc As New App.CodePrintJob
+
+        ' This runs before the guard check, so every call swaps in a fresh empty list, including a
+        ' call that the guard then skips.
+        _elementInfos = New SortedList
+        ' The guard flag is set for the whole rebuild and reset in Finally, so a call that arrives
+        ' while a rebuild is running returns without doing anything.
+        If Not _isClosing Then
+
+            _isClosing = True
+
+            'Figure out which language we plan to show...
+            Try
+                oCodeToPreview = CType(cboPreviewLanguage.SelectedItem, LanguageItem)
+            Catch ex As Exception
+            End Try
+
+            If oCodeToPreview IsNot Nothing Then
+                ' The crh value of the selected item chooses both the sample line list below and
+                ' the element set passed to AddElementInfos.
+                eCodePreview = CType(CInt(oCodeToPreview.crh), App.PrintState.FontWeight)
+            End If
+
+            Try
+                ' The control is hidden while it is being reconfigured. It is shown again only
+                ' after PrintDocument is assigned, so after an exception it stays hidden.
+                CType(m_S1PrintPreviewControl, Forms.Control).Visible = False
+                With m_S1PrintPreviewControl
+                    ' This is a bit mask of C1PreviewActionFlags that sets which preview actions
+                    ' stay available.
+                    .AvailablePreviewActions = CType(40894496L, C1.Win.C1Preview.C1PreviewActionFlags)
+                    .ShowNavigationPanel = False
+                    .ShowPrintableArea = False
+                    ' The control is not re-enabled in this method, so the preview stays
+                    ' non-interactive.
+                    CType(m_S1PrintPreviewControl, Forms.Control).Enabled = False
+                    .ZoomMode = C1.Win.C1Preview.ZoomModeEnum.Custom
+                    ' The list is cleared before refilling. Without this, the previous language's
+                    ' sample lines would be appended to the new ones. A value with no branch below
+                    ' leaves the list empty.
+                    _dividerItems.Clear()
+                    ' Each branch adds the sample source lines in print order, and "" entries are
+                    ' blank lines. Collection.Add takes no key here, so repeated lines such as
+                    ' ob(3140) are kept as separate entries.
+                    If eCodePreview = 0 Then
+                        With _dividerItems
+                            .Add(App.StringTable.ob(52623))
+                            .Add(App.StringTable.ob(52656))
+                            .Add(App.StringTable.ob(52703))
+                            .Add("")
+                            .Add(App.StringTable.ob(52762))
+                            .Add(App.StringTable.ob(2844))
+                            .Add(App.StringTable.ob(52857))
+                            .Add(App.StringTable.ob(52884))
+                            .Add(App.StringTable.ob(52927))
+                            .Add(App.StringTable.ob(52990))
+                            .Add(App.StringTable.ob(53007))
+                            .Add(App.StringTable.ob(53050))
+                            .Add("")
+                            .Add(App.StringTable.ob(53133))
+                            .Add(App.StringTable.ob(53194))
+                            .Add(App.StringTable.ob(53279))
+                            .Add(App.StringTable.ob(53302))
+                            .Add(App.StringTable.ob(53393))
+                            .Add(App.StringTable.ob(53488))
+                            .Add(App.StringTable.ob(53521))
+                            .Add("")
+                            .Add(App.StringTable.ob(53544))
+                        End With
+                    ElseIf eCodePreview = 8 Then
+                        With _dividerItems
+                            .Add(App.StringTable.ob(53571))
+                            .Add(App.StringTable.ob(3137))
+                            .Add(App.StringTable.ob(53636))
+                            .Add(App.StringTable.ob(2850))
+                            .Add(App.StringTable.ob(53687))
+                            .Add(App.StringTable.ob(53766))
+                            .Add(App.StringTable.ob(53791))
+                            .Add(App.StringTable.ob(53880))
+                            .Add(App.StringTable.ob(53905))
+                            .Add(App.StringTable.ob(53950))
+                            .Add("")
+                            .Add(App.StringTable.ob(53997))
+                            .Add(App.StringTable.ob(54149))
+                            .Add(App.StringTable.ob(54172))
+                            .Add(App.StringTable.ob(54223))
+                            .Add(App.StringTable.ob(54276))
+                            .Add(App.StringTable.ob(54412))
+                            .Add(App.StringTable.ob(3140))
+                        End With
+                    ElseIf eCodePreview = 1 Then
+                        With _dividerItems
+                            .Add(App.StringTable.ob(54548))
+                            .Add(App.StringTable.ob(54575))
+                            .Add("")
+                            .Add(App.StringTable.ob(54624))
+                            .Add(App.StringTable.ob(54645))
+                            .Add(App.StringTable.ob(54704))
+                            .Add(App.StringTable.ob(54737))
+                            .Add(App.StringTable.ob(54758))
+                            .Add(App.StringTable.ob(54785))
+                            .Add(App.StringTable.ob(54848))
+                            .Add(App.StringTable.ob(54939))
+                            .Add(App.StringTable.ob(54972))
+                            .Add(App.StringTable.ob(54983))
+                            .Add(App.StringTable.ob(54758))
+                            .Add(App.StringTable.ob(55008))
+                            .Add(App.StringTable.ob(55091))
+                            .Add(App.StringTable.ob(54972))
+                            .Add(App.StringTable.ob(55164))
+                            .Add(App.StringTable.ob(3140))
+                        End With
+                    ElseIf eCodePreview = 5 Then
+                        With _dividerItems
+                            .Add(App.StringTable.ob(54548))
+                            .Add(App.StringTable.ob(54575))
+                            .Add(App.StringTable.ob(55171))
+                            .Add(App.StringTable.ob(55228))
+                            .Add(App.StringTable.ob(54645))
+                            .Add(App.StringTable.ob(54704))
+                            .Add(App.StringTable.ob(54737))
+                            .Add(App.StringTable.ob(55247))
+                            .Add(App.StringTable.ob(54785))
+                            .Add(App.StringTable.ob(54848))
+                            .Add(App.StringTable.ob(54939))
+                            .Add(App.StringTable.ob(54972))
+                            .Add(App.StringTable.ob(54983))
+                            .Add(App.StringTable.ob(55247))
+                            .Add(App.StringTable.ob(55008))
+                            .Add(App.StringTable.ob(55091))
+                            .Add(App.StringTable.ob(54972))
+                            .Add(App.StringTable.ob(55164))
+                            .Add(App.StringTable.ob(3140))
+                        End With
+                    ElseIf eCodePreview = 3 Then
+                        With _dividerItems
+                            .Add(App.StringTable.ob(55272))
+                            .Add(App.StringTable.ob(55468))
+                            .Add(App.StringTable.ob(55481))
+                            .Add(App.StringTable.ob(55548))
+                            .Add("")
+                            .Add(App.StringTable.ob(55565))
+                            .Add(App.StringTable.ob(55648))
+                            .Add(App.StringTable.ob(55693))
+                            .Add(App.StringTable.ob(55714))
+                            .Add(App.StringTable.ob(55757))
+                            .Add(App.StringTable.ob(55834))
+                            .Add(App.StringTable.ob(55693))
+                            .Add(App.StringTable.ob(55857))
+                            .Add(App.StringTable.ob(55912))
+                            .Add(App.StringTable.ob(55967))
+                            .Add(App.StringTable.ob(55834))
+                            .Add(App.StringTable.ob(56022))
+                            .Add("")
+                            .Add(App.StringTable.ob(56047))
+                            .Add(App.StringTable.ob(55648))
+                            .Add(App.StringTable.ob(55693))
+                            .Add(App.StringTable.ob(56124))
+                            .Add(App.StringTable.ob(55857))
+                            .Add(App.StringTable.ob(55834))
+                            .Add(App.StringTable.ob(55693))
+                            .Add(App.StringTable.ob(56181))
+                            .Add(App.StringTable.ob(55912))
+                            .Add(App.StringTable.ob(55834))
+                            .Add(App.StringTable.ob(55693))
+                            .Add(App.StringTable.ob(55967))
+                            .Add(App.StringTable.ob(55834))
+                            .Add(App.StringTable.ob(56022))
+                            .Add("")
+                            .Add(App.StringTable.ob(56260))
+                            .Add(App.StringTable.ob(56275))
+                            .Add(App.StringTable.ob(56407))
+                            .Add("")
+                            .Add(App.StringTable.ob(56424))
+                            .Add(App.StringTable.ob(56443))
+                        End With
+                    ElseIf eCodePreview = 2 Then
+                        With _dividerItems
+                            .Add(App.StringTable.ob(24414))
+                            .Add(App.StringTable.ob(56458))
+                            .Add(App.StringTable.ob(56507))
+                            .Add(App.StringTable.ob(56512))
+                            .Add(App.StringTable.ob(56563))
+                            .Add(App.StringTable.ob(56602))
+                            .Add(App.StringTable.ob(56647))
+                            .Add(App.StringTable.ob(3140))
+                            .Add(App.StringTable.ob(2847))
+                            .Add(App.StringTable.ob(56690))
+                            .Add(App.StringTable.ob(56707))
+                            .Add(App.StringTable.ob(3140))
+                            .Add(App.StringTable.ob(2847))
+                            .Add(App.StringTable.ob(56746))
+                            .Add(App.StringTable.ob(56757))
+                            .Add(App.StringTable.ob(56864))
+                            .Add(App.StringTable.ob(56907))
+                            .Add(App.StringTable.ob(56946))
+                            .Add(App.StringTable.ob(56993))
+                            .Add(App.StringTable.ob(3140))
+                            .Add(App.StringTable.ob(2847))
+                            .Add(App.StringTable.ob(57068))
+                            .Add(App.StringTable.ob(57105))
+                            .Add(App.StringTable.ob(3140))
+                            .Add("")
+                            .Add(App.StringTable.ob(57158))
+                            .Add(App.StringTable.ob(57185))
+                            .Add(App.StringTable.ob(57216))
+                            .Add(App.StringTable.ob(57273))
+                            .Add(App.StringTable.ob(3140))
+                            .Add(App.StringTable.ob(2847))
+                            .Add(App.StringTable.ob(57308))
+                            .Add(App.StringTable.ob(57339))
+                            .Add(App.StringTable.ob(57368))
+                            .Add(App.StringTable.ob(3140))
+                            .Add(App.StringTable.ob(2847))
+                            .Add(App.StringTable.ob(57409))
+                            .Add(App.StringTable.ob(57428))
+                            .Add(App.StringTable.ob(57467))
+                            .Add(App.StringTable.ob(3140))
+                            .Add(App.StringTable.ob(2847))
+                            .Add(App.StringTable.ob(57508))
+                            .Add(App.StringTable.ob(57527))
+                            .Add(App.StringTable.ob(57622))
+                            .Add(App.StringTable.ob(57673))
+                            .Add(App.StringTable.ob(3140))
+                        End With
+                    ElseIf eCodePreview = 7 Then
+                        With _dividerItems
+                            .Add(App.StringTable.ob(57732))
+                            .Add(App.StringTable.ob(57751))
+                            .Add(App.StringTable.ob(57786))
+                            .Add(App.StringTable.ob(57841))
+                            .Add(App.StringTable.ob(57906))
+                            .Add(App.StringTable.ob(57987))
+                            .Add("")
+                            .Add(App.StringTable.ob(58046))
+                            .Add("")
+                            .Add(App.StringTable.ob(58292))
+                            .Add(App.StringTable.ob(58381))
+                            .Add(App.StringTable.ob(58428))
+                            .Add(App.StringTable.ob(58541))
+                            .Add(App.StringTable.ob(58560))
+                            .Add(App.StringTable.ob(58577))
+                            .Add(App.StringTable.ob(58670))
+                            .Add(App.StringTable.ob(58693))
+                            .Add(App.StringTable.ob(58802))
+                            .Add(App.StringTable.ob(58827))
+                            .Add(App.StringTable.ob(58864))
+                            .Add(App.StringTable.ob(58907))
+                            .Add(App.StringTable.ob(58982))
+                            .Add(App.StringTable.ob(59057))
+                            .Add(App.StringTable.ob(58802))
+                            .Add(App.StringTable.ob(59084))
+                            .Add(App.StringTable.ob(59135))
+                            .Add(App.StringTable.ob(59176))
+                            .Add(App.StringTable.ob(59263))
+                            .Add(App.StringTable.ob(59057))
+                            .Add(App.StringTable.ob(59336))
+                            .Add(App.StringTable.ob(59379))
+                            .Add(App.StringTable.ob(59458))
+                            .Add(App.StringTable.ob(59525))
+                            .Add(App.StringTable.ob(59622))
+                            .Add(App.StringTable.ob(59647))
+                            .Add(App.StringTable.ob(59670))
+                            .Add(App.StringTable.ob(59689))
+                        End With
+                    ElseIf eCodePreview = 6 Then
+                        With _dividerItems
+                            .Add(App.StringTable.ob(59704))
+                            .Add(App.StringTable.ob(59721))
+                            .Add(App.StringTable.ob(59774))
+                            .Add(App.StringTable.ob(59833))
+                            .Add(App.StringTable.ob(59898))
+                            .Add(App.StringTable.ob(59937))
+                            .Add(App.StringTable.ob(60006))
+                            .Add(App.StringTable.ob(60065))
+                            .Add(App.StringTable.ob(60134))
+                            .Add(App.StringTable.ob(60181))
+                            .Add(App.StringTable.ob(60268))
+                            .Add(App.StringTable.ob(60345))
+                            .Add(App.StringTable.ob(60394))
+                            .Add(App.StringTable.ob(60419))
+                            .Add(App.StringTable.ob(60448))
+                            .Add(App.StringTable.ob(60644))
+                            .Add(App.StringTable.ob(60681))
+                            .Add(App.StringTable.ob(60750))
+                            .Add(App.StringTable.ob(60807))
+                            .Add(App.StringTable.ob(60880))
+                            .Add(App.StringTable.ob(60949))
+                            .Add(App.StringTable.ob(61026))
+                            .Add(App.StringTable.ob(61101))
+                            .Add(App.StringTable.ob(61178))
+                            .Add(App.StringTable.ob(61312))
+                            .Add(App.StringTable.ob(61520))
+                            .Add(App.StringTable.ob(61732))
+                            .Add(App.StringTable.ob(61944))
+                            .Add(App.StringTable.ob(61987))
+                            .Add(App.StringTable.ob(62026))
+                            .Add(App.StringTable.ob(62061))
+                            .Add(App.StringTable.ob(62084))
+                            .Add(App.StringTable.ob(2847))
+                        End With
+                    End If
+
+                    ' Only languages 0, 1, 5 and 8 get element infos. Every other language keeps
+                    ' the empty list created at the top of this method.
+                    If eCodePreview = 0 Then
+                        AddElementInfos(17)
+                    ElseIf eCodePreview = 1 Then
+                        AddElementInfos(9, 15)
+                    ElseIf eCodePreview = 5 Then
+                        AddElementInfos(9, 15)
+                    ElseIf eCodePreview = 8 Then
+                        AddElementInfos(1)
+                    End If
+
+                    ' The document is built from the language value, the element infos and the
+                    ' sample lines. All three must be filled in before this call.
+                    m_S1PrintPreviewControl.PrintDocument = oPreviewDoc.aap(eCodePreview, _elementInfos, _dividerItems)
+                    CType(m_S1PrintPreviewControl, Forms.Control).Visible = True
+                End With
+            Catch ex As Exception
+                ' sOptionName is always "" at this point, so the report carries no option name.
+                App.AddInGlobals.aig(ex, sOptionName)
+            Finally
+                _isClosing = False
+            End Try
+            _isClosing = False
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Each number becomes both the sort key and the depth of one entry. For example,
+    ''' AddElementInfos(9, 15) gives keys 9 and 15 with ColumnIndex 19 and 25.
+    ''' </summary>
+    Friend Sub AddElementInfos(ParamArray nOptionsToInsert As Integer())
+
+        ' _elementInfos must already exist, and RefreshPreview creates it. The list is cleared so
+        ' that only the numbers from this call remain.
+        _elementInfos.Clear()
+        ' With no arguments, LBound is 0 and UBound is -1, so the loop does not run and the list
+        ' stays empty.
+        For nNext As Integer = LBound(nOptionsToInsert) To UBound(nOptionsToInsert)
+            Dim oOptionItem As New App.AddInGlobals.CodeElementInfo
+            With oOptionItem
+                .ElementText = ""
+                .ElementDepth = nOptionsToInsert(nNext)
+                .ColumnIndex = nOptionsToInsert(nNext) + 10
+                ' Every entry is marked as a function and has no CodeElement attached. Only the
+                ' depth and the column carry information.
+                .ElementKind = EnvDTE.vsCMElement.vsCMElementFunction
+                .CodeElement = Nothing
+            End With
+            ' SortedList.Add throws ArgumentException on a duplicate key, so the same number must
+            ' not be passed twice in one call.
+            _elementInfos.Add(nOptionsToInsert(nNext), oOptionItem)
+        Next
+
+    End Sub
+
+
+    ''' <summary>
+    ''' The selected item is expected to be a LanguageItem. Any other item is treated as no
+    ''' selection.
+    ''' </summary>
+    Friend WithEvents cboPreviewLanguage As Global.System.Windows.Controls.ComboBox
+
+End Class
+End Namespace
