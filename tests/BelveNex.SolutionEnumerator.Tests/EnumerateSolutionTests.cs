@@ -1,0 +1,93 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using BelveNex.Controls;
+using BelveNex.SolutionEnumerator;
+using Microsoft.VisualStudio.Shell.Interop;
+using Xunit;
+
+public class EnumerateSolutionTests : IDisposable
+{
+    private readonly string _folder = Path.Combine(Path.GetTempPath(), "sol" + Guid.NewGuid().ToString("N"));
+
+    public EnumerateSolutionTests()
+    {
+        // sol: a hidden folder, two projects (one with a sub-folder), a loose file.
+        foreach (var dir in new[] { ".vs", "App/Sub", "Lib" })
+            Directory.CreateDirectory(Path.Combine(_folder, dir));
+        foreach (var file in new[] { ".vs/x", "App/.hidden.txt", "App/Program.cs", "App/Sub/.keep", "App/Sub/a.cs", "Lib/Lib.cs", "readme.txt" })
+            File.WriteAllText(Path.Combine(_folder, file), "");
+    }
+
+    public void Dispose() => Directory.Delete(_folder, true);
+
+    private List<TreeNode> Walk(bool loadIcons, bool visibleNodesOnly, SortedList imageList = null)
+    {
+        var roots = new List<TreeNode>();
+        var walk = new EnumerateSolution(VsHost.FolderSolution.Open(_folder), imageList ?? new SortedList(), Path.GetTempPath(), false);
+        walk.Changed += (IVsHierarchy hierarchy, TreeNode parent, out TreeNode node, object item, object itemId, string name) =>
+        {
+            node = new TreeNode(name) { Tag = item };
+            if (parent == null) roots.Add(node); else parent.Add(node);
+        };
+        walk.LoadSolution(loadIcons, visibleNodesOnly);
+        return roots;
+    }
+
+    private static IEnumerable<string> Lines(TreeNode node, int level = 0) =>
+        new[] { new string(' ', level) + node.Text }.Concat(node.Nodes.SelectMany(child => Lines(child, level + 1)));
+
+    [Fact]
+    public void Walk_BuildsTheTreeOfSolutionProjectsFoldersAndFiles()
+    {
+        var roots = Walk(false, false);
+
+        // The hidden items directly under the solution root and under a project root are passed
+        // over; below that the whole child list is walked. Projects stand directly under the
+        // solution (no placeholder node), and the lists end at int -1 (solution) and uint nil
+        // (projects) without an extra node.
+        Assert.Single(roots);
+        Assert.Equal(new[] { Path.GetFileName(_folder), " App", "  Program.cs", "  Sub", "   .keep", "   a.cs", " Lib", "  Lib.cs", " readme.txt" },
+            Lines(roots[0]));
+        Assert.Equal(Path.Combine(_folder, "App", "Program.cs"), roots[0].Nodes[0].Nodes[0].Tag);
+    }
+
+    [Fact]
+    public void Walk_VisibleNodesOnly_PassesOverHiddenItemsAtEveryLevel()
+    {
+        var lines = Lines(Walk(false, true).Single()).ToList();
+
+        Assert.DoesNotContain("   .keep", lines);
+        Assert.Contains("   a.cs", lines);
+    }
+
+    [Fact]
+    public void Walk_WithoutHarvest_TakesImagesFromTheCacheByExtension()
+    {
+        var images = new SortedList { { "cs_Closed", "cs.gif" }, { "_blank__Closed", "blank.gif" } };
+
+        var app = Walk(false, false, images).Single().Nodes[0];
+
+        // The key comes from the canonical name, the full path: a folder has no extension.
+        Assert.Equal("cs.gif", app.Nodes[0].ImageFilename);
+        Assert.Equal("blank.gif", app.Nodes[1].ImageFilename);
+        Assert.Equal("", app.Nodes[1].Nodes[0].ImageFilename);
+    }
+
+    [Theory]
+    [InlineData("ab.cs", "cs")]
+    [InlineData("a.cs", "_blank_")]
+    [InlineData(".gitignore", "_blank_")]
+    [InlineData("Makefile", "_blank_")]
+    [InlineData(null, "")]
+    public void GetExtension_TakesTheTextAfterTheLastDotPastTheSecondCharacter(string name, string extension)
+    {
+        var walk = new EnumerateSolution(null, new SortedList(), Path.GetTempPath(), false);
+        var getExtension = typeof(EnumerateSolution).GetMethod("GetExtension", BindingFlags.NonPublic | BindingFlags.Instance);
+
+        Assert.Equal(extension, getExtension.Invoke(walk, new object[] { name }));
+    }
+}
