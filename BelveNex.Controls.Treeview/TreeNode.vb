@@ -16,6 +16,7 @@ Namespace BelveNex.Controls
         Private _text As String = ""
         Private _imageFilename As String = ""
         Private _parent As TreeNode
+        Private _isChecked As Boolean? = False
         Private ReadOnly _nodes As New ObservableCollection(Of TreeNode)
 
         Public Sub New()
@@ -47,6 +48,27 @@ Namespace BelveNex.Controls
             End Set
         End Property
 
+        ''' <summary>
+        ''' The tick of the node's check box: True, False, or Nothing while only some of its child
+        ''' nodes are ticked. Setting it ticks or clears the child nodes alike and updates the parents.
+        ''' </summary>
+        Public Property IsChecked As Boolean?
+            Get
+                Return _isChecked
+            End Get
+            Set(value As Boolean?)
+                SetIsChecked(value, True, True)
+            End Set
+        End Property
+
+        ''' <summary>The texts of the root and of every node down to this one, joined by "\".</summary>
+        Public ReadOnly Property FullPath As String
+            Get
+                If _parent Is Nothing Then Return _text
+                Return _parent.FullPath & "\" & _text
+            End Get
+        End Property
+
         ''' <summary>The item the node stands for (a project item, a hierarchy id, ...).</summary>
         Public Property Tag As Object
 
@@ -75,6 +97,30 @@ Namespace BelveNex.Controls
         Public Sub Add(node As TreeNode)
             node._parent = Me
             _nodes.Add(node)
+        End Sub
+
+        Private Sub SetIsChecked(value As Boolean?, updateChildren As Boolean, updateParent As Boolean)
+            If Nullable.Equals(value, _isChecked) Then Return
+            _isChecked = value
+            If updateChildren AndAlso value.HasValue Then
+                For Each child As TreeNode In _nodes
+                    child.SetIsChecked(value, True, False)
+                Next
+            End If
+            If updateParent AndAlso _parent IsNot Nothing Then _parent.UpdateCheckState()
+            OnPropertyChanged(NameOf(IsChecked))
+        End Sub
+
+        ''' <summary>Sets this node's tick from its child nodes: their common state, or Nothing when they differ.</summary>
+        Private Sub UpdateCheckState()
+            Dim state As Boolean? = _nodes(0)._isChecked
+            For Each child As TreeNode In _nodes
+                If Not Nullable.Equals(state, child._isChecked) Then
+                    state = Nothing
+                    Exit For
+                End If
+            Next
+            SetIsChecked(state, False, True)
         End Sub
 
         Protected Sub OnPropertyChanged(name As String)
