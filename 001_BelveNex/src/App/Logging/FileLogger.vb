@@ -14,6 +14,7 @@ Friend Class FileLogger
   Private Shared lastMessageText As String ' trace時に出力したメッセージを記憶
   Private Shared logStream As FileStream
   Private logFilePath As String
+  Private debugging As Boolean
 
 	''' <summary>
 	''' Every construction replaces the shared switches, so settings made through an earlier
@@ -25,7 +26,7 @@ Friend Class FileLogger
 		verboseSwitch = New System.Diagnostics.BooleanSwitch(StringTable.ReadEncodedString(2925), StringTable.ReadEncodedString(2942))
 		' The tick count at construction gives each instance its own entry file in the temp
 		' folder.
-		logFilePath = System.IO.Path.Combine(System.IO.Path.GetTempPath(), MyServices2.Application.Info.AssemblyName + String.Format(StringTable.ReadEncodedString(2985), Now.Ticks))
+		logFilePath = System.IO.Path.Combine(System.IO.Path.GetTempPath(), My.Application.Info.AssemblyName + String.Format(StringTable.ReadEncodedString(2985), Now.Ticks))
 	End Sub
 	
 	''' <summary>
@@ -111,7 +112,7 @@ Friend Class FileLogger
 		Dim writer As StreamWriter = Nothing
 		If loggingSwitch.Enabled = True Then
 			Try
-                writer = File.AppendText(System.IO.Path.Combine(System.IO.Path.GetTempPath(), MyServices2.Application.Info.AssemblyName + StringTable.ReadEncodedString(2391)))
+                writer = File.AppendText(System.IO.Path.Combine(System.IO.Path.GetTempPath(), My.Application.Info.AssemblyName + StringTable.ReadEncodedString(2391)))
                 writer.WriteLine(Now + StringTable.ReadEncodedString(1492) + moduleName + StringTable.ReadEncodedString(2400) + procedureName + StringTable.ReadEncodedString(2405) + message)
                 writer.Flush()
             Catch ee As Exception
@@ -127,7 +128,7 @@ Friend Class FileLogger
 	Friend Sub AppendRawLine(ByVal message As String)
 		Dim writer As StreamWriter = Nothing
         Try
-            writer = File.AppendText(IO.Path.Combine(System.IO.Path.GetTempPath(), MyServices2.Application.Info.AssemblyName + StringTable.ReadEncodedString(2734)))
+            writer = File.AppendText(IO.Path.Combine(System.IO.Path.GetTempPath(), My.Application.Info.AssemblyName + StringTable.ReadEncodedString(2734)))
             writer.WriteLine(message)
             writer.Flush()
         Catch ee As Exception
@@ -144,6 +145,29 @@ Friend Class FileLogger
 			loggingSwitch.Enabled = Value
 		End Set
 	End Property
+	''' <summary>
+	''' When set, the custom shapes draw their debugging marks (pixel heights) instead of arrowheads.
+	''' </summary>
+	Friend Property DebugMode() As Boolean
+		Get
+			DebugMode = debugging
+		End Get
+		Set(ByVal Value As Boolean)
+			debugging = Value
+		End Set
+	End Property
+	''' <summary>
+	''' Records an error line as an entry, whatever the logging switch says.
+	''' </summary>
+	Friend Sub C4CVB(ByVal message As String)
+		WriteEntry(moduleName, procedureName, message)
+	End Sub
+	''' <summary>
+	''' Writes a debugging line to the raw file when the verbose switch is on.
+	''' </summary>
+	Friend Sub C4CWL(ByVal message As String)
+		If verboseSwitch.Enabled = True Then AppendRawLine(message)
+	End Sub
 	Friend Property LastMessage() As String
 		Get
 			LastMessage = lastMessageText

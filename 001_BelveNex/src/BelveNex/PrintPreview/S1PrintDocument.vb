@@ -7,6 +7,8 @@ Namespace BelveNex.PrintPreview
     <LicenseProvider(GetType(System.ComponentModel.LicFileLicenseProvider))>
     Public Class S1PrintDocument : Inherits C1PrintDocument : Implements IDisposable
 
+        Private Const ModuleName As String = "S1PrintDocument"
+
         Private _EmptyDocument As Boolean
         Private _printer As String
         Public Styles As New Collection

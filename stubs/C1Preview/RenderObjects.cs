@@ -1,0 +1,558 @@
+// Stand-in for ComponentOne's C1Preview (C1.C1Preview): render objects, their fragments, measuring, flowing into pages and drawing.
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Text.RegularExpressions;
+
+namespace C1.C1Preview
+{
+    internal struct Edges
+    {
+        public double L, T, R, B;
+        public double H => L + R;
+        public double V => T + B;
+    }
+
+    /// <summary>Text measuring in twips through a point-unit Graphics.</summary>
+    internal static class Measure
+    {
+        private static readonly Bitmap s_bmp = new Bitmap(1, 1);
+        private static readonly Graphics s_g = CreateGraphics();
+        internal static readonly StringFormat Format = CreateFormat();
+
+        private static Graphics CreateGraphics()
+        {
+            Graphics g = Graphics.FromImage(s_bmp);
+            g.PageUnit = GraphicsUnit.Point;
+            return g;
+        }
+
+        private static StringFormat CreateFormat()
+        {
+            var f = new StringFormat(StringFormat.GenericTypographic);
+            f.FormatFlags |= StringFormatFlags.MeasureTrailingSpaces | StringFormatFlags.NoWrap;
+            return f;
+        }
+
+        internal static double TextWidth(string s, Font font)
+        {
+            if (string.IsNullOrEmpty(s)) return 0;
+            lock (s_g) return s_g.MeasureString(s, font, PointF.Empty, Format).Width * 20.0;
+        }
+
+        internal static double LineHeight(Font font)
+        {
+            lock (s_g) return font.GetHeight(s_g) * 20.0;
+        }
+    }
+
+    /// <summary>Where drawing goes: a Graphics in pixels at a resolution, with the page origin.</summary>
+    internal sealed class DrawContext : IDisposable
+    {
+        private readonly Dictionary<Font, Font> _fonts = new Dictionary<Font, Font>();
+        internal Graphics G;
+        internal float DpiX, DpiY, OX, OY;
+        internal Page Page;
+        internal bool Mono;
+
+        internal float PX(double tw) => OX + (float)(tw * DpiX / 1440.0);
+        internal float PY(double tw) => OY + (float)(tw * DpiY / 1440.0);
+        internal float LX(double tw) => (float)(tw * DpiX / 1440.0);
+        internal float LY(double tw) => (float)(tw * DpiY / 1440.0);
+        internal RectangleF Rect(double x, double y, double w, double h) => new RectangleF(PX(x), PY(y), LX(w), LY(h));
+
+        internal Color C(Color c)
+        {
+            if (!Mono || c.A == 0) return c;
+            int v = (int)(c.R * 0.3 + c.G * 0.59 + c.B * 0.11);
+            return Color.FromArgb(c.A, v, v, v);
+        }
+
+        /// <summary>The font sized in pixels for this resolution.</summary>
+        internal Font PixelFont(Font f)
+        {
+            if (!_fonts.TryGetValue(f, out Font pf))
+            {
+                pf = new Font(f.FontFamily, (float)(f.SizeInPoints * DpiY / 72.0), f.Style, GraphicsUnit.Pixel);
+                _fonts[f] = pf;
+            }
+            return pf;
+        }
+
+        public void Dispose()
+        {
+            foreach (Font f in _fonts.Values) f.Dispose();
+            _fonts.Clear();
+        }
+    }
+
+    /// <summary>Flows objects down the body of pages and page columns.</summary>
+    internal sealed class Paginator
+    {
+        internal Page Page;
+        internal double Y, Top, Bottom, ColX;
+        internal bool Fixed;
+        internal Action StartPage;
+        internal double[] ColXs = { 0 };
+        internal int Col;
+
+        internal double Remaining => Bottom - Y;
+        internal bool AtTop => Y <= Top + 0.5;
+
+        internal void Break()
+        {
+            if (Fixed) return;
+            if (Col + 1 < ColXs.Length)
+            {
+                Col++;
+                ColX = ColXs[Col];
+                Y = Top;
+            }
+            else StartPage();
+        }
+    }
+
+    /// <summary>The piece of a render object that lies on one page.</summary>
+    public class RenderFragment
+    {
+        internal Page Page;
+        internal double X, Y, W, H;
+        internal int First, Count;
+        internal bool IsFirst = true, IsLast = true;
+        internal object Data;
+
+        internal RenderFragment(RenderObject ro, Page page)
+        {
+            RenderObject = ro;
+            Page = page;
+            if (ro.GenerationId != page.GenerationId)
+            {
+                ro.Fragments.Clear();
+                ro.GenerationId = page.GenerationId;
+            }
+            IndexInRenderObject = ro.Fragments.Count;
+            ro.Fragments.Add(this);
+        }
+
+        public RenderObject RenderObject { get; }
+        public RenderFragment Parent { get; private set; }
+        public List<RenderFragment> Children { get; } = new List<RenderFragment>();
+        public int IndexInParent { get; private set; }
+        public int IndexInRenderObject { get; }
+
+        internal void AddChild(RenderFragment child)
+        {
+            child.Parent = this;
+            child.IndexInParent = Children.Count;
+            Children.Add(child);
+        }
+    }
+
+    public class RenderTableFragment : RenderFragment
+    {
+        internal RenderTableFragment(RenderTable table, Page page) : base(table, page) { }
+        public new RenderTable RenderObject => (RenderTable)base.RenderObject;
+        public int RowCount => Count;
+        public int TopHeaderRowCount => 0;
+        public int BottomFooterRowCount => 0;
+    }
+
+    /// <summary>Base of everything that can be put in a document.</summary>
+    public class RenderObject
+    {
+        internal C1PrintDocument OwnerDocument;
+        internal long GenerationId = -1;
+
+        public RenderObject()
+        {
+            Style = new Style { Containers = ContainerStyles };
+        }
+
+        public Style Style { get; }
+        public object UserData { get; set; }
+        public RenderObject Parent { get; internal set; }
+        public TableCell TableCell { get; internal set; }
+        public List<RenderFragment> Fragments { get; } = new List<RenderFragment>();
+
+        public C1PrintDocument Document
+        {
+            get
+            {
+                for (RenderObject o = this; o != null; o = o.Parent)
+                    if (o.OwnerDocument != null) return o.OwnerDocument;
+                return null;
+            }
+        }
+
+        private IEnumerable<Style> ContainerStyles()
+        {
+            if (TableCell != null) yield return TableCell.Style;
+            else if (Parent != null) yield return Parent.Style;
+            else if (Document != null) yield return Document.Style;
+        }
+
+        internal UnitTypeEnum DefUnit => Document?.DefaultUnit ?? UnitTypeEnum.Inch;
+        internal double Tw(Unit u) => u.ToTwips(DefUnit);
+
+        internal Edges SpacingEdges
+        {
+            get
+            {
+                Offsets s = Style.Spacing;
+                return new Edges { L = Tw(s.Left), T = Tw(s.Top), R = Tw(s.Right), B = Tw(s.Bottom) };
+            }
+        }
+
+        internal Edges InnerEdges
+        {
+            get
+            {
+                Offsets p = Style.Padding;
+                Borders b = Style.Borders;
+                return new Edges
+                {
+                    L = Tw(p.Left) + LineTw(b.Left), T = Tw(p.Top) + LineTw(b.Top),
+                    R = Tw(p.Right) + LineTw(b.Right), B = Tw(p.Bottom) + LineTw(b.Bottom)
+                };
+            }
+        }
+
+        private double LineTw(LineDef l) => l == null ? 0 : Tw(l.Width);
+
+        /// <summary>Height of the content alone at a content width (twips).</summary>
+        internal virtual double ContentHeight(double width) => 0;
+        /// <summary>Width the content takes unwrapped (twips).</summary>
+        internal virtual double ContentNaturalWidth() => 0;
+
+        internal double OuterHeight(double width)
+        {
+            Edges s = SpacingEdges, i = InnerEdges;
+            return s.V + i.V + ContentHeight(width - s.H - i.H);
+        }
+
+        /// <summary>Measures this object, which must be in a document, in the document's ResolvedUnit.</summary>
+        public SizeD CalcSize(Unit width, Unit height)
+        {
+            C1PrintDocument doc = Document;
+            if (doc == null) throw new InvalidOperationException("The object must be in a document to be measured.");
+            Edges s = SpacingEdges, i = InnerEdges;
+            double w = width.IsAuto ? ContentNaturalWidth() + s.H + i.H : Tw(width);
+            double h = height.IsAuto ? OuterHeight(w) : Tw(height);
+            double per = Unit.TwipsPer(doc.ResolvedUnit);
+            return new SizeD(w / per, h / per);
+        }
+
+        internal RenderFragment NewFragment(Paginator p, double dx, double width, double height)
+        {
+            Edges s = SpacingEdges;
+            var f = this is RenderTable t ? new RenderTableFragment(t, p.Page) : new RenderFragment(this, p.Page);
+            f.X = p.ColX + dx + s.L;
+            f.Y = p.Y + s.T;
+            f.W = width - s.H;
+            f.H = height - s.V;
+            return f;
+        }
+
+        /// <summary>Puts this object on the current page (moving on when it does not fit) at dx from the column.</summary>
+        internal virtual void Place(Paginator p, double dx, double width, Action<RenderFragment> attach)
+        {
+            double h = OuterHeight(width);
+            if (h > p.Remaining && !p.AtTop) p.Break();
+            attach(NewFragment(p, dx, width, h));
+            p.Y += h;
+        }
+
+        internal void DrawFragment(RenderFragment f, DrawContext dc)
+        {
+            Color back = Style.BackColor;
+            if (back.A > 0) using (var b = new SolidBrush(dc.C(back))) dc.G.FillRectangle(b, dc.Rect(f.X, f.Y, f.W, f.H));
+            Borders bd = Style.Borders;
+            if (f.IsFirst) DrawLine(dc, bd.Top, f.X, f.Y, f.X + f.W, f.Y);
+            if (f.IsLast) DrawLine(dc, bd.Bottom, f.X, f.Y + f.H, f.X + f.W, f.Y + f.H);
+            DrawLine(dc, bd.Left, f.X, f.Y, f.X, f.Y + f.H);
+            DrawLine(dc, bd.Right, f.X + f.W, f.Y, f.X + f.W, f.Y + f.H);
+            Edges i = InnerEdges;
+            DrawContent(f, dc, f.X + i.L, f.Y + (f.IsFirst ? i.T : 0), f.W - i.H);
+            foreach (RenderFragment c in f.Children) c.RenderObject.DrawFragment(c, dc);
+        }
+
+        private void DrawLine(DrawContext dc, LineDef l, double x1, double y1, double x2, double y2)
+        {
+            if (l == null) return;
+            using (var pen = new Pen(dc.C(l.Color), Math.Max(1f, dc.LX(Tw(l.Width)))))
+                dc.G.DrawLine(pen, dc.PX(x1), dc.PY(y1), dc.PX(x2), dc.PY(y2));
+        }
+
+        internal virtual void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width) { }
+    }
+
+    /// <summary>Text, wrapped to its width, split between pages by lines.</summary>
+    public class RenderText : RenderObject
+    {
+        private static readonly Regex s_words = new Regex(@"\S+\s*|\s+");
+
+        public RenderText() { }
+        public RenderText(string text) { Text = text; }
+        public RenderText(string text, Style style) { Text = text; Style.Parent = style; }
+
+        public RenderText(string text, Font font)
+        {
+            Text = text;
+            Style.FontName = font.Name;
+            Style.FontSize = font.SizeInPoints;
+            Style.FontBold = font.Bold;
+            Style.FontItalic = font.Italic;
+            Style.FontUnderline = font.Underline;
+        }
+
+        public string Text { get; set; } = "";
+
+        internal double LineHeight => Measure.LineHeight(Style.Font);
+
+        internal List<string> Lines(double width)
+        {
+            var lines = new List<string>();
+            Font font = Style.Font;
+            bool wrap = Style.WordWrap && Style.TextAngle == 0 && width > 0;
+            foreach (string raw in (Text ?? "").Replace("\r\n", "\n").Split('\n'))
+            {
+                if (!wrap || Measure.TextWidth(raw, font) <= width) { lines.Add(raw); continue; }
+                string cur = "";
+                foreach (Match m in s_words.Matches(raw))
+                {
+                    string token = m.Value;
+                    if (Measure.TextWidth(cur + token, font) <= width) { cur += token; continue; }
+                    if (cur.Length > 0) { lines.Add(cur); cur = ""; }
+                    while (token.Length > 1 && Measure.TextWidth(token, font) > width)
+                    {
+                        int n = token.Length - 1;
+                        while (n > 1 && Measure.TextWidth(token.Substring(0, n), font) > width) n--;
+                        lines.Add(token.Substring(0, n));
+                        token = token.Substring(n);
+                    }
+                    cur = token;
+                }
+                lines.Add(cur);
+            }
+            return lines;
+        }
+
+        internal double NaturalTextWidth()
+        {
+            double w = 0;
+            foreach (string l in (Text ?? "").Replace("\r\n", "\n").Split('\n')) w = Math.Max(w, Measure.TextWidth(l, Style.Font));
+            return w;
+        }
+
+        internal override double ContentNaturalWidth() => Style.TextAngle != 0 ? Lines(0).Count * LineHeight : NaturalTextWidth();
+
+        internal override double ContentHeight(double width) => Style.TextAngle != 0 ? NaturalTextWidth() : Lines(width).Count * LineHeight;
+
+        internal override void Place(Paginator p, double dx, double width, Action<RenderFragment> attach)
+        {
+            if (Style.TextAngle != 0) { base.Place(p, dx, width, attach); return; }
+            Edges s = SpacingEdges, i = InnerEdges;
+            List<string> lines = Lines(width - s.H - i.H);
+            double lh = LineHeight;
+            int idx = 0;
+            bool first = true;
+            while (true)
+            {
+                double top = first ? s.T + i.T : 0, bottom = i.B + s.B;
+                int rest = lines.Count - idx;
+                if (top + rest * lh + bottom <= p.Remaining || (p.AtTop && top + rest * lh <= p.Remaining) || (p.AtTop && rest == 1))
+                {
+                    Add(p, dx, width, attach, lines, idx, rest, first, true, top + rest * lh + bottom);
+                    return;
+                }
+                int n = (int)Math.Floor((p.Remaining - top) / lh);
+                if (n <= 0)
+                {
+                    if (!p.AtTop) { p.Break(); continue; }
+                    n = 1;
+                }
+                Add(p, dx, width, attach, lines, idx, n, first, false, top + n * lh);
+                idx += n;
+                first = false;
+                p.Break();
+            }
+        }
+
+        private void Add(Paginator p, double dx, double width, Action<RenderFragment> attach, List<string> lines, int idx, int n, bool first, bool last, double height)
+        {
+            Edges s = SpacingEdges;
+            RenderFragment f = NewFragment(p, dx, width, height);
+            f.Y = p.Y + (first ? s.T : 0);
+            f.H = height - (first ? s.T : 0) - (last ? s.B : 0);
+            f.First = idx;
+            f.Count = n;
+            f.IsFirst = first;
+            f.IsLast = last;
+            f.Data = lines;
+            attach(f);
+            p.Y += height;
+        }
+
+        internal override void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width)
+        {
+            Font font = Style.Font;
+            using (var brush = new SolidBrush(dc.C(Style.TextColor)))
+            {
+                Font pf = dc.PixelFont(font);
+                double lh = LineHeight;
+                if (Style.TextAngle != 0)
+                {
+                    var state = dc.G.Save();
+                    dc.G.TranslateTransform(dc.PX(x), dc.PY(y + NaturalTextWidth()));
+                    dc.G.RotateTransform(-Style.TextAngle);
+                    dc.G.DrawString(f.Page.ReplaceTags(Text), pf, brush, 0, 0, Measure.Format);
+                    dc.G.Restore(state);
+                    return;
+                }
+                var lines = (List<string>)f.Data ?? Lines(width);
+                int count = f.Data == null ? lines.Count : f.Count;
+                for (int k = 0; k < count; k++)
+                {
+                    string line = f.Page.ReplaceTags(lines[f.First + k]);
+                    double lx = x;
+                    AlignHorzEnum a = Style.TextAlignHorz;
+                    if (a == AlignHorzEnum.Right) lx += width - Measure.TextWidth(line, font);
+                    else if (a == AlignHorzEnum.Center) lx += (width - Measure.TextWidth(line, font)) / 2;
+                    dc.G.DrawString(line, pf, brush, dc.PX(lx), dc.PY(y + k * lh), Measure.Format);
+                }
+            }
+        }
+    }
+
+    /// <summary>A paragraph of text in one style.</summary>
+    public class RenderParagraph : RenderText
+    {
+        public RenderParagraph(Style style) { Style.Parent = style; }
+    }
+
+    public class RenderObjectCollection
+    {
+        private readonly RenderObject _owner;
+        private readonly List<RenderObject> _list = new List<RenderObject>();
+        internal RenderObjectCollection(RenderObject owner) { _owner = owner; }
+
+        public int Add(RenderObject ro)
+        {
+            ro.Parent = _owner;
+            _list.Add(ro);
+            return _list.Count - 1;
+        }
+
+        public void Remove(RenderObject ro)
+        {
+            if (_list.Remove(ro)) ro.Parent = null;
+        }
+
+        public int Count => _list.Count;
+        public RenderObject this[int index] => _list[index];
+        internal List<RenderObject> List => _list;
+    }
+
+    /// <summary>A container whose children stack one under the other.</summary>
+    public class RenderArea : RenderObject
+    {
+        public RenderArea() { Children = new RenderObjectCollection(this); }
+        public RenderObjectCollection Children { get; }
+
+        internal override double ContentHeight(double width)
+        {
+            double h = 0;
+            foreach (RenderObject c in Children.List) h += c.OuterHeight(width);
+            return h;
+        }
+
+        internal override double ContentNaturalWidth()
+        {
+            double w = 0;
+            foreach (RenderObject c in Children.List) w = Math.Max(w, c.ContentNaturalWidth() + c.SpacingEdges.H + c.InnerEdges.H);
+            return w;
+        }
+
+        internal override void Place(Paginator p, double dx, double width, Action<RenderFragment> attach)
+        {
+            Edges s = SpacingEdges, i = InnerEdges;
+            RenderFragment area = null;
+            Action<RenderFragment> attachChild = f =>
+            {
+                if (area == null || area.Page != f.Page)
+                {
+                    area = NewFragment(p, dx, width, s.V);
+                    area.Y = f.Y - i.T;
+                    area.H = 0;
+                    attach(area);
+                }
+                area.AddChild(f);
+                area.H = Math.Max(area.H, f.Y + f.H + f.RenderObject.SpacingEdges.B + i.B - area.Y);
+            };
+            p.Y += s.T + i.T;
+            foreach (RenderObject c in Children.List.ToArray()) c.Place(p, dx + s.L + i.L, width - s.H - i.H, attachChild);
+            p.Y += i.B + s.B;
+        }
+    }
+
+    /// <summary>A shape drawn by DrawShape over its whole area (in a table cell: the cell).</summary>
+    public class RenderShapeBase : RenderObject
+    {
+        protected struct ShapeParams
+        {
+            /// <summary>The fragment being drawn.</summary>
+            public object Context;
+        }
+
+        protected virtual void DrawShape(Graphics g, Rectangle drawBoundsPx, ShapeParams shapeParams, PageDrawParams pdp) { }
+
+        internal override void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width)
+        {
+            var r = Rectangle.Round(dc.Rect(f.X, f.Y, f.W, f.H));
+            DrawShape(dc.G, r, new ShapeParams { Context = f }, new PageDrawParams(f.Page));
+        }
+    }
+
+    public class RenderRectangle : RenderShapeBase
+    {
+        protected override void DrawShape(Graphics g, Rectangle drawBoundsPx, ShapeParams shapeParams, PageDrawParams pdp)
+        {
+            using (var pen = new Pen(Style.TextColor)) g.DrawRectangle(pen, drawBoundsPx);
+        }
+    }
+
+    /// <summary>Marks a place in a document by name.</summary>
+    public class C1Anchor
+    {
+        public C1Anchor(string name) { Name = name; }
+        public string Name { get; }
+    }
+
+    /// <summary>A table of contents: one line per item, with the page its target starts on.</summary>
+    public class RenderToc : RenderArea
+    {
+        public RenderTocItem AddItem(string text, RenderObject target, int level)
+        {
+            var item = new RenderTocItem(text, target);
+            item.Style.Padding.Left = new Unit(Math.Max(0, level - 1) * 0.25, UnitTypeEnum.Inch);
+            Children.Add(item);
+            return item;
+        }
+    }
+
+    public class RenderTocItem : RenderText
+    {
+        internal RenderTocItem(string text, RenderObject target) : base(text) { Target = target; }
+        public RenderObject Target { get; }
+
+        internal override void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width)
+        {
+            base.DrawContent(f, dc, x, y, width);
+            if (Target == null || Target.Fragments.Count == 0) return;
+            string page = (Target.Fragments[0].Page.Index + 1).ToString();
+            Font font = Style.Font;
+            using (var brush = new SolidBrush(dc.C(Style.TextColor)))
+                dc.G.DrawString(page, dc.PixelFont(font), brush, dc.PX(x + width - Measure.TextWidth(page, font)), dc.PY(y), Measure.Format);
+        }
+    }
+}

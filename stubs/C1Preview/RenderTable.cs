@@ -1,0 +1,318 @@
+// Stand-in for ComponentOne's C1Preview (C1.C1Preview.RenderTable): tables whose rows, columns and cells grow when written past the end.
+using System;
+using System.Collections.Generic;
+
+namespace C1.C1Preview
+{
+    public class TableCell
+    {
+        private RenderObject _ro;
+        internal readonly TableRow RowObject;
+        private readonly int _col;
+
+        internal TableCell(TableRow row, int col)
+        {
+            RowObject = row;
+            _col = col;
+            CellStyle = new Style { Containers = CellContainers };
+            Style = new Style { Containers = () => new[] { CellStyle } };
+        }
+
+        private IEnumerable<Style> CellContainers()
+        {
+            RenderTable t = RowObject.Table;
+            int r = Row;
+            yield return RowObject.Style;
+            foreach (TableVectorGroup g in t.RowGroups.List)
+                if (r >= g.Start && r < g.Start + g.Count) yield return g.Style;
+            yield return t.Cols[_col].Style;
+            yield return t.Style;
+        }
+
+        public int Row => RowObject.Table.Rows.IndexOf(RowObject);
+        public int Col => _col;
+        public int SpanRows { get; set; } = 1;
+        public int SpanCols { get; set; } = 1;
+        /// <summary>Style of the cell's content.</summary>
+        public Style Style { get; }
+        /// <summary>Style of the cell itself (its background).</summary>
+        public Style CellStyle { get; }
+
+        public RenderObject RenderObject
+        {
+            get => _ro;
+            set
+            {
+                if (_ro != null) { _ro.Parent = null; _ro.TableCell = null; }
+                _ro = value;
+                if (_ro != null) { _ro.Parent = RowObject.Table; _ro.TableCell = this; }
+            }
+        }
+
+        /// <summary>Sets the content to a text.</summary>
+        public string Text
+        {
+            get => (_ro as RenderText)?.Text;
+            set => RenderObject = new RenderText(value);
+        }
+    }
+
+    public class TableRow
+    {
+        internal readonly RenderTable Table;
+        internal readonly Dictionary<int, TableCell> Cells = new Dictionary<int, TableCell>();
+        internal TableRow(RenderTable table) { Table = table; }
+        public Style Style { get; } = new Style();
+        public SplitBehaviorEnum SplitBehavior { get; set; } = SplitBehaviorEnum.SplitIfLarge;
+    }
+
+    public class TableCol
+    {
+        public Style Style { get; } = new Style();
+        /// <summary>Auto: the column shares the width the sized columns leave.</summary>
+        public Unit Width { get; set; } = Unit.Auto;
+    }
+
+    public class TableRowCollection
+    {
+        private readonly RenderTable _table;
+        private readonly List<TableRow> _rows = new List<TableRow>();
+        internal TableRowCollection(RenderTable table) { _table = table; }
+
+        public int Count => _rows.Count;
+
+        public TableRow this[int index]
+        {
+            get
+            {
+                while (_rows.Count <= index) _rows.Add(new TableRow(_table));
+                return _rows[index];
+            }
+        }
+
+        public void Insert(int index, int count)
+        {
+            if (index < 0 || index > _rows.Count) throw new ArgumentOutOfRangeException(nameof(index));
+            for (int i = 0; i < count; i++) _rows.Insert(index, new TableRow(_table));
+        }
+
+        internal int IndexOf(TableRow row) => _rows.IndexOf(row);
+        internal List<TableRow> List => _rows;
+    }
+
+    public class TableColCollection
+    {
+        private readonly List<TableCol> _cols = new List<TableCol>();
+        public int Count => _cols.Count;
+
+        public TableCol this[int index]
+        {
+            get
+            {
+                while (_cols.Count <= index) _cols.Add(new TableCol());
+                return _cols[index];
+            }
+        }
+    }
+
+    public class TableCellCollection
+    {
+        private readonly RenderTable _table;
+        internal TableCellCollection(RenderTable table) { _table = table; }
+
+        /// <summary>The cell at row, col; the table grows to hold it.</summary>
+        public TableCell this[int row, int col]
+        {
+            get
+            {
+                TableRow r = _table.Rows[row];
+                _table.Cols[col].ToString();
+                if (!r.Cells.TryGetValue(col, out TableCell c))
+                {
+                    c = new TableCell(r, col);
+                    r.Cells[col] = c;
+                }
+                return c;
+            }
+        }
+
+        /// <summary>The cell that covers row, col (itself or through its spans), or Nothing.</summary>
+        public TableCell FindCell(int row, int col)
+        {
+            List<TableRow> rows = _table.Rows.List;
+            for (int r = Math.Min(row, rows.Count - 1); r >= 0; r--)
+                foreach (TableCell c in rows[r].Cells.Values)
+                    if (c.Col <= col && c.Col + c.SpanCols > col && r + c.SpanRows > row) return c;
+            return null;
+        }
+    }
+
+    public class TableVectorGroup
+    {
+        internal TableVectorGroup(int start, int count) { Start = start; Count = count; }
+        public int Start { get; }
+        public int Count { get; }
+        public Style Style { get; } = new Style();
+    }
+
+    public class TableVectorGroupCollection
+    {
+        internal readonly List<TableVectorGroup> List = new List<TableVectorGroup>();
+
+        public TableVectorGroup this[int start, int count]
+        {
+            get
+            {
+                foreach (TableVectorGroup g in List) if (g.Start == start && g.Count == count) return g;
+                var n = new TableVectorGroup(start, count);
+                List.Add(n);
+                return n;
+            }
+        }
+    }
+
+    /// <summary>A grid of cells; it flows into pages row by row.</summary>
+    public class RenderTable : RenderObject
+    {
+        public RenderTable() : this(0, 0) { }
+
+        public RenderTable(int rows, int cols)
+        {
+            Rows = new TableRowCollection(this);
+            Cells = new TableCellCollection(this);
+            if (rows > 0) Rows[rows - 1].ToString();
+            if (cols > 0) Cols[cols - 1].ToString();
+        }
+
+        public TableCellCollection Cells { get; }
+        public TableRowCollection Rows { get; }
+        public TableColCollection Cols { get; } = new TableColCollection();
+        public TableVectorGroupCollection RowGroups { get; } = new TableVectorGroupCollection();
+        public TableSizingModeEnum RowSizingMode { get; set; }
+
+        internal double[] ColWidths(double width)
+        {
+            int n = Cols.Count;
+            var w = new double[n];
+            double used = 0;
+            int auto = 0;
+            for (int i = 0; i < n; i++)
+            {
+                if (Cols[i].Width.IsAuto) auto++;
+                else used += w[i] = Tw(Cols[i].Width);
+            }
+            for (int i = 0; i < n; i++)
+                if (Cols[i].Width.IsAuto) w[i] = Math.Max(0, (width - used) / auto);
+            return w;
+        }
+
+        private static double Span(double[] v, int from, int count)
+        {
+            double s = 0;
+            for (int i = from; i < from + count && i < v.Length; i++) s += v[i];
+            return s;
+        }
+
+        internal double[] RowHeights(double[] cw)
+        {
+            List<TableRow> rows = Rows.List;
+            var h = new double[rows.Count];
+            for (int pass = 0; pass < 2; pass++)
+                for (int r = 0; r < rows.Count; r++)
+                    foreach (TableCell c in rows[r].Cells.Values)
+                    {
+                        if (c.RenderObject == null || c.RenderObject is RenderShapeBase || (c.SpanRows > 1) != (pass == 1)) continue;
+                        double need = c.RenderObject.OuterHeight(Span(cw, c.Col, c.SpanCols));
+                        int last = Math.Min(rows.Count - 1, r + c.SpanRows - 1);
+                        double have = Span(h, r, last - r + 1);
+                        if (need > have) h[last] += need - have;
+                    }
+            return h;
+        }
+
+        internal override double ContentHeight(double width) => Span(RowHeights(ColWidths(width)), 0, Rows.Count);
+
+        internal override double ContentNaturalWidth()
+        {
+            double w = 0;
+            for (int i = 0; i < Cols.Count; i++) w += Cols[i].Width.IsAuto ? 0 : Tw(Cols[i].Width);
+            return w;
+        }
+
+        internal override void Place(Paginator p, double dx, double width, Action<RenderFragment> attach)
+        {
+            Edges s = SpacingEdges, i = InnerEdges;
+            double[] cw = ColWidths(width - s.H - i.H);
+            double[] rh = RowHeights(cw);
+            int r = 0;
+            bool first = true;
+            do
+            {
+                double top = first ? s.T + i.T : 0;
+                if (top + (rh.Length > 0 ? rh[0] : 0) > p.Remaining && !p.AtTop && first) p.Break();
+                double y = top;
+                int start = r;
+                while (r < rh.Length && (y + rh[r] <= p.Remaining || r == start && p.AtTop)) y += rh[r++];
+                if (r == start && r < rh.Length) { p.Break(); continue; }
+                bool last = r >= rh.Length;
+                if (last) y += i.B + s.B;
+                var f = (RenderTableFragment)NewFragment(p, dx, width, y);
+                f.Y = p.Y + (first ? s.T : 0);
+                f.H = y - (first ? s.T : 0) - (last ? s.B : 0);
+                f.First = start;
+                f.Count = r - start;
+                f.IsFirst = first;
+                f.IsLast = last;
+                attach(f);
+                AddCells(f, cw, rh, f.X + i.L, f.Y + (first ? i.T : 0));
+                p.Y += y;
+                first = false;
+                if (!last) p.Break();
+            } while (r < rh.Length);
+        }
+
+        private void AddCells(RenderTableFragment f, double[] cw, double[] rh, double x0, double y0)
+        {
+            int end = f.First + f.Count;
+            var boxes = new List<KeyValuePair<TableCell, System.Drawing.RectangleF>>();
+            f.Data = boxes;
+            for (int r = 0; r < end; r++)
+                foreach (TableCell c in Rows.List[r].Cells.Values)
+                {
+                    if (r + c.SpanRows <= f.First) continue;
+                    int r0 = Math.Max(r, f.First), r1 = Math.Min(end, r + c.SpanRows);
+                    double x = x0 + Span(cw, 0, c.Col), w = Span(cw, c.Col, c.SpanCols);
+                    double y = y0 + Span(rh, f.First, r0 - f.First), h = Span(rh, r0, r1 - r0);
+                    boxes.Add(new KeyValuePair<TableCell, System.Drawing.RectangleF>(c, new System.Drawing.RectangleF((float)x, (float)y, (float)w, (float)h)));
+                    RenderObject ro = c.RenderObject;
+                    if (ro == null) continue;
+                    var cf = new RenderFragment(ro, f.Page) { X = x, Y = y, W = w, H = h };
+                    if (!(ro is RenderShapeBase))
+                    {
+                        Edges s = ro.SpacingEdges;
+                        double need = ro.OuterHeight(w);
+                        AlignVertEnum v = ro.Style.TextAlignVert;
+                        double off = v == AlignVertEnum.Bottom ? h - need : v == AlignVertEnum.Center ? (h - need) / 2 : 0;
+                        cf.X = x + s.L;
+                        cf.W = w - s.H;
+                        cf.Y = y + Math.Max(0, off) + s.T;
+                        cf.H = need - s.V;
+                    }
+                    f.AddChild(cf);
+                }
+        }
+
+        /// <summary>Cell boxes: their background colours; the contents draw themselves.</summary>
+        internal override void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width)
+        {
+            foreach (var box in (List<KeyValuePair<TableCell, System.Drawing.RectangleF>>)f.Data)
+                foreach (Style st in new[] { box.Key.CellStyle, box.Key.Style })
+                {
+                    System.Drawing.Color back = st.BackColor;
+                    if (back.A > 0)
+                        using (var b = new System.Drawing.SolidBrush(dc.C(back)))
+                            dc.G.FillRectangle(b, dc.Rect(box.Value.X, box.Value.Y, box.Value.Width, box.Value.Height));
+                }
+        }
+    }
+}
