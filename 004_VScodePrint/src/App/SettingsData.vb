@@ -12,6 +12,7 @@ Namespace App
         Friend _blockCommentEnabled As Boolean
         Friend _numericEnabled As Boolean
         Friend _keywords As String()
+        Friend _preprocessor As String = ""
 
         Public Sub New()
         End Sub
