@@ -19,5 +19,19 @@ Friend Class LicenseEvents
     Friend Delegate Sub ProductCodeHandler(ByVal ProductCode As AddInGlobals.PrintCommand)
     Friend Delegate Sub RegistrationDateHandler(ByVal RegisteredDate As String)
 
+    ''' <summary>
+    ''' Checks a name and code and reports the result through the events above. The algorithm
+    ''' that turns them into a licence belongs to the maker's licence service, which cannot be
+    ''' reached here, so every name and code is refused: no licensee, key, version or date, and
+    ''' the Unregistered level.
+    ''' </summary>
+    Friend Sub GetRegistrationLevel(ByVal RegisteredTo As String, ByVal Code As String)
+        RaiseEvent UserChanged("")
+        RaiseEvent VersionChanged(0)
+        RaiseEvent KeyChanged("")
+        RaiseEvent RegistrationDateChanged("")
+        RaiseEvent ProductCodeChanged(AddInGlobals.PrintCommand.Unregistered)
+    End Sub
+
 End Class
 End Namespace

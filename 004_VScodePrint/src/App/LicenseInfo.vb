@@ -39,5 +39,14 @@ Friend Class LicenseInfo
         Level4
     End Enum
 
+    ''' <summary>
+    ''' The upgrade check: True when the code and name hold a licence of an earlier version that
+    ''' may be upgraded. Like LicenseEvents.GetRegistrationLevel it needs the maker's licence
+    ''' service, which cannot be reached here, so every code and name is refused.
+    ''' </summary>
+    Friend Function ano(ByVal Code As String, ByVal Name As String) As Boolean
+        Return False
+    End Function
+
 End Class
 End Namespace
