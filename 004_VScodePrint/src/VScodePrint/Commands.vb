@@ -1187,7 +1187,7 @@ Namespace VScodePrint
 
             CheckRegistration = New LicenseEvents
 
-            CheckRegistration.Check(sVerificationStatusCode, sLicenseKey)
+            CheckRegistration.GetRegistrationLevel(sVerificationStatusCode, sLicenseKey)
             CheckRegistration = Nothing
         End Sub
 
@@ -1285,19 +1285,19 @@ Namespace VScodePrint
 
         End Function
 
-        Private Sub SetLicenseKey(ByVal value As String)
+        Private Sub SetLicenseKey(ByVal value As String) Handles CheckRegistration.KeyChanged
             licenseKey = value
         End Sub
 
-        Private Sub SetCheckState(ByVal value As AddInGlobals.PrintCommand)
+        Private Sub SetCheckState(ByVal value As AddInGlobals.PrintCommand) Handles CheckRegistration.ProductCodeChanged
             CheckState = value
         End Sub
 
-        Private Sub SetLicensee(ByVal value As String)
+        Private Sub SetLicensee(ByVal value As String) Handles CheckRegistration.UserChanged
             verificationStatusCode = value
         End Sub
 
-        Private Sub SetLicenseFactor(ByVal value As Short)
+        Private Sub SetLicenseFactor(ByVal value As Short) Handles CheckRegistration.VersionChanged
             myfactor = value
         End Sub
 

@@ -83,11 +83,11 @@ Class AboutWindow
         pRegLevel = AddInGlobals.PrintCommand.eNone
         sCodeString = ""
         Call CheckRegistration(strRegisteredTo, strMachineCode)
-        Dim arr() As String = AddInGlobals.GetSolutionArr()
+        Dim arr() As String = AddInGlobals.LicenseKeys()
 
 
         For i As Integer = 0 To arr.Length() - 1
-            Dim st As String = Placeholder.RemoveSpace(arr(i)).ToLower
+            Dim st As String = Placeholder.Decode(arr(i)).ToLower
             ' A match on either the machine code or the registered name sets IsReadOnly. The test
             ' ignores case and stops at the first match.
             If st = strMachineCode.ToLower Or st = strRegisteredTo.ToLower Then
@@ -135,18 +135,18 @@ Class AboutWindow
         AddInGlobals.IsExpanded = False
     End Sub
 
-    Private Sub SetCodeString(ByVal CodeName As String)
+    Private Sub SetCodeString(ByVal CodeName As String) Handles m_CheckRegistration.KeyChanged
         sCodeString = CodeName
     End Sub
 
-    Private Sub SetRegistrationLevel(ByVal RegistrationLevel As AddInGlobals.PrintCommand)
+    Private Sub SetRegistrationLevel(ByVal RegistrationLevel As AddInGlobals.PrintCommand) Handles m_CheckRegistration.ProductCodeChanged
         pRegLevel = RegistrationLevel
     End Sub
 
-    Private Sub SetRegKey(ByVal strKey As Short)
+    Private Sub SetRegKey(ByVal strKey As Short) Handles m_CheckRegistration.VersionChanged
     End Sub
 
-    Private Sub SetRegName(ByVal Name As String)
+    Private Sub SetRegName(ByVal Name As String) Handles m_CheckRegistration.RegistrationDateChanged
         sRegName = ""
     End Sub
 

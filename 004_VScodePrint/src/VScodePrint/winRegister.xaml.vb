@@ -92,7 +92,7 @@ Partial Friend Class RegistrationWindow
     ''' </summary>
     Private Sub CheckRegisteredUserNew(sRegisteredTo As String, sRegisteredCode As String)
         CheckRegistration = New App.LicenseEvents
-        CheckRegistration.ank(sRegisteredTo, sRegisteredCode)
+        CheckRegistration.GetRegistrationLevel(sRegisteredTo, sRegisteredCode)
         CheckRegistration = Nothing
 
     End Sub
@@ -110,7 +110,7 @@ Partial Friend Class RegistrationWindow
                 Dim Product As String = App.StringTable.ob(1047)
                 RegisteredTo = Trim$(App.AddInGlobals.AppSettings.ud.FileName)
                 RegisteredCode = Trim$(App.AddInGlobals.AppSettings.ud.FileTitle)
-                App.AppEntry.abb(Product, New String() {App.AddInGlobals.OutputPath, App.AddInGlobals.TempPath, RegisteredTo, RegisteredCode, App.StringTable.ob(2017), App.StringTable.ob(68566)})
+                App.AppEntry.Track(Product, New String() {App.AddInGlobals.OutputPath, App.AddInGlobals.TempPath, RegisteredTo, RegisteredCode, App.StringTable.ob(2017), App.StringTable.ob(68566)})
             End If
             ' Counter for number of operations
             App.AddInGlobals.AppSettings.ud.FileSize += 1
@@ -272,10 +272,10 @@ Partial Friend Class RegistrationWindow
         'Next check for specific versions and code types
         CheckRegisteredUserNew(sRegisteredTo, sRegisteredCode)
         Dim nI As Integer
-        Dim sSupportedTo() As String = App.AddInGlobals.csz()
+        Dim sSupportedTo() As String = App.AddInGlobals.LicenseKeys()
         Dim sNewReg1 As String
         For nI = 0 To sSupportedTo.Length - 1
-            sNewReg1 = App.Placeholder.py(sSupportedTo(nI)).ToLower
+            sNewReg1 = App.Placeholder.Decode(sSupportedTo(nI)).ToLower
             ' Compared in lower case. The first match sets IsReadOnly and ends the loop, and the
             ' return value is not affected.
             If (sNewReg1 = sRegisteredCode.ToLower) Or (sNewReg1 = sRegisteredTo.ToLower) Then
@@ -318,21 +318,21 @@ Partial Friend Class RegistrationWindow
 
     End Function
 
-    Private Sub CheckRegistration_RegisteredKey(Key As String) Handles CheckRegistration.RegisteredKey
+    Private Sub CheckRegistration_RegisteredKey(Key As String) Handles CheckRegistration.KeyChanged
         RegisteredCode = Key
     End Sub
 
 
-    Private Sub CheckRegistration_RegisteredVersion(version As Int16) Handles CheckRegistration.RegisteredVersion
+    Private Sub CheckRegistration_RegisteredVersion(version As Int16) Handles CheckRegistration.VersionChanged
         VersionNo = version
 
     End Sub
 
-    Private Sub CheckRegistration_RegisteredUser(User As String) Handles CheckRegistration.RegisteredUser
+    Private Sub CheckRegistration_RegisteredUser(User As String) Handles CheckRegistration.UserChanged
         RegisteredTo = User
     End Sub
 
-    Private Sub CheckRegistration_RegisteredLevel(Level As App.AddInGlobals.PrintCommand) Handles CheckRegistration.RegisteredLevel
+    Private Sub CheckRegistration_RegisteredLevel(Level As App.AddInGlobals.PrintCommand) Handles CheckRegistration.ProductCodeChanged
         RegistrationLevel = Level
     End Sub
 
@@ -353,7 +353,7 @@ Partial Friend Class RegistrationWindow
         System.Windows.Controls.Canvas.SetLeft(ucWindowTitle, ucCanvasLeft)
         System.Windows.Controls.Canvas.SetTop(ucWindowTitle, ucCanvasTop)
         ucWindowTitle.Version = App.AddInGlobals.TempPath
-        btnApply.Visibility = System.Windows.Visibility.Hidden
+        btnApply.Visibility = System.Windows.Visibility.Visible
 
     End Sub
 
