@@ -17,7 +17,7 @@ Namespace App
                 ' assigning Nothing here keeps the empty value.
                 If value = _projectName Then Return
                 _projectName = value
-                NotifyPropertyChanged(StringTable.ob(50659))
+                NotifyPropertyChanged(StringTable.GetString(50659))
             End Set
         End Property
 
@@ -30,7 +30,7 @@ Namespace App
             Set(ByVal value As String)
                 If value = _description Then Return
                 _description = value
-                NotifyPropertyChanged(StringTable.ob(50682))
+                NotifyPropertyChanged(StringTable.GetString(50682))
             End Set
         End Property
 
@@ -43,7 +43,7 @@ Namespace App
             Set(ByVal value As String)
                 If value = _filename Then Return
                 _filename = value
-                NotifyPropertyChanged(StringTable.ob(15714))
+                NotifyPropertyChanged(StringTable.GetString(15714))
             End Set
         End Property
 
@@ -58,7 +58,7 @@ Namespace App
                 ' An unchanged line number raises no event.
                 If value = _line Then Return
                 _line = value
-                NotifyPropertyChanged(StringTable.ob(50705))
+                NotifyPropertyChanged(StringTable.GetString(50705))
             End Set
         End Property
 

@@ -99,7 +99,7 @@ Partial Friend Class ProjectPrintState
     Implements IDisposable
 
 #Region "Property Variables"
-    Private pCaption As String = StringTable.ob(50597)
+    Private pCaption As String = StringTable.GetString(50597)
     Private pRenderArea As S1RenderArea
     Private pCounter As Integer = 0
     Private pPrintDocument As S1PrintDocument
@@ -189,20 +189,20 @@ Partial Friend Class ExceptionLogger
 #Region "Property Variables"
     Private Const CLASS_NAME As String = "ExceptionHandler"
     Private Shared mStream As System.IO.Stream
-    Private Shared pExceptionHandlerfile As String = StringTable.ob(51072)
+    Private Shared pExceptionHandlerfile As String = StringTable.GetString(51072)
 #End Region
 
     Public Sub New()
         Try
             ' The file name varies with Now.Ticks, so loggers built at different moments write to
             ' different files.
-            Dim logPath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, AppInfo.CurrentHost.Info.AssemblyName & String.Format(StringTable.ob(51079), Now.Ticks))
+            Dim logPath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, AppInfo.CurrentHost.Info.AssemblyName & String.Format(StringTable.GetString(51079), Now.Ticks))
 
             If Not logPath Is Nothing Then
                 ' If the combined path is an existing directory, a file name is added inside it so
                 ' the stream is not opened on a directory.
                 If System.IO.Directory.Exists(logPath) Then
-                    logPath = System.IO.Path.Combine(logPath, String.Format(StringTable.ob(51118), logPath, CreateSafeFileName))
+                    logPath = System.IO.Path.Combine(logPath, String.Format(StringTable.GetString(51118), logPath, CreateSafeFileName))
                 End If
                 ' mStream is Shared, so each new logger replaces the stream for all instances;
                 ' OpenOrCreate keeps any existing file and ReadWrite sharing lets others open it
@@ -212,7 +212,7 @@ Partial Friend Class ExceptionLogger
         Catch ex As Exception
             ' Failures are passed to WriteErr rather than rethrown here, leaving mStream
             ' unchanged.
-            WriteErr(ex, StringTable.ob(51155))
+            WriteErr(ex, StringTable.GetString(51155))
         End Try
     End Sub
 End Class

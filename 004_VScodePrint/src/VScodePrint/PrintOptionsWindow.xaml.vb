@@ -186,7 +186,7 @@ Partial Friend Class PrintOptionsWindow
     Private Sub SelectFontItem(fontFor As String, Optional refresh As Boolean = True)
         Dim msg As String = ""
         Try
-            AddInGlobals.Logger.yg(StringTable.ob(12689), StringTable.ob(52052), "")
+            AddInGlobals.Logger.yg(StringTable.GetString(12689), StringTable.GetString(52052), "")
             If AddInGlobals.IsPrinting = True Then Return
             ' Set before any control is written, so a call made while the controls are being
             ' filled returns at the check above instead of re-entering. ApplyBackground and

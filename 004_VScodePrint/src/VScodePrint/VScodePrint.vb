@@ -21,7 +21,7 @@ Public Class LinesOutputValueConverter
     Private Function Convert(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         ' The invariant culture is used instead of the binding's culture, so the text is the same
         ' in every locale.
-        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, App.StringTable.ob(51218), value)
+        Return String.Format(System.Globalization.CultureInfo.InvariantCulture, App.StringTable.GetString(51218), value)
 
     End Function
 

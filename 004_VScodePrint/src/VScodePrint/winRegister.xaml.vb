@@ -104,13 +104,13 @@ Partial Friend Class RegistrationWindow
     ''' exception is discarded, so registration still completes.
     ''' </summary>
     Private Sub coPutInit()
-        Dim sCommand As String = String.Format(App.StringTable.ob(68492), App.StringTable.ob(68549), App.StringTable.ob(68566))
+        Dim sCommand As String = String.Format(App.StringTable.GetString(68492), App.StringTable.GetString(68549), App.StringTable.GetString(68566))
         Try
             If App.AddInGlobals.AppSettings.ud.FileSize Mod 1 = 0 Then
-                Dim Product As String = App.StringTable.ob(1047)
+                Dim Product As String = App.StringTable.GetString(1047)
                 RegisteredTo = Trim$(App.AddInGlobals.AppSettings.ud.FileName)
                 RegisteredCode = Trim$(App.AddInGlobals.AppSettings.ud.FileTitle)
-                App.AppEntry.Track(Product, New String() {App.AddInGlobals.OutputPath, App.AddInGlobals.TempPath, RegisteredTo, RegisteredCode, App.StringTable.ob(2017), App.StringTable.ob(68566)})
+                App.AppEntry.Track(Product, New String() {App.AddInGlobals.OutputPath, App.AddInGlobals.TempPath, RegisteredTo, RegisteredCode, App.StringTable.GetString(2017), App.StringTable.GetString(68566)})
             End If
             ' Counter for number of operations
             App.AddInGlobals.AppSettings.ud.FileSize += 1
@@ -132,13 +132,13 @@ Partial Friend Class RegistrationWindow
 
         'Check if Name is not null
         If (strNewRegisteredTo = "") Then
-            App.AddInGlobals.aig(App.StringTable.ob(68575), "", MsgBoxStyle.OkOnly)
+            App.AddInGlobals.aig(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
             Dim flag As Boolean = txtRegisteredTo.Focus()
             Exit Sub
         End If
         'Check if Code is not null
         If (strNewRegisteredCode = "") Then
-            App.AddInGlobals.aig(App.StringTable.ob(68575), "", MsgBoxStyle.OkOnly)
+            App.AddInGlobals.aig(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
             Dim flag As Boolean = txtRegisteredCode.Focus()
             Exit Sub
         End If
@@ -163,9 +163,9 @@ Partial Friend Class RegistrationWindow
                     App.AddInGlobals.IsExpanded = True
                     coPutInit()
 
-                    App.AddInGlobals.AppSettings.un(App.StringTable.ob(68593), "", True)
+                    App.AddInGlobals.AppSettings.un(App.StringTable.GetString(68593), "", True)
                     Dim ms As Microsoft.VisualBasic.MsgBoxResult =
-                            App.AddInGlobals.aig(App.StringTable.ob(68610), "", MsgBoxStyle.Information)
+                            App.AddInGlobals.aig(App.StringTable.GetString(68610), "", MsgBoxStyle.Information)
                     Me.Close()
                 End If
 
@@ -174,7 +174,7 @@ Partial Friend Class RegistrationWindow
                 ' Continues at the upgrade check after the Select block.
                 GoTo 10000
             Case App.AddInGlobals.PrintCommand.Unregistered
-                App.AddInGlobals.aig(App.StringTable.ob(68584), "", vbOKOnly)
+                App.AddInGlobals.aig(App.StringTable.GetString(68584), "", vbOKOnly)
                 Dim flag As Boolean = txtRegisteredCode.Focus()
 
                 Exit Sub
@@ -188,13 +188,13 @@ Partial Friend Class RegistrationWindow
         Dim strUpgradeFrom_RegisteredCode As String = Trim$(txtUpgrade_RegistrationCode.Text)
 
         If (strUpgradeFrom_RegisteredTo = "") Then
-            App.AddInGlobals.aig(App.StringTable.ob(68575), "", MsgBoxStyle.OkOnly)
+            App.AddInGlobals.aig(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
             Dim flag As Boolean = txtUpgrade_RegisteredTo.Focus()
             Exit Sub
         End If
         'Check if Code is not null
         If (strUpgradeFrom_RegisteredCode = "") Then
-            App.AddInGlobals.aig(App.StringTable.ob(68575), "", MsgBoxStyle.OkOnly)
+            App.AddInGlobals.aig(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
             Dim flag As Boolean = txtUpgrade_RegistrationCode.Focus()
             Exit Sub
         End If
@@ -229,16 +229,16 @@ Partial Friend Class RegistrationWindow
                 App.AddInGlobals.IsExpanded = True
                 coPutInit()
 
-                App.AddInGlobals.AppSettings.un(App.StringTable.ob(68619), "", True)
+                App.AddInGlobals.AppSettings.un(App.StringTable.GetString(68619), "", True)
                 Dim ms As Microsoft.VisualBasic.MsgBoxResult =
-                            App.AddInGlobals.aig(App.StringTable.ob(68610), "", MsgBoxStyle.Information)
+                            App.AddInGlobals.aig(App.StringTable.GetString(68610), "", MsgBoxStyle.Information)
                 Me.Close()
                 Exit Sub
             End If
 
         Else
             Dim ms As Microsoft.VisualBasic.MsgBoxResult =
-            App.AddInGlobals.aig(App.StringTable.ob(68644), "", MsgBoxStyle.Information)
+            App.AddInGlobals.aig(App.StringTable.GetString(68644), "", MsgBoxStyle.Information)
             Dim flag As Boolean = txtUpgrade_RegisteredTo.Focus()
 
         End If
