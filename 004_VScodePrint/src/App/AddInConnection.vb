@@ -43,14 +43,14 @@ Partial Friend Class AddInConnection
     Private ReadOnly Property is142to177 As Boolean
         Get
 
-            Dim intMajor As Integer = AddInGlobals.GetVS_version()
+            Dim intMajor As Integer = AddInGlobals.VisualStudioVersion()
             Return CBool(intMajor >= 14 And intMajor <= 17)
         End Get
     End Property
 
     Private ReadOnly Property is142to177_VS2019 As Boolean
         Get
-            Dim intMajor As Integer = AddInGlobals.GetVS_version()
+            Dim intMajor As Integer = AddInGlobals.VisualStudioVersion()
 
             Return CBool(intMajor >= 14 And intMajor <= 17)
         End Get

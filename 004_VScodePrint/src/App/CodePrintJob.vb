@@ -205,7 +205,7 @@ Partial Friend Class CodePrintJob : Implements IDisposable
 
     Private ReadOnly Property isSupportedVersion As Boolean
         Get
-            Dim iVersion As Integer = AddInGlobals.GetDevEnvVersion()
+            Dim iVersion As Integer = AddInGlobals.VisualStudioVersion()
             ' Inclusive range: versions 14 through 17 pass, 13 and 18 fail. And evaluates both
             ' comparisons.
             Return iVersion >= 14 And iVersion <= 17

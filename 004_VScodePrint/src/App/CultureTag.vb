@@ -2,16 +2,16 @@ Namespace App
     ''' <summary>
     ''' Pairs a culture code with the text shown for it.
     ''' </summary>
-    Friend Class CultureTag
-        Private ReadOnly _code As String
+    Friend Class LanguageItem
+        Private ReadOnly _code As Object
         Private ReadOnly _displayText As String
 
-        Public Sub New(ByVal displayText As String, ByVal code As String)
+        Public Sub New(ByVal displayText As String, ByVal code As Object)
             _displayText = displayText
             _code = code
         End Sub
 
-        Friend ReadOnly Property Code() As String
+        Friend ReadOnly Property Code() As Object
             Get
                 Return _code
             End Get

@@ -248,6 +248,14 @@ Partial Friend Class PrintOptions
         GC.SuppressFinalize(Me)
     End Sub
 
+    Protected Overridable Sub Dispose(ByVal disposing As Boolean)
+        If ______calledDispose Then Exit Sub
+        If disposing Then
+            _extras.Clear()
+        End If
+        ______calledDispose = True
+    End Sub
+
 #End Region
 
 End Class

@@ -167,6 +167,15 @@ Partial Friend Class PrintState
         Weight8 = 8
         Weight9 = 9
         Weight10 = 10
+        ' The sample source languages of the options preview, one per sample.
+        LANG_ENGLISH = 0
+        LANG_HUNGARIAN = 1
+        LANG_JAPANESE = 2
+        LANG_TRADITIONALCHINESE = 3
+        LANG_CHINESE = 5
+        LANG_PORTUGUESE = 6
+        LANG_SPANISH = 7
+        LANG_KOREAN = 8
     End Enum
 
     ''' <summary>

@@ -7,7 +7,7 @@ Namespace App
 
         Private _projectName As String = String.Empty
 
-        Friend Property ProjectName() As String
+        Public Property ProjectName() As String
             Get
                 Return _projectName
             End Get
@@ -23,7 +23,7 @@ Namespace App
 
         Private _description As String = String.Empty
 
-        Friend Property Description() As String
+        Public Property Description() As String
             Get
                 Return _description
             End Get
@@ -36,7 +36,7 @@ Namespace App
 
         Private _filename As String = String.Empty
 
-        Friend Property Filename() As String
+        Public Property Filename() As String
             Get
                 Return _filename
             End Get
@@ -50,7 +50,7 @@ Namespace App
 
         Private _line As Integer = 0
 
-        Friend Property Line() As System.Int32
+        Public Property Line() As System.Int32
             Get
                 Return _line
             End Get

@@ -11,5 +11,12 @@ Friend Class TokenList
         End Get
     End Property
 
+    ''' <summary>
+    ''' Appends one token at the end of the list.
+    ''' </summary>
+    Friend Sub Add(ByVal token As String)
+        List.Add(token)
+    End Sub
+
 End Class
 End Namespace

@@ -18,8 +18,8 @@ Namespace App
             mTraceLevelSwitch = New TraceSwitch(StringTable.GetString(24333), StringTable.GetString(24358))
             ' Builds a temp-folder path from product name, version and the current ticks, so each
             ' construction yields a new name.
-            AddInGlobals.EmptyText = IO.Path.Combine(IO.Path.GetTempPath, String.Format(StringTable.GetString(25440), AppInfo.CurrentHost.Info.ProductName,
-                                                                 AppInfo.CurrentHost.Info.Version, Now.Ticks))
+            AddInGlobals.EmptyPath = IO.Path.Combine(IO.Path.GetTempPath, String.Format(StringTable.GetString(25440), My.Application.Info.ProductName,
+                                                                 My.Application.Info.Version, Now.Ticks))
         End Sub
         Friend Property VerboseEnabled As Boolean
             Get

@@ -12,7 +12,7 @@ Namespace App
         Friend Sub New()
             ' The log file goes to the temp folder, named from the host assembly name plus a
             ' suffix.
-            mListener = New TextWriterTraceListener(IO.Path.Combine(IO.Path.GetTempPath, AppInfo.CurrentHost.Info.AssemblyName &
+            mListener = New TextWriterTraceListener(IO.Path.Combine(IO.Path.GetTempPath, My.Application.Info.AssemblyName &
                                                  StringTable.GetString(13146)))
 
             ' AutoFlush writes each trace line through at once.

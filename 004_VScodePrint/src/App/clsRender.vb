@@ -196,7 +196,7 @@ Partial Friend Class ExceptionLogger
         Try
             ' The file name varies with Now.Ticks, so loggers built at different moments write to
             ' different files.
-            Dim logPath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, AppInfo.CurrentHost.Info.AssemblyName & String.Format(StringTable.GetString(51079), Now.Ticks))
+            Dim logPath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath, My.Application.Info.AssemblyName & String.Format(StringTable.GetString(51079), Now.Ticks))
 
             If Not logPath Is Nothing Then
                 ' If the combined path is an existing directory, a file name is added inside it so

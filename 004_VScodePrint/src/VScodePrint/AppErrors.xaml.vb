@@ -29,7 +29,7 @@ Partial Class ErrorReportWindow
         Me.Title = ""
     End Sub
 
-    Private Sub Window_MouseDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+    Private Sub Window_MouseDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs) Handles Me.MouseDown
         If e.LeftButton = MouseButtonState.Pressed Then
             ReleaseCapture()
             SendMessage(
@@ -38,13 +38,14 @@ Partial Class ErrorReportWindow
         End If
     End Sub
     Private Sub winError_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
+        sp()
     End Sub
 
     Private Sub btnClose_Click(sender As Object, e As RoutedEventArgs)
         Me.Close()
     End Sub
     Private Sub sp()
-        ControlBinder.sp(Me, grpEmailDetails, txtNotice, txtNoticeBottom, btnSend, btnClose)
+        ActiveHandler.Translate(Me, grpEmailDetails, txtNotice, txtNoticeBottom, btnSend, btnClose)
     End Sub
     Private Function LaunchEMail(mailToURL As String) As Boolean
         Dim proc As New Process()
@@ -69,7 +70,7 @@ Partial Class ErrorReportWindow
             s += "&body=" + UrlEncode(txtBody.Text)
             Dim success As Boolean = LaunchEMail(s)
         Catch ex As Exception
-            Dim ret As MsgBoxResult = msg(String.Format(ControlBinder.sp(CommandCode.InvalidEmail, "Email address is invalid: {0}"), ex.Message), "", MsgBoxStyle.Critical)
+            Dim ret As MsgBoxResult = ShowMessage(String.Format(ActiveHandler.Translate(CommandCode.InvalidEmail, "Email address is invalid: {0}"), ex.Message), "", MsgBoxStyle.Critical)
         End Try
         ' Set even when launching failed; later ShowError calls return at once while IsReady stays
         ' True. Close alone leaves it unset.
@@ -137,7 +138,7 @@ Partial Class ErrorReportWindow
         txtBody.Text = gemm
         ' A logging failure must not stop the dialog from showing.
         Try
-            Logger.logr(gemm)
+            Logger.WriteMessage(gemm)
         Catch
         End Try
         Me.ShowDialog()

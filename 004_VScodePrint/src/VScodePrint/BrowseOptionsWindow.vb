@@ -66,11 +66,11 @@ Class BrowseOptionsWindow
         If Not txtFilename.Text.Trim = "" And IO.File.Exists(txtFilename.Text) Then
             Try
                 If txtFilename.Text.Trim = "" Then
-                    AddInGlobals.ShowMsg(StringTable.GetString(23801), StringTable.GetString(66569), MsgBoxStyle.Information)
+                    AddInGlobals.ShowMessage(StringTable.GetString(23801), StringTable.GetString(66569), MsgBoxStyle.Information)
                     txtFilename.Focus()
                     Exit Sub
                 End If
-                If _objRestoreOptions.RestoreFromRegistry(txtFilename.Text, AddInGlobals.SettingFileName()) Then
+                If _objRestoreOptions.RestoreFromRegistry(txtFilename.Text, AddInGlobals.SettingsFile()) Then
                     ' Only a successful restore sets DialogResult to True, which closes the
                     ' dialog. A False return keeps it open.
                     Me.DialogResult = True
@@ -78,11 +78,11 @@ Class BrowseOptionsWindow
             Catch ex As System.Exception
                 ' The message includes the file name and the full exception text. The dialog stays
                 ' open so another file can be tried.
-                AddInGlobals.ShowMsg(String.Format(AddInGlobals.ActiveHandler.Translate(AddInGlobals.CommandCode.eMessage, StringTable.GetString(64428)), txtFilename.Text, ex.ToString), "", MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground)
+                AddInGlobals.ShowMessage(String.Format(AddInGlobals.ActiveHandler.Translate(AddInGlobals.CommandCode.eMessage, StringTable.GetString(64428)), txtFilename.Text, ex.ToString), "", MsgBoxStyle.Information Or MsgBoxStyle.MsgBoxSetForeground)
                 txtFilename.Focus()
             End Try
         Else
-            AddInGlobals.ShowMsg(String.Format(AddInGlobals.ActiveHandler.Translate(AddInGlobals.CommandCode.eMessage, StringTable.GetString(62888)), txtFilename.Text), "", MsgBoxStyle.Critical)
+            AddInGlobals.ShowMessage(String.Format(AddInGlobals.ActiveHandler.Translate(AddInGlobals.CommandCode.eMessage, StringTable.GetString(62888)), txtFilename.Text), "", MsgBoxStyle.Critical)
             txtFilename.Focus()
         End If
     End Sub
@@ -90,7 +90,7 @@ Class BrowseOptionsWindow
     Private Sub btnBrowse_Click(sender As Object, e As RoutedEventArgs)
         Dim sTmp As String = ""
         Try
-            AddInGlobals.Logger.InternalMsg(sLoadOptionsFile, StringTable.GetString(66666), "")
+            AddInGlobals.Logger.WriteEntry(sLoadOptionsFile, StringTable.GetString(66666), "")
             Dim dlg As New Microsoft.Win32.OpenFileDialog()
             dlg.Filter = AddInGlobals.ActiveHandler.Translate(AddInGlobals.CommandCode.eMessage, StringTable.GetString(66697))
             ' FilterIndex is 1-based, so 2 preselects the second filter pair.
@@ -105,7 +105,7 @@ Class BrowseOptionsWindow
             End If
             dlg = Nothing
         Catch ex As Exception
-            AddInGlobals.ShowMsg(ex, sTmp)
+            AddInGlobals.ShowMessage(ex, sTmp)
         End Try
     End Sub
 

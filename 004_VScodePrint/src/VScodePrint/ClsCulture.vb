@@ -29,16 +29,16 @@ Public Class clsCulture
 
         Try
 
-            Call AddInGlobals.Logger.LogEnter("Enter", strName, "")
+            Call AddInGlobals.Logger.WriteEntry("Enter", strName, "")
 
             myCurrentCulture = Thread.CurrentThread.CurrentCulture
             myCurrentCultureUI = Thread.CurrentThread.CurrentUICulture
 
-            Call AddInGlobals.Logger.Log(String.Format("CurrentCulture:" & vbTab & "{0}", myCurrentCulture))
-            Call AddInGlobals.Logger.Log(String.Format("CurrentCultureUI:" & vbTab & "{0}", myCurrentCultureUI))
+            Call AddInGlobals.Logger.WriteMessage(String.Format("CurrentCulture:" & vbTab & "{0}", myCurrentCulture))
+            Call AddInGlobals.Logger.WriteMessage(String.Format("CurrentCultureUI:" & vbTab & "{0}", myCurrentCultureUI))
 
         Catch ex As Exception
-            Call AddInGlobals.ShowExeptionMessage(ex, strProcName)
+            Call AddInGlobals.ShowMessage(ex, strProcName)
 
         End Try
 
@@ -54,11 +54,11 @@ Public Class clsCulture
 
         Try
 
-            Call AddInGlobals.Logger.LogEnter("Enter", strName, "")
+            Call AddInGlobals.Logger.WriteEntry("Enter", strName, "")
 
             Dim currentCultureUI As CultureInfo = Thread.CurrentThread.CurrentUICulture
 
-            Call AddInGlobals.Logger.Log(String.Format("CurrentCultureUI:" & vbTab & "{0}", currentCultureUI.Name))
+            Call AddInGlobals.Logger.WriteMessage(String.Format("CurrentCultureUI:" & vbTab & "{0}", currentCultureUI.Name))
 
             Dim searchText As String = currentCultureUI.Name
             strLanguageChar = "En"
@@ -73,7 +73,7 @@ Public Class clsCulture
                 strLanguageChar = "De"
             End If
 
-            Call AddInGlobals.Logger.Log(String.Format("LanguageChar:" & vbTab & "{0}", strLanguageChar))
+            Call AddInGlobals.Logger.WriteMessage(String.Format("LanguageChar:" & vbTab & "{0}", strLanguageChar))
 
             strLanguageChar = "En"
 
@@ -82,7 +82,7 @@ Public Class clsCulture
             myCurrentUICulture = currentCultureUI
 
         Catch ex As Exception
-            Call AddInGlobals.ShowExeptionMessage(ex, strProcName)
+            Call AddInGlobals.ShowMessage(ex, strProcName)
 
         End Try
 

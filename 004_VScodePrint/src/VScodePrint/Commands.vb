@@ -233,6 +233,7 @@ Namespace VScodePrint
             If menuCommand Is Nothing Then
                 Return
             End If
+            If AddInGlobals.ActiveHandler IsNot Nothing Then SampleBeforeQueryStatus(menuCommand)
 
             ' Register is always shown under a debugger and is otherwise hidden once IsExpanded is
             ' set. Print and export items stay visible but are disabled until IsExpanded. All
@@ -277,6 +278,13 @@ Namespace VScodePrint
 
             Dim help As New WindowInteropHelper(owner)
             help.Owner = New IntPtr(ci)
+        End Sub
+
+        ''' <summary>
+        ''' Shows a progress text in the host's status bar too, once the host is known.
+        ''' </summary>
+        Friend Shared Sub SetRichStatus(ByVal text As String)
+            If AddInGlobals.HostDte IsNot Nothing Then AddInGlobals.HostDte.StatusBar.Text = text
         End Sub
 
         ''' <summary>
@@ -328,7 +336,7 @@ Namespace VScodePrint
                     End If
                     inValue = commandArgs.InValue.ToString()
                     message = String.Format(StringTable.GetString(69684), Me.GetType().FullName, inValue)
-                    AddInGlobals.Logger.WriteLine(message)
+                    AddInGlobals.Logger.WriteMessage(message)
                     ' This is the only place Arguments is cleared. A later call without an
                     ' argument still sees the last parsed set, so validation runs again and an
                     ' export still picks up slot 5.
@@ -490,6 +498,7 @@ Namespace VScodePrint
                 If objProjectItemValuesHash Is Nothing Then objProjectItemValuesHash = New clsProjectItemMembers
 
                 objCodeProcessor.ProjectMembers = objProjectItemValuesHash
+                objStorageRepository.ProjectMembers = objProjectItemValuesHash
 
                 ' Runs before the dispatch so that IsExpanded, which enables the print and export
                 ' menu items, reflects the stored licence.
@@ -740,14 +749,14 @@ Namespace VScodePrint
                 ' changes what is recorded.
                 Try
                     Dim iHightlyUsedItem As String = StringTable.GetString(1047)
-                    verificationStatusCode = Trim(AddInGlobals.ActiveSink._zoom.VerificationCode)
+                    verificationStatusCode = Trim(AddInGlobals.ActiveSink._zoom.RegisteredTo)
                     licenseKey = Trim(AddInGlobals.ActiveSink._zoom.LicenseKey)
                     Dim user As WindowsIdentity = WindowsIdentity.GetCurrent()
                     Dim chunkAfterSlash As String = user.Name.Substring(user.Name.IndexOf(StringTable.GetString(1134)) + 1)
                     AppEntry.Track(iHightlyUsedItem, AddInGlobals.OutputPath, AddInGlobals.TempPath, verificationStatusCode, licenseKey, System.Enum.GetName(GetType(ACTIONS), aAction),
                            System.Enum.GetName(GetType(ACTION_ITEMS), aItem), user.Name, AddInGlobals.EmptyPath)
 
-                    AddInGlobals.Logger.Write(StringTable.GetString(229), StringTable.GetString(240), String.Format(StringTable.GetString(1137), System.Enum.GetName(GetType(ACTIONS), aAction), System.Enum.GetName(GetType(ACTION_ITEMS), aItem)))
+                    AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(240), String.Format(StringTable.GetString(1137), System.Enum.GetName(GetType(ACTIONS), aAction), System.Enum.GetName(GetType(ACTION_ITEMS), aItem)))
 
                     ' The count wraps to 0 once it exceeds 1000.
                     If AddInGlobals.ActiveSink._zoom.UsageCount > 1000 Then AddInGlobals.ActiveSink._zoom.UsageCount = 0
@@ -874,7 +883,7 @@ Namespace VScodePrint
             Catch ex As Exception
                 AddInGlobals.ShowMessage(ex, String.Format(StringTable.GetString(1434), executionType, logIndex))
             Finally
-                AddInGlobals.Logger.Write(StringTable.GetString(229), StringTable.GetString(240), StringTable.GetString(1453))
+                AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(240), StringTable.GetString(1453))
                 AddInGlobals.Logger.EndSection()
             End Try
 
@@ -1034,7 +1043,7 @@ Namespace VScodePrint
                 Dim result = objAbout.ShowDialog()
 
             Catch ex As Exception
-                AddInGlobals.ShowError(ex.ToString, "")
+                AddInGlobals.ShowMessage(ex.ToString, "")
             End Try
 
         End Sub
@@ -1096,23 +1105,23 @@ Namespace VScodePrint
 
                 objOptDlgBox.ShowDialog()
 
-                AddInGlobals.Logger.Write(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2343))
+                AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2343))
 
                 If objOptDlgBox.DialogResult.HasValue And objOptDlgBox.DialogResult.Value Then
 
-                    AddInGlobals.Logger.Write(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2386))
+                    AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2386))
 
                     AddInGlobals.ActiveSink.ExtractResource(StringTable.GetString(2485), "", True)
 
-                    AddInGlobals.Logger.Write(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2586))
+                    AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2586))
                     AddInGlobals.IsMarked = True
 
                 Else
 
                     Dim tracker As New AttributeTracker
-                    AddInGlobals.Logger.Write(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2619))
+                    AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2619))
                     Dim restored = tracker.Restore(strPreviewReportFileName, AddInGlobals.SettingsFile())
-                    AddInGlobals.Logger.Write(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2586))
+                    AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2586))
 
                 End If
                 objOptDlgBox = Nothing
@@ -1198,7 +1207,7 @@ Namespace VScodePrint
         Private Sub DoCheckRegistration()
             Dim sVerificationStatusCode = ""
             Dim sLicenseKey = ""
-            sVerificationStatusCode = Trim(AddInGlobals.ActiveSink._zoom.VerificationCode)
+            sVerificationStatusCode = Trim(AddInGlobals.ActiveSink._zoom.RegisteredTo)
             sLicenseKey = Trim(AddInGlobals.ActiveSink._zoom.LicenseKey)
 
             If sVerificationStatusCode <> "" Then
@@ -1220,7 +1229,7 @@ Namespace VScodePrint
 
         Private ReadOnly Property VerificationStatusCode_Expired() As Boolean
             Get
-                Dim VersionNumberThatCheckHasExpired = AddInGlobals.VsMajorVersion()
+                Dim VersionNumberThatCheckHasExpired = AddInGlobals.VisualStudioVersion()
 
                 ' This is an inclusive range of host major versions: 14 and 17 give True, 13 and
                 ' 18 give False. The result depends only on the host version, not on the licence
@@ -1321,7 +1330,7 @@ Namespace VScodePrint
             Dim outfile As StreamWriter = Nothing
 
             Try
-                AddInGlobals.Logger.WriteLine(sendbuf)
+                AddInGlobals.Logger.WriteMessage(sendbuf)
                 If Not tmpPath = "" Then
                     tlogFile = New FileStream(tmpPath, FileMode.Append, FileAccess.Write)
 

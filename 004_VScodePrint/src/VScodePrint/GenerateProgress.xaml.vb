@@ -48,11 +48,11 @@ Partial Class ProgressWindow2
     ''' </summary>
     Private Sub btnAbort_Click(sender As Object, e As RoutedEventArgs)
         _cancelled = True
-        DoEvents()
+        RefreshUi()
     End Sub
 
     Private Sub sp()
-        ControlBinder.sp(Me, lblNotice, btnAbort)
+        ActiveHandler.Translate(Me, lblNotice, btnAbort)
     End Sub
 
     Public ReadOnly Property Cancelled As Boolean
@@ -65,7 +65,7 @@ Partial Class ProgressWindow2
         ' BeginInvoke queues the update on the window's dispatcher, so this may be called from a
         ' worker thread and returns before the text changes.
         Me.Dispatcher.BeginInvoke(New UpdateCallback(Sub() SetStatus(status, progress)))
-        DoEvents()
+        RefreshUi()
     End Sub
 
     Public Sub SetStatus(status As String, progress As Single)

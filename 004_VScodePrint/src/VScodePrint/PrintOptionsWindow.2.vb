@@ -51,7 +51,7 @@ Partial Public Class PrintOptionsWindow
         Dim strProcedureName As String = ""
 
         Try
-            Call App.AddInGlobals.ControlBinder.Localize(Me, cboHeaderLeft, cboHeaderCenter, cboHeaderRight, grpHeader, grpFooter, cboFooterLeft, cboFooterCenter, cboFooterRight, lblHeaderLeft, lblHeaderCenter, lblHeaderRight, _
+            Call App.AddInGlobals.ActiveHandler.Translate(Me, cboHeaderLeft, cboHeaderCenter, cboHeaderRight, grpHeader, grpFooter, cboFooterLeft, cboFooterCenter, cboFooterRight, lblHeaderLeft, lblHeaderCenter, lblHeaderRight, _
                                   lblFooterLeft, lblFooterCenter, lblFooterRight)
 
             With cboHeaderLeft
@@ -60,24 +60,24 @@ Partial Public Class PrintOptionsWindow
                 Dim descHeader As New System.ComponentModel.SortDescription _
                                         (App.StringTable.GetString(11721), ListSortDirection.Ascending)
                 .DisplayMemberPath = App.StringTable.GetString(11721)
-                Dim x As Integer = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16453)), App.StringTable.GetString(16453)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16718)), App.StringTable.GetString(16718)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39882)), App.StringTable.GetString(39882)))
+                Dim x As Integer = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16453)), App.StringTable.GetString(16453)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16718)), App.StringTable.GetString(16718)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39882)), App.StringTable.GetString(39882)))
                 ' Unlike most rows, the two arguments here come from different string entries, so
                 ' this item's shown text and its stored value need not match. The same holds for
                 ' the other rows that pass two different keys.
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39961)), App.StringTable.GetString(52221)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40305)), App.StringTable.GetString(40305)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16844)), App.StringTable.GetString(16844)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40042)), App.StringTable.GetString(40042)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40129)), App.StringTable.GetString(52304)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40218)), App.StringTable.GetString(52395)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(17108)), App.StringTable.GetString(17108)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40384)), App.StringTable.GetString(40384)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40429)), App.StringTable.GetString(40429)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16982)), App.StringTable.GetString(16982)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40661)), App.StringTable.GetString(40661)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16604)), App.StringTable.GetString(16604)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39961)), App.StringTable.GetString(52221)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40305)), App.StringTable.GetString(40305)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16844)), App.StringTable.GetString(16844)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40042)), App.StringTable.GetString(40042)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40129)), App.StringTable.GetString(52304)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40218)), App.StringTable.GetString(52395)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(17108)), App.StringTable.GetString(17108)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40384)), App.StringTable.GetString(40384)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40429)), App.StringTable.GetString(40429)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16982)), App.StringTable.GetString(16982)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40661)), App.StringTable.GetString(40661)))
+                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16604)), App.StringTable.GetString(16604)))
                 cboHeaderCenter.Items.Clear()
                 cboHeaderRight.Items.Clear()
                 cboFooterLeft.Items.Clear()
@@ -118,14 +118,14 @@ Partial Public Class PrintOptionsWindow
 
             ' Header and footer settings are different types, RangeSet and PositionSet, with
             ' different member names for the three positions.
-            Dim ReportPage As App.AddInGlobals.RangeSet = App.AddInGlobals.AppSettings.PageLayout.Header
+            Dim ReportPage As App.AddInGlobals.RangeSet = App.AddInGlobals.ActiveSink.PageLayout.Header
 
             ' The text is set before any handler is attached below, so these assignments do not
             ' raise HeaderTextChanged or FooterTextChanged.
             cboHeaderLeft.Text = ReportPage.RangeMiddle.Text
             cboHeaderCenter.Text = ReportPage.RangeStart.Text
             cboHeaderRight.Text = ReportPage.RangeEnd.Text
-            Dim FooterReportPage As App.AddInGlobals.PositionSet = App.AddInGlobals.AppSettings.PageLayout.Footer
+            Dim FooterReportPage As App.AddInGlobals.PositionSet = App.AddInGlobals.ActiveSink.PageLayout.Footer
             cboFooterLeft.Text = FooterReportPage.Middle.Text
             cboFooterCenter.Text = FooterReportPage.Start.Text
             cboFooterRight.Text = FooterReportPage.End.Text
@@ -150,14 +150,14 @@ Partial Public Class PrintOptionsWindow
             cboHeaderLeft.Focus()
         Catch ex As Exception
 
-            Call App.AddInGlobals.HandleException(ex, strProcedureName)
+            Call App.AddInGlobals.ShowMessage(ex, strProcedureName)
         End Try
     End Sub
     Private Sub InitializeTaskListOption()
-        Call App.AddInGlobals.ControlBinder.Localize(Me, chkOutputTaskList)
+        Call App.AddInGlobals.ActiveHandler.Translate(Me, chkOutputTaskList)
         ' The saved value is applied before the Checked and Unchecked handlers are attached, so
         ' this load does not write back.
-        chkOutputTaskList.IsChecked = App.AddInGlobals.AppSettings.TaskList.Output
+        chkOutputTaskList.IsChecked = App.AddInGlobals.ActiveSink.TaskList.Output
         AddHandler chkOutputTaskList.Checked, AddressOf chkOutputTaskList_Changed
         AddHandler chkOutputTaskList.Unchecked, AddressOf chkOutputTaskList_Changed
         chkOutputTaskList.Focus()
@@ -174,10 +174,10 @@ Partial Public Class PrintOptionsWindow
                 Dim selectedItem As LanguageItem =
                 CType(DirectCast(sender, System.Windows.Controls.ComboBox).SelectedItem, LanguageItem)
                 If selectedItem IsNot Nothing Then
-                    App.AddInGlobals.AppSettings.TaskList.OutputAfter = CType(CType(selectedItem.Value, App.AddInGlobals.BorderStyle2), App.AddInGlobals.BorderStyle2)
+                    App.AddInGlobals.ActiveSink.TaskList.OutputAfter = CType(CType(selectedItem.Code, App.AddInGlobals.BorderStyle2), App.AddInGlobals.BorderStyle2)
                 End If
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, strProcedureName)
+                App.AddInGlobals.ShowMessage(ex, strProcedureName)
 
             End Try
         End If
@@ -190,10 +190,10 @@ Partial Public Class PrintOptionsWindow
                 Dim selectedItem As LanguageItem =
                 CType(DirectCast(sender, System.Windows.Controls.ComboBox).SelectedItem, LanguageItem)
                 If selectedItem IsNot Nothing Then
-                    App.AddInGlobals.AppSettings.TaskList.SortOrder = CType(CType(selectedItem.Value, App.AddInGlobals.AnchorMode), App.AddInGlobals.AnchorMode)
+                    App.AddInGlobals.ActiveSink.TaskList.SortOrder = CType(CType(selectedItem.Code, App.AddInGlobals.AnchorMode), App.AddInGlobals.AnchorMode)
                 End If
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, strProcedureName)
+                App.AddInGlobals.ShowMessage(ex, strProcedureName)
             End Try
         End If
     End Sub
@@ -205,9 +205,9 @@ Partial Public Class PrintOptionsWindow
         Dim strProcedureName = ""
         If Not App.AddInGlobals.IsPreviewing Then
             Try
-                App.AddInGlobals.AppSettings.TaskList.Output = chkOutputTaskList.IsChecked.Value
+                App.AddInGlobals.ActiveSink.TaskList.Output = chkOutputTaskList.IsChecked.Value
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, strProcedureName)
+                App.AddInGlobals.ShowMessage(ex, strProcedureName)
             End Try
         End If
     End Sub
@@ -221,21 +221,21 @@ Partial Public Class PrintOptionsWindow
     ''' keeps the same rule after load.
     ''' </summary>
     Private Sub InitializeTocOptions()
-        Call App.AddInGlobals.ControlBinder.Localize(Me, chkOutputTOC, chkTocIncludeMethods, _
+        Call App.AddInGlobals.ActiveHandler.Translate(Me, chkOutputTOC, chkTocIncludeMethods, _
                                   chkTocIncludeProperties, chkTOCSortMethodsAndProperties)
 
         ' All checked states are set before the handlers are attached, so loading raises no change
         ' events and writes nothing back.
-        chkOutputTOC.IsChecked = App.AddInGlobals.AppSettings.TableOfContents.Output
-        Me.chkTocIncludeMethods.IsChecked = App.AddInGlobals.AppSettings.TableOfContents.IncludeMethods
-        Me.chkTocIncludeProperties.IsChecked = App.AddInGlobals.AppSettings.TableOfContents.IncludeProperties
-        Me.chkTOCSortMethodsAndProperties.IsChecked = App.AddInGlobals.AppSettings.TableOfContents.SortMethodsAndProperties
+        chkOutputTOC.IsChecked = App.AddInGlobals.ActiveSink.TableOfContents.Output
+        Me.chkTocIncludeMethods.IsChecked = App.AddInGlobals.ActiveSink.TableOfContents.IncludeMethods
+        Me.chkTocIncludeProperties.IsChecked = App.AddInGlobals.ActiveSink.TableOfContents.IncludeProperties
+        Me.chkTOCSortMethodsAndProperties.IsChecked = App.AddInGlobals.ActiveSink.TableOfContents.SortMethodsAndProperties
 
         ' Enabling is set here directly because chkOutputTOC_Changed is not yet attached and will
         ' not run for the initial value.
-        chkTocIncludeMethods.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
-        Me.chkTocIncludeProperties.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
-        Me.chkTOCSortMethodsAndProperties.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
+        chkTocIncludeMethods.IsEnabled = App.AddInGlobals.ActiveSink.TableOfContents.Output
+        Me.chkTocIncludeProperties.IsEnabled = App.AddInGlobals.ActiveSink.TableOfContents.Output
+        Me.chkTOCSortMethodsAndProperties.IsEnabled = App.AddInGlobals.ActiveSink.TableOfContents.Output
 
         AddHandler chkOutputTOC.Checked, AddressOf chkOutputTOC_Changed
         AddHandler chkOutputTOC.Unchecked, AddressOf chkOutputTOC_Changed
@@ -257,12 +257,12 @@ Partial Public Class PrintOptionsWindow
         Dim strProcedureName = ""
         If Not App.AddInGlobals.IsPreviewing Then
             Try
-                App.AddInGlobals.AppSettings.TableOfContents.Output = chkOutputTOC.IsChecked.Value
-                chkTocIncludeMethods.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
-                chkTocIncludeProperties.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
-                chkTOCSortMethodsAndProperties.IsEnabled = App.AddInGlobals.AppSettings.TableOfContents.Output
+                App.AddInGlobals.ActiveSink.TableOfContents.Output = chkOutputTOC.IsChecked.Value
+                chkTocIncludeMethods.IsEnabled = App.AddInGlobals.ActiveSink.TableOfContents.Output
+                chkTocIncludeProperties.IsEnabled = App.AddInGlobals.ActiveSink.TableOfContents.Output
+                chkTOCSortMethodsAndProperties.IsEnabled = App.AddInGlobals.ActiveSink.TableOfContents.Output
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, strProcedureName)
+                App.AddInGlobals.ShowMessage(ex, strProcedureName)
             End Try
         End If
     End Sub
@@ -271,9 +271,9 @@ Partial Public Class PrintOptionsWindow
         Dim strProcedureName = ""
         If Not App.AddInGlobals.IsPreviewing Then
             Try
-                App.AddInGlobals.AppSettings.TableOfContents.IncludeMethods = chkTocIncludeMethods.IsChecked.Value
+                App.AddInGlobals.ActiveSink.TableOfContents.IncludeMethods = chkTocIncludeMethods.IsChecked.Value
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, strProcedureName)
+                App.AddInGlobals.ShowMessage(ex, strProcedureName)
 
             End Try
         End If
@@ -282,9 +282,9 @@ Partial Public Class PrintOptionsWindow
         Dim strProcedureName = ""
         If Not App.AddInGlobals.IsPreviewing Then
             Try
-                App.AddInGlobals.AppSettings.TableOfContents.IncludeProperties = chkTocIncludeProperties.IsChecked.Value
+                App.AddInGlobals.ActiveSink.TableOfContents.IncludeProperties = chkTocIncludeProperties.IsChecked.Value
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, strProcedureName)
+                App.AddInGlobals.ShowMessage(ex, strProcedureName)
             End Try
         End If
     End Sub
@@ -293,9 +293,9 @@ Partial Public Class PrintOptionsWindow
         Dim strProcedureName = ""
         If Not App.AddInGlobals.IsPreviewing Then
             Try
-                App.AddInGlobals.AppSettings.TableOfContents.SortMethodsAndProperties = chkTOCSortMethodsAndProperties.IsChecked.Value
+                App.AddInGlobals.ActiveSink.TableOfContents.SortMethodsAndProperties = chkTOCSortMethodsAndProperties.IsChecked.Value
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, strProcedureName)
+                App.AddInGlobals.ShowMessage(ex, strProcedureName)
 
             End Try
         End If
@@ -312,25 +312,25 @@ Partial Public Class PrintOptionsWindow
         Dim strMessage As String = ""
         Dim strProcedureName = App.StringTable.GetString(52482)
         Try
-            App.AddInGlobals.Logger.Write(App.StringTable.GetString(12689), strProcedureName, "")
+            App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12689), strProcedureName, "")
             Dim myOpenFileDialog As New System.Windows.Forms.OpenFileDialog
             myOpenFileDialog.ReadOnlyChecked = True
-            myOpenFileDialog.Filter = App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(52531))
+            myOpenFileDialog.Filter = App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(52531))
             ' FilterIndex is one-based, so this selects the second entry of the localized filter
             ' string. That string must hold at least two filter pairs.
             myOpenFileDialog.FilterIndex = 2
-            myOpenFileDialog.Title = App.AddInGlobals.ControlBinder.Localize(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(52572))
+            myOpenFileDialog.Title = App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(52572))
             myOpenFileDialog.FileName = ""
             myOpenFileDialog.RestoreDirectory = True
 
             ' If the dialog is cancelled, both the stored filename and the text box keep their
             ' previous value.
             If myOpenFileDialog.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                App.AddInGlobals.AppSettings.Watermark.Filename = myOpenFileDialog.FileName
+                App.AddInGlobals.ActiveSink.Watermark.Filename = myOpenFileDialog.FileName
                 txtWatermarkFilename.Text = myOpenFileDialog.FileName
             End If
         Catch ex As Exception
-            App.AddInGlobals.HandleException(ex, strMessage)
+            App.AddInGlobals.ShowMessage(ex, strMessage)
         End Try
     End Sub
 
@@ -338,14 +338,14 @@ Partial Public Class PrintOptionsWindow
         Dim strProcedureName As String = ""
         If Not App.AddInGlobals.IsPreviewing Then
             Try
-                App.AddInGlobals.AppSettings.Watermark.Output = chkOutputWatermark.IsChecked.Value
+                App.AddInGlobals.ActiveSink.Watermark.Output = chkOutputWatermark.IsChecked.Value
                 ' The filename label, text box and browse button are enabled only while watermark
                 ' output is on.
-                lblWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
-                txtWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
-                btnBrowseWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
+                lblWatermarkFilename.IsEnabled = App.AddInGlobals.ActiveSink.Watermark.Output
+                txtWatermarkFilename.IsEnabled = App.AddInGlobals.ActiveSink.Watermark.Output
+                btnBrowseWatermarkFilename.IsEnabled = App.AddInGlobals.ActiveSink.Watermark.Output
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, strProcedureName)
+                App.AddInGlobals.ShowMessage(ex, strProcedureName)
 
             End Try
         End If
@@ -354,14 +354,14 @@ Partial Public Class PrintOptionsWindow
     ''' The browse button handler is attached here, alongside the checkbox handlers.
     ''' </summary>
     Private Sub InitializeWatermarkOptions()
-        Call App.AddInGlobals.ControlBinder.Localize(Me, chkOutputWatermark, lblWatermarkFilename)
+        Call App.AddInGlobals.ActiveHandler.Translate(Me, chkOutputWatermark, lblWatermarkFilename)
         ' The enabled state is set directly because the checkbox's Checked handler is attached
         ' only after IsChecked is assigned, so it does not run for the loaded value.
-        lblWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
-        txtWatermarkFilename.Text = App.AddInGlobals.AppSettings.Watermark.Filename
-        chkOutputWatermark.IsChecked = App.AddInGlobals.AppSettings.Watermark.Output
-        txtWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
-        btnBrowseWatermarkFilename.IsEnabled = App.AddInGlobals.AppSettings.Watermark.Output
+        lblWatermarkFilename.IsEnabled = App.AddInGlobals.ActiveSink.Watermark.Output
+        txtWatermarkFilename.Text = App.AddInGlobals.ActiveSink.Watermark.Filename
+        chkOutputWatermark.IsChecked = App.AddInGlobals.ActiveSink.Watermark.Output
+        txtWatermarkFilename.IsEnabled = App.AddInGlobals.ActiveSink.Watermark.Output
+        btnBrowseWatermarkFilename.IsEnabled = App.AddInGlobals.ActiveSink.Watermark.Output
         AddHandler chkOutputWatermark.Checked, AddressOf chkOutputWatermark_Changed
         AddHandler chkOutputWatermark.Unchecked, AddressOf chkOutputWatermark_Changed
         AddHandler btnBrowseWatermarkFilename.Click, AddressOf btnBrowseWatermark_Click

@@ -49,13 +49,13 @@ Partial Class PrintOptionsWindow
     Private Sub InitializeWindow()
         Dim sSource As String = ""
         Try
-            ControlBinder.Translate(Me, lblPaperSize, lblOrientation, rbtnPageOrientationPortrait,
+            ActiveHandler.Translate(Me, lblPaperSize, lblOrientation, rbtnPageOrientationPortrait,
                         rbtnPageOrientationLandscape, lblUnits)
             ' The list depends on the printer in the settings, so it must be filled before
             ' SelectPaperKind can match the stored kind.
             LoadPaperSizes()
-            SelectPaperKind(AppSettings.PageSetup.PaperKind)
-            If AppSettings.PageSetup.Orientation = EnabledKind.Landscape Then
+            SelectPaperKind(ActiveSink.PageSetup.PaperKind)
+            If ActiveSink.PageSetup.Orientation = EnabledKind.Landscape Then
                 rbtnPageOrientationLandscape.IsChecked = True
             Else
                 rbtnPageOrientationPortrait.IsChecked = True
@@ -95,15 +95,15 @@ Partial Class PrintOptionsWindow
                 ' Both items use a string-table key as their ID. The first item's ID is the unit
                 ' that ConvertMarginUnits caps at 5, and the second is the one capped at 12.7.
                 SetIniTranslationKeys()
-                .Items.Add(New LanguageItem(ControlBinder.Translate(StringTable.GetString(52099)), StringTable.GetString(17472)))
-                .Items.Add(New LanguageItem(ControlBinder.Translate(StringTable.GetString(52112)), StringTable.GetString(17436)))
+                .Items.Add(New LanguageItem(ActiveHandler.Translate(StringTable.GetString(52099)), StringTable.GetString(17472)))
+                .Items.Add(New LanguageItem(ActiveHandler.Translate(StringTable.GetString(52112)), StringTable.GetString(17436)))
                 .SelectedIndex = 0
             End With
-            SelectMarginUnit(AppSettings.PageSetup.Margins.Label)
+            SelectMarginUnit(ActiveSink.PageSetup.Margins.Label)
             ' Boxes and settings pair up as top to Default, bottom to Minimum, left to Maximum and
             ' right to Step. The same pairing is used in ConvertMarginUnits, ValidateMargins and
             ' the change handlers.
-            With AppSettings.PageSetup.Margins
+            With ActiveSink.PageSetup.Margins
                 If (.[Default] >= txtMarginTop.Minimum) And (.[Default] < txtMarginTop.Maximum) Then
                     txtMarginTop.Value = .[Default]
                 Else
@@ -158,7 +158,7 @@ Partial Class PrintOptionsWindow
             cboPaperSizes.Focus()
 
         Catch ex As Exception
-            ShowErrorDialog(ex, sSource)
+            ShowMessage(ex, sSource)
         End Try
     End Sub
 
@@ -173,7 +173,7 @@ Partial Class PrintOptionsWindow
         Dim comboItem As LanguageItem
         For i = 0 To lastIndex
             comboItem = cboMarginUnits.Items(i)
-            If comboItem.ID = units Then
+            If comboItem.Code = units Then
                 Exit For
             End If
         Next
@@ -190,11 +190,11 @@ Partial Class PrintOptionsWindow
 
     Private Sub LoadPaperSizes()
         ' Only the call inside the For Each feeds the list; the result of this call is not kept.
-        GetPaperSizes(AppSettings.PrinterSetup.PrinterName)
+        GetPaperSizes(ActiveSink.PrinterSetup.OutputDevice)
         cboPaperSizes.Items.Clear()
-        AppSettings.PaperSizeCache.Clear()
+        ActiveSink.PaperSizeCache.Clear()
         Dim strPaperName As PaperSize
-        For Each strPaperName In GetPaperSizes(AppSettings.PrinterSetup.PrinterName)
+        For Each strPaperName In GetPaperSizes(ActiveSink.PrinterSetup.OutputDevice)
             ' An item that fails to add is skipped, and the remaining sizes still load.
             Try
                 ' The item ID is the size's RawKind, which SelectPaperKind later compares with a
@@ -246,7 +246,7 @@ Partial Class PrintOptionsWindow
         Dim comboItem As LanguageItem
         For i = 0 To lastIndex
             comboItem = cboPaperSizes.Items(i)
-            If CDbl(comboItem.ID) = PaperKind Then
+            If CDbl(comboItem.Code) = PaperKind Then
                 Exit For
             End If
         Next
@@ -265,8 +265,8 @@ Partial Class PrintOptionsWindow
     Private Sub ConvertMarginUnits()
         Dim sSource As String = ""
         Try
-            Logger.Write(StringTable.GetString(12689), StringTable.GetString(52135), "")
-            With AppSettings.PageSetup.Margins
+            Logger.WriteEntry(StringTable.GetString(12689), StringTable.GetString(52135), "")
+            With ActiveSink.PageSetup.Margins
                 Select Case .Label
                     Case StringTable.GetString(17472)
                         ' 5 and 12.7 describe the same width, since 5 × 2.54 = 12.7.
@@ -333,7 +333,7 @@ Partial Class PrintOptionsWindow
                 .[Step] = txtMarginRight.Value
             End With
         Catch ex As Exception
-            ShowErrorDialog(ex, sSource)
+            ShowMessage(ex, sSource)
         End Try
     End Sub
 
@@ -342,15 +342,15 @@ Partial Class PrintOptionsWindow
     ''' and with 0.5 otherwise.
     ''' </summary>
     Private Sub ValidateMargins()
-        With AppSettings.PageSetup.Margins
+        With ActiveSink.PageSetup.Margins
             If (.[Default] < txtMarginTop.Minimum) Or (.[Default] > txtMarginTop.Maximum) Then
-                .[Default] = IIf(AppSettings.PageSetup.Margins.Label = StringTable.GetString(17436), 2, 0.5)
+                .[Default] = IIf(ActiveSink.PageSetup.Margins.Label = StringTable.GetString(17436), 2, 0.5)
             End If
             If (.Minimum < txtMarginBottom.Minimum) Or (.Minimum > txtMarginBottom.Maximum) Then
                 .Minimum = IIf(.Label = StringTable.GetString(17436), 2, 0.5)
             End If
-            If (.Maximum < txtMarginLeft.Minimum) Or (AppSettings.PageSetup.Margins.Maximum > txtMarginLeft.Maximum) Then
-                .Maximum = IIf(AppSettings.PageSetup.Margins.Label = StringTable.GetString(17436), 2, 0.5)
+            If (.Maximum < txtMarginLeft.Minimum) Or (ActiveSink.PageSetup.Margins.Maximum > txtMarginLeft.Maximum) Then
+                .Maximum = IIf(ActiveSink.PageSetup.Margins.Label = StringTable.GetString(17436), 2, 0.5)
             End If
             If (.[Step] < txtMarginRight.Minimum) Or (.[Step] > txtMarginRight.Maximum) Then
                 .[Step] = IIf(.Label = StringTable.GetString(17436), 2, 0.5)
@@ -368,12 +368,12 @@ Partial Class PrintOptionsWindow
         If Not IsPreviewing Then
             If sender Is rbtnPageOrientationPortrait Then
                 If rbtnPageOrientationPortrait.IsChecked Then
-                    AppSettings.PageSetup.Orientation = EnabledKind.Portrait
+                    ActiveSink.PageSetup.Orientation = EnabledKind.Portrait
                     QueueInitialization()
                 End If
             ElseIf sender Is rbtnPageOrientationLandscape Then
                 If rbtnPageOrientationLandscape.IsChecked Then
-                    AppSettings.PageSetup.Orientation = EnabledKind.Landscape
+                    ActiveSink.PageSetup.Orientation = EnabledKind.Landscape
                     QueueInitialization()
                 End If
             End If
@@ -389,11 +389,11 @@ Partial Class PrintOptionsWindow
                 ' handlers fired during that work leave the settings alone.
                 IsPreviewing = True
                 ' The ID is the RawKind taken from GetPaperSizes.
-                AppSettings.PageSetup.PaperKind = comboItem.ID
+                ActiveSink.PageSetup.PaperKind = comboItem.Code
                 QueueInitialization()
                 IsPreviewing = False
             Catch ex As Exception
-                ShowErrorDialog(ex, sSource)
+                ShowMessage(ex, sSource)
             End Try
         End If
     End Sub
@@ -405,8 +405,8 @@ Partial Class PrintOptionsWindow
     Private Sub OnMarginBottomChanged(ByVal aValue As Decimal)
         If Not IsPreviewing Then
             IsPreviewing = True
-            If AppSettings.PageSetup.Margins.Minimum <> aValue Then
-                AppSettings.PageSetup.Margins.Minimum = aValue
+            If ActiveSink.PageSetup.Margins.Minimum <> aValue Then
+                ActiveSink.PageSetup.Margins.Minimum = aValue
                 QueueInitialization()
                 IsPreviewing = False
             End If
@@ -419,10 +419,10 @@ Partial Class PrintOptionsWindow
     ''' </summary>
     Private Sub OnMarginLeftChanged(ByVal aValue As Decimal)
         If Not IsPreviewing Then
-            With AppSettings.PageSetup.Margins
+            With ActiveSink.PageSetup.Margins
                 IsPreviewing = True
                 If .Maximum <> aValue Then
-                    AppSettings.PageSetup.Margins.Maximum = aValue
+                    ActiveSink.PageSetup.Margins.Maximum = aValue
                     QueueInitialization()
                     IsPreviewing = False
                 End If
@@ -435,10 +435,10 @@ Partial Class PrintOptionsWindow
     ''' </summary>
     Private Sub OnMarginRightChanged(ByVal aValue As Decimal)
         If Not IsPreviewing Then
-            With AppSettings.PageSetup.Margins
+            With ActiveSink.PageSetup.Margins
                 IsPreviewing = True
                 If .[Step] <> aValue Then
-                    AppSettings.PageSetup.Margins.[Step] = aValue
+                    ActiveSink.PageSetup.Margins.[Step] = aValue
                     QueueInitialization()
                     IsPreviewing = False
                 End If
@@ -453,10 +453,10 @@ Partial Class PrintOptionsWindow
     ''' </summary>
     Private Sub OnMarginTopChanged(ByVal aValue As Decimal)
         If Not IsPreviewing Then
-            With AppSettings.PageSetup.Margins
+            With ActiveSink.PageSetup.Margins
                 IsPreviewing = True
                 If .[Default] <> aValue Then
-                    AppSettings.PageSetup.Margins.[Default] = aValue
+                    ActiveSink.PageSetup.Margins.[Default] = aValue
                     QueueInitialization()
                     IsPreviewing = False
                 End If
@@ -470,7 +470,7 @@ Partial Class PrintOptionsWindow
             Dim comboItem As LanguageItem = cboMarginUnits.SelectedItem
             ' Label must be set before ConvertMarginUnits runs, because that method picks the
             ' conversion from the new Label.
-            AppSettings.PageSetup.Margins.Label = comboItem.ID
+            ActiveSink.PageSetup.Margins.Label = comboItem.Code
             ConvertMarginUnits()
             QueueInitialization()
         End If
@@ -481,7 +481,7 @@ Partial Class PrintOptionsWindow
     ''' </summary>
     Private Sub FooterTextChanged(ByVal sender As Object, ByVal e As EventArgs)
         If Not IsPreviewing Then
-            With AppSettings.HeaderFooter.Footer
+            With ActiveSink.HeaderFooter.Footer
                 Dim comboItem As ListItem
                 If sender Is cboFooterLeft Then
                     comboItem = cboFooterLeft.SelectedItem
@@ -523,7 +523,7 @@ Partial Class PrintOptionsWindow
     ''' </summary>
     Private Sub HeaderTextChanged(ByVal sender As Object, ByVal e As EventArgs)
         If Not IsPreviewing Then
-            With AppSettings.HeaderFooter.Header
+            With ActiveSink.HeaderFooter.Header
                 Dim comboItem As ListItem
                 If sender Is cboHeaderLeft Then
                     comboItem = cboHeaderLeft.SelectedItem

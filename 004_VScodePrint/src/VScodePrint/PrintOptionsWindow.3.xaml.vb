@@ -40,7 +40,7 @@ Partial Friend Class PrintOptionsWindow
             If oCodeToPreview IsNot Nothing Then
                 ' The crh value of the selected item chooses both the sample line list below and
                 ' the element set passed to AddElementInfos.
-                eCodePreview = CType(CInt(oCodeToPreview.crh), App.PrintState.FontWeight)
+                eCodePreview = CType(CInt(oCodeToPreview.Code), App.PrintState.FontWeight)
             End If
 
             Try
@@ -342,7 +342,7 @@ Partial Friend Class PrintOptionsWindow
                 End With
             Catch ex As Exception
                 ' sOptionName is always "" at this point, so the report carries no option name.
-                App.AddInGlobals.aig(ex, sOptionName)
+                App.AddInGlobals.ShowMessage(ex, sOptionName)
             Finally
                 _isClosing = False
             End Try

@@ -87,7 +87,7 @@ Partial Friend Class PrintOptionsWindow
 
         Try
 
-            AddInGlobals.ActiveHandler.UpdateCultureForResourceControls(Me, {chkDrawConnectingLines})
+            AddInGlobals.ActiveHandler.Translate(Me, {chkDrawConnectingLines})
 
             chkDrawConnectingLines.IsChecked = AddInGlobals.ActiveSink.ConnectingLineOptions.DrawConnectingLines
 
@@ -140,7 +140,7 @@ Partial Friend Class PrintOptionsWindow
     End Sub
     Private Sub InitCoversheetOptions()
 
-        AddInGlobals.ActiveHandler.UpdateCultureForResourceControls(Me, {ChkOutputCoversheet, lblCoversheetFilename})
+        AddInGlobals.ActiveHandler.Translate(Me, {ChkOutputCoversheet, lblCoversheetFilename})
 
         txtCoversheetFilename.Text = AddInGlobals.ActiveSink.PrintOptions.CoversheetName
         ChkOutputCoversheet.IsChecked = AddInGlobals.ActiveSink.PrintOptions.OutputCoversheet
@@ -183,13 +183,13 @@ Partial Friend Class PrintOptionsWindow
         Try
 
             ' Logged before the dialog opens, so a cancelled browse is recorded too.
-            AddInGlobals.Logger.AddUsageDataEntry(StringTable.GetString(12689), sUNCDataDir, "")
+            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), sUNCDataDir, "")
 
             Dim dlg As New System.Windows.Forms.OpenFileDialog
 
             dlg.ReadOnlyChecked = True
-            dlg.Filter = AddInGlobals.ActiveHandler.GetCurrentLanguageTranslation(CommandCode.OptionsDialog, StringTable.GetString(51659))
-            dlg.Title = AddInGlobals.ActiveHandler.GetCurrentLanguageTranslation(CommandCode.OptionsDialog, StringTable.GetString(51702))
+            dlg.Filter = AddInGlobals.ActiveHandler.Translate(CommandCode.OptionsDialog, StringTable.GetString(51659))
+            dlg.Title = AddInGlobals.ActiveHandler.Translate(CommandCode.OptionsDialog, StringTable.GetString(51702))
             ' FilterIndex is 1-based, so 2 selects the second description and pattern pair in
             ' Filter.
             dlg.FilterIndex = 2
@@ -223,7 +223,7 @@ Partial Friend Class PrintOptionsWindow
             ' With no divider row selected, nothing is stored and no preview is queued.
             If lstDividerItem.SelectedItem IsNot Nothing Then
                 With CType(lstDividerItem.SelectedItem, LanguageItem)
-                    AddInGlobals.ActiveSink.BlockDividers(.Key).SecondKind.Color = App.ColorConverter.ToStoredColor(newColor)
+                    AddInGlobals.ActiveSink.BlockDividers(.Code).SecondKind.Color = App.ColorConverter.ToStoredColor(newColor)
                 End With
                 QueueInitialization()
             End If
@@ -237,7 +237,7 @@ Partial Friend Class PrintOptionsWindow
         Dim liListItem As LanguageItem
         liListItem = lstDividerItem.SelectedItem
 
-        ShowDividerDetails(liListItem.Key)
+        ShowDividerDetails(liListItem.Code)
 
     End Sub
 
@@ -249,7 +249,7 @@ Partial Friend Class PrintOptionsWindow
         If AddInGlobals.IsPreviewing = True Then Exit Sub
 
         Try
-            eDivider = CType(lstDividerItem.SelectedItem, LanguageItem).Key
+            eDivider = CType(lstDividerItem.SelectedItem, LanguageItem).Code
 
             If rbtnDividerKindNone.IsChecked = True Then
                 AddInGlobals.ActiveSink.BlockDividers(eDivider).FirstKind = SortOrder.dlsNone
@@ -293,7 +293,7 @@ Partial Friend Class PrintOptionsWindow
         Dim liListItem As LanguageItem
 
         Try
-            AddInGlobals.ActiveHandler.UpdateCultureForResourceControls(Me, {lblDividerItem, lblDividerKind, rbtnDividerKindNone,
+            AddInGlobals.ActiveHandler.Translate(Me, {lblDividerItem, lblDividerKind, rbtnDividerKindNone,
                                                                     rbtnDividerKindPageBreak, rbtnDividerKindDrawLine, lblDividerLineColor})
 
             With lstDividerItem
@@ -301,13 +301,13 @@ Partial Friend Class PrintOptionsWindow
 
                 ' The item key set here is what ShowDividerDetails and the kind and thickness
                 ' handlers use to index BlockDividers.
-                iItemIndex = .Items.Add(New LanguageItem(AddInGlobals.ActiveHandler.GetCurrentLanguageTranslation(CommandCode.OptionsDialog, StringTable.GetString(51755)), CStr(1)))
-                iItemIndex = .Items.Add(New LanguageItem(AddInGlobals.ActiveHandler.GetCurrentLanguageTranslation(CommandCode.OptionsDialog, StringTable.GetString(51780)), CStr(2)))
+                iItemIndex = .Items.Add(New LanguageItem(AddInGlobals.ActiveHandler.Translate(CommandCode.OptionsDialog, StringTable.GetString(51755)), CStr(1)))
+                iItemIndex = .Items.Add(New LanguageItem(AddInGlobals.ActiveHandler.Translate(CommandCode.OptionsDialog, StringTable.GetString(51780)), CStr(2)))
 
 
                 .SelectedIndex = 0
                 liListItem = lstDividerItem.Items.Item(0)
-                ShowDividerDetails(liListItem.Key)
+                ShowDividerDetails(liListItem.Code)
             End With
 
             AddHandler rbtnDividerKindNone.Checked, AddressOf rbtnDividerKind_Changed
@@ -339,7 +339,7 @@ Partial Friend Class PrintOptionsWindow
         If AddInGlobals.IsPreviewing = True Then Exit Sub
 
         Try
-            eDivider = CType(lstDividerItem.SelectedItem, LanguageItem).Key
+            eDivider = CType(lstDividerItem.SelectedItem, LanguageItem).Code
 
             With AddInGlobals.ActiveSink.BlockDividers(eDivider).SecondKind
                 If rbtnDividerLineThickness_1.IsChecked Then
@@ -380,7 +380,7 @@ Partial Friend Class PrintOptionsWindow
 
         Try
 
-            AddInGlobals.Logger.AddUsageDataEntry(StringTable.GetString(12689), StringTable.GetString(51809), "")
+            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), StringTable.GetString(51809), "")
 
             ' Collapsed first so the line details stay hidden for None and PageBreak; only the
             ' DrawLine branch shows them again.
@@ -435,7 +435,7 @@ Partial Friend Class PrintOptionsWindow
         Dim sProcName As String = ""
 
         Try
-            AddInGlobals.ActiveHandler.UpdateCultureForResourceControls(Me, {lblExcludeFilesAndFolders, tbExcludeFilesAndFolders})
+            AddInGlobals.ActiveHandler.Translate(Me, {lblExcludeFilesAndFolders, tbExcludeFilesAndFolders})
 
             txtExcludeFilesAndFolders.Text = AddInGlobals.ActiveSink.ExcludeFoldersAndFiles
 
@@ -489,7 +489,7 @@ Partial Friend Class PrintOptionsWindow
 
         Try
 
-            AddInGlobals.Logger.AddUsageDataEntry(StringTable.GetString(12689), sUNCDataDir, "")
+            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), sUNCDataDir, "")
 
 
             Dim dlg As New System.Windows.Forms.FolderBrowserDialog
@@ -536,16 +536,16 @@ Partial Friend Class PrintOptionsWindow
             liFontItemAtRow = CType(CType(lstDisplayItems.SelectedItem, System.Windows.Controls.ListBoxItem).Content, LanguageItem)
 
             If liFontItemAtRow IsNot Nothing Then
-                lFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key)
-                AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems.Font(liFontItemAtRow.Key).Name = cboFontNames.SelectedValue
-                AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key).Name = cboFontNames.SelectedValue
+                lFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code)
+                AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems.Font(liFontItemAtRow.Code).Name = cboFontNames.SelectedValue
+                AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code).Name = cboFontNames.SelectedValue
             End If
         Else
             For Each o As ListBoxItem In lstDisplayItems.SelectedItems
                 liFontItemAtRow = CType(o.Content, LanguageItem)
-                AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key)
-                AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key).Name = cboFontNames.SelectedValue
-                lFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key)
+                AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code)
+                AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code).Name = cboFontNames.SelectedValue
+                lFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code)
             Next
 
             ' lFontItem is the last selected row. If it is a code font, the name spreads to every
@@ -575,7 +575,7 @@ Partial Friend Class PrintOptionsWindow
 
         Try
             ' Logged before the guards, so changes made during preview or printing are logged too.
-            AddInGlobals.Logger.AddUsageDataEntry(StringTable.GetString(12689), StringTable.GetString(51984), "")
+            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), StringTable.GetString(51984), "")
             If AddInGlobals.IsPreviewing = True Then Exit Sub
             If AddInGlobals.IsPrinting Then Exit Sub
 
@@ -588,16 +588,16 @@ Partial Friend Class PrintOptionsWindow
 
                     ' CInt rounds half to even, so a size of "10.5" becomes 10 and "11.5" becomes
                     ' 12. A non-numeric value throws and is reported by the Catch.
-                    AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems.Font(liFontItemAtRow.Key).Size = CInt(cboFontSizes.SelectedValue)
-                    liFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key)
-                    AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key).Size = CInt(cboFontSizes.SelectedValue)
+                    AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems.Font(liFontItemAtRow.Code).Size = CInt(cboFontSizes.SelectedValue)
+                    liFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code)
+                    AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code).Size = CInt(cboFontSizes.SelectedValue)
                 End If
             Else
                 With AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.GetEnumerator
                     For Each o As ListBoxItem In lstDisplayItems.SelectedItems
                         liFontItemAtRow = CType(o.Content, LanguageItem)
-                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key).Size = CInt(cboFontSizes.SelectedValue)
-                        liFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key)
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code).Size = CInt(cboFontSizes.SelectedValue)
+                        liFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code)
                     Next
                 End With
 
@@ -635,10 +635,10 @@ Partial Friend Class PrintOptionsWindow
                     ' mode only the custom set does. Unlike the name and size handlers, every
                     ' selected row is changed in both modes.
                     If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.cuCustom Then
-                        AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems.Font(liFontItemAtRow.Key).Bold = chkFontBold.IsChecked
-                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Key).Bold = chkFontBold.IsChecked
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems.Font(liFontItemAtRow.Code).Bold = chkFontBold.IsChecked
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code).Bold = chkFontBold.IsChecked
                     Else
-                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems(liFontItemAtRow.Key).Bold = chkFontBold.IsChecked
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems(liFontItemAtRow.Code).Bold = chkFontBold.IsChecked
                     End If
                 Next
 

@@ -41,11 +41,11 @@ Partial Friend Class PrintOptionsWindow
                     ' When colours are not user-defined, SelectFontItem shows the editor set, so
                     ' the colour is written there and also to the custom set. Under UserDefined
                     ' only the custom set changes.
-                    If AddInGlobals.AppSettings.tu.ColorUsing <> enColorUsing.UserDefined Then
-                        AddInGlobals.AppSettings.tu.EditorFontItems(item.crh).Background = App.ColorConverter.oc(color)
-                        AddInGlobals.AppSettings.tu.CustomFontItems.Font(item.crh).Background = App.ColorConverter.oc(color)
+                    If AddInGlobals.ActiveSink.tu.ColorUsing <> enColorUsing.UserDefined Then
+                        AddInGlobals.ActiveSink.tu.EditorFontItems(item.Code).Background = App.ColorConverter.ToStoredColor(color)
+                        AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Background = App.ColorConverter.ToStoredColor(color)
                     Else
-                        AddInGlobals.AppSettings.tu.CustomFontItems.Font(item.crh).Background = App.ColorConverter.oc(color)
+                        AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Background = App.ColorConverter.ToStoredColor(color)
                     End If
                 Next
                 ' While SelectFontItem is filling the controls, the colour is stored but no
@@ -56,7 +56,7 @@ Partial Friend Class PrintOptionsWindow
                 End If
             End If
         Catch ex As Exception
-            AddInGlobals.aig(ex, msg)
+            AddInGlobals.ShowMessage(ex, msg)
         End Try
     End Sub
     Private Sub ApplyForeground(color As System.Windows.Media.Color)
@@ -66,11 +66,11 @@ Partial Friend Class PrintOptionsWindow
                 Dim item As LanguageItem
                 For Each li As ListBoxItem In lstDisplayItems.SelectedItems
                     item = DirectCast(li.Content, LanguageItem)
-                    If AddInGlobals.AppSettings.tu.ColorUsing <> enColorUsing.UserDefined Then
-                        AddInGlobals.AppSettings.tu.EditorFontItems(item.crh).Foreground = App.ColorConverter.oc(color)
-                        AddInGlobals.AppSettings.tu.CustomFontItems.Font(item.crh).Foreground = App.ColorConverter.oc(color)
+                    If AddInGlobals.ActiveSink.tu.ColorUsing <> enColorUsing.UserDefined Then
+                        AddInGlobals.ActiveSink.tu.EditorFontItems(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
+                        AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
                     Else
-                        AddInGlobals.AppSettings.tu.CustomFontItems.Font(item.crh).Foreground = App.ColorConverter.oc(color)
+                        AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
                     End If
                 Next
                 If AddInGlobals.IsPrinting = True Then
@@ -79,7 +79,7 @@ Partial Friend Class PrintOptionsWindow
                 End If
             End If
         Catch ex As Exception
-            AddInGlobals.aig(ex, msg)
+            AddInGlobals.ShowMessage(ex, msg)
         End Try
     End Sub
     Private Sub lstDisplayItems_SelectionChanged(sender As System.Object, e As System.EventArgs)
@@ -90,13 +90,13 @@ Partial Friend Class PrintOptionsWindow
         If li Is Nothing = False Then item = DirectCast(li.Content, LanguageItem)
         If item Is Nothing = False Then
             ' Showing a different item only reads its settings, so no refresh is queued.
-            SelectFontItem(item.crh, False)
+            SelectFontItem(item.Code, False)
         End If
     End Sub
     Private Sub LoadFontSection()
         Dim msg As String = ""
         Try
-            AddInGlobals.ControlBinder.sp(Me, lblDisplayItems, lblFontName, lblFontSize, chkFontBold, chkOutputInColor, lblFontForeground, lblFontBackground)
+            AddInGlobals.ActiveHandler.Translate(Me, lblDisplayItems, lblFontName, lblFontSize, chkFontBold, chkOutputInColor, lblFontForeground, lblFontBackground)
             LoadFontNames()
             LoadDisplayItems()
             With cboFontSizes
@@ -114,10 +114,10 @@ Partial Friend Class PrintOptionsWindow
             Dim item As LanguageItem = DirectCast(DirectCast(lstDisplayItems.Items(0), ListBoxItem).Content, LanguageItem)
             ' Refreshes only when no preview is running, so opening the options during a preview
             ' does not queue another.
-            SelectFontItem(item.crh, AddInGlobals.IsPreviewing = False)
-            chkOutputInColor.IsChecked = AddInGlobals.AppSettings.tu.OutputInColor
+            SelectFontItem(item.Code, AddInGlobals.IsPreviewing = False)
+            chkOutputInColor.IsChecked = AddInGlobals.ActiveSink.tu.OutputInColor
             ' The colour pickers are shown only while output in colour is on.
-            If AddInGlobals.AppSettings.tu.OutputInColor = True Then
+            If AddInGlobals.ActiveSink.tu.OutputInColor = True Then
                 pnlOutputInColor.Visibility = System.Windows.Visibility.Visible
             Else
                 pnlOutputInColor.Visibility = System.Windows.Visibility.Collapsed
@@ -132,7 +132,7 @@ Partial Friend Class PrintOptionsWindow
             AddHandler chkOutputInColor.Checked, AddressOf chkOutputInColor_Changed
             AddHandler chkOutputInColor.Unchecked, AddressOf chkOutputInColor_Changed
         Catch ex As Exception
-            AddInGlobals.aig(ex, msg)
+            AddInGlobals.ShowMessage(ex, msg)
         End Try
     End Sub
     Private Sub LoadDisplayItems()
@@ -141,12 +141,12 @@ Partial Friend Class PrintOptionsWindow
         With lstDisplayItems
             .Items.Clear()
             Dim f As clsFontItem
-            Dim fontItems As IDictionaryEnumerator = DirectCast(AddInGlobals.AppSettings.tu.CurrentFontItems, DictionaryBase).GetEnumerator()
+            Dim fontItems As IDictionaryEnumerator = DirectCast(AddInGlobals.ActiveSink.tu.CurrentFontItems, DictionaryBase).GetEnumerator()
             For x = 1 To _displayItems.Count
                 ' Collection indexes from 1 and the For bound is read once, so removing item 1
                 ' Count times empties it. With 3 items, item 1 is removed three times.
                 _displayItems.Remove(1)
-                AddInGlobals.cte()
+                AddInGlobals.RefreshUi()
             Next
             While fontItems.MoveNext()
                 f = DirectCast(fontItems.Value, clsFontItem)
@@ -156,14 +156,14 @@ Partial Friend Class PrintOptionsWindow
                 ' SortedList rejects duplicate keys and orders by key. The list therefore shows
                 ' items in ascending ID order, not enumeration order, and each ID must be unique.
                 fitems.Add(f.ID, f)
-                AddInGlobals.cte()
+                AddInGlobals.RefreshUi()
             End While
             For x = 0 To fitems.Count - 1
                 f = DirectCast(fitems.GetByIndex(x), clsFontItem)
                 Dim li As New ListBoxItem
                 li.Content = New LanguageItem(f.DisplayName, f.FontFor)
                 .Items.Add(li)
-                AddInGlobals.cte()
+                AddInGlobals.RefreshUi()
             Next
             ' Selecting here does not run SelectFontItem, because the SelectionChanged handler
             ' added in LoadFontSection is not yet attached.
@@ -186,7 +186,7 @@ Partial Friend Class PrintOptionsWindow
     Private Sub SelectFontItem(fontFor As String, Optional refresh As Boolean = True)
         Dim msg As String = ""
         Try
-            AddInGlobals.Logger.yg(StringTable.GetString(12689), StringTable.GetString(52052), "")
+            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), StringTable.GetString(52052), "")
             If AddInGlobals.IsPrinting = True Then Return
             ' Set before any control is written, so a call made while the controls are being
             ' filled returns at the check above instead of re-entering. ApplyBackground and
@@ -195,10 +195,10 @@ Partial Friend Class PrintOptionsWindow
             Dim font As clsFontItem
             ' Under UserDefined the custom set is shown, otherwise the editor set. This matches
             ' where ApplyBackground and ApplyForeground write.
-            If AddInGlobals.AppSettings.tu.ColorUsing = enColorUsing.UserDefined Then
-                font = AddInGlobals.AppSettings.tu.CustomFontItems.Font(fontFor)
+            If AddInGlobals.ActiveSink.tu.ColorUsing = enColorUsing.UserDefined Then
+                font = AddInGlobals.ActiveSink.tu.CustomFontItems.Font(fontFor)
             Else
-                font = AddInGlobals.AppSettings.tu.EditorFontItems.Font(fontFor)
+                font = AddInGlobals.ActiveSink.tu.EditorFontItems.Font(fontFor)
             End If
             Dim text As String = Trim(font.Name)
             cboFontNames.SelectedIndex = cboFontNames.Items.IndexOf(text)
@@ -209,8 +209,8 @@ Partial Friend Class PrintOptionsWindow
             ' left with nothing selected.
             cboFontSizes.SelectedIndex = cboFontSizes.Items.IndexOf(text)
             chkFontBold.IsChecked = font.Bold
-            clrFontForeground.SelectedColor = App.ColorConverter.od(font.Foreground)
-            clrFontBackground.SelectedColor = App.ColorConverter.od(font.Background)
+            clrFontForeground.SelectedColor = App.ColorConverter.ToMediaColor(font.Foreground)
+            clrFontBackground.SelectedColor = App.ColorConverter.ToMediaColor(font.Background)
             ' Items flagged ShowDisabled still display their values, but the font controls cannot
             ' be changed.
             lblFontName.IsEnabled = Not font.ShowDisabled
@@ -222,11 +222,11 @@ Partial Friend Class PrintOptionsWindow
             lblFontForeground.IsEnabled = Not font.ShowDisabled
             lblFontBackground.IsEnabled = Not font.ShowDisabled
             chkOutputInColor.IsEnabled = Not font.ShowDisabled
-            AddInGlobals.cte()
+            AddInGlobals.RefreshUi()
             If refresh = True Then QueueInitialization()
             AddInGlobals.IsPrinting = False
         Catch ex As Exception
-            AddInGlobals.aig(ex, msg)
+            AddInGlobals.ShowMessage(ex, msg)
         End Try
 
     End Sub
@@ -236,9 +236,9 @@ Partial Friend Class PrintOptionsWindow
             Try
                 ' IsChecked is a nullable Boolean. In the null state .Value throws, and the catch
                 ' below receives it.
-                AddInGlobals.AppSettings.tv.buj = chkOutputCollapsedOutlines.IsChecked.Value
+                AddInGlobals.ActiveSink.tv.OutputCodeInClosedOutlines = chkOutputCollapsedOutlines.IsChecked.Value
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -249,11 +249,11 @@ Partial Friend Class PrintOptionsWindow
                 ' Raised for the duration of the write and refresh, so any handler fired meanwhile
                 ' returns at its own IsPreviewing check.
                 AddInGlobals.IsPreviewing = True
-                AddInGlobals.AppSettings.tv.buk = chkOutputComments.IsChecked.Value
+                AddInGlobals.ActiveSink.tv.buk = chkOutputComments.IsChecked.Value
                 QueueInitialization()
                 AddInGlobals.IsPreviewing = False
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -262,11 +262,11 @@ Partial Friend Class PrintOptionsWindow
         If AddInGlobals.IsPreviewing = False Then
             Try
                 AddInGlobals.IsPreviewing = True
-                AddInGlobals.AppSettings.tv.buq = chkManageBlankLines.IsChecked.Value
+                AddInGlobals.ActiveSink.tv.buq = chkManageBlankLines.IsChecked.Value
                 QueueInitialization()
                 AddInGlobals.IsPreviewing = False
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -274,9 +274,9 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.tv.bui = chkOutputDesignerGeneratedSourceCode.IsChecked.Value
+                AddInGlobals.ActiveSink.tv.bui = chkOutputDesignerGeneratedSourceCode.IsChecked.Value
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -285,19 +285,19 @@ Partial Friend Class PrintOptionsWindow
         If AddInGlobals.IsPreviewing = False Then
             Try
                 AddInGlobals.IsPreviewing = True
-                AddInGlobals.AppSettings.tv.bus = chkAllowPageBreakTagsInComments.IsChecked.Value
+                AddInGlobals.ActiveSink.tv.bus = chkAllowPageBreakTagsInComments.IsChecked.Value
                 AddInGlobals.IsPreviewing = False
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
     Private Sub BindOutputOptions()
-        AddInGlobals.ControlBinder.sp(Me, chkOutputDesignerGeneratedSourceCode, chkOutputComments, chkOutputCollapsedOutlines)
-        chkOutputComments.IsChecked = AddInGlobals.AppSettings.tv.buk
-        chkOutputCollapsedOutlines.IsChecked = AddInGlobals.AppSettings.tv.buj
-        chkOutputDesignerGeneratedSourceCode.IsChecked = AddInGlobals.AppSettings.tv.bui
-        chkAllowPageBreakTagsInComments.IsChecked = AddInGlobals.AppSettings.tv.bus
+        AddInGlobals.ActiveHandler.Translate(Me, chkOutputDesignerGeneratedSourceCode, chkOutputComments, chkOutputCollapsedOutlines)
+        chkOutputComments.IsChecked = AddInGlobals.ActiveSink.tv.buk
+        chkOutputCollapsedOutlines.IsChecked = AddInGlobals.ActiveSink.tv.OutputCodeInClosedOutlines
+        chkOutputDesignerGeneratedSourceCode.IsChecked = AddInGlobals.ActiveSink.tv.bui
+        chkAllowPageBreakTagsInComments.IsChecked = AddInGlobals.ActiveSink.tv.bus
         AddHandler chkManageBlankLines.Checked, AddressOf chkManageBlankLines_Changed
         AddHandler chkManageBlankLines.Unchecked, AddressOf chkManageBlankLines_Changed
         AddHandler chkOutputComments.Checked, AddressOf chkOutputComments_Changed
@@ -311,11 +311,11 @@ Partial Friend Class PrintOptionsWindow
         chkOutputDesignerGeneratedSourceCode.Focus()
     End Sub
     Private Sub BindIndexOptions()
-        AddInGlobals.ControlBinder.sp(Me, chkOutputIndex, rbtnIndexEndofProjectItem, rbtnIndexEndofProject, rbtnIndexEndofSolution, rbtnIndexEndofOutput)
+        AddInGlobals.ActiveHandler.Translate(Me, chkOutputIndex, rbtnIndexEndofProjectItem, rbtnIndexEndofProject, rbtnIndexEndofSolution, rbtnIndexEndofOutput)
         ' Values are set before the handlers below are attached, so loading does not write them
         ' back. A bty matching no case leaves all four buttons clear.
-        chkOutputIndex.IsChecked = AddInGlobals.AppSettings.ts.btx
-        Select Case AddInGlobals.AppSettings.ts.bty
+        chkOutputIndex.IsChecked = AddInGlobals.ActiveSink.ts.btx
+        Select Case AddInGlobals.ActiveSink.ts.bty
             Case AddInGlobals.SideKind.fxProjectItem
                 rbtnIndexEndofProjectItem.IsChecked = True
             Case AddInGlobals.SideKind.fxProject
@@ -327,10 +327,10 @@ Partial Friend Class PrintOptionsWindow
         End Select
         ' The position buttons are usable only while the index is output, both here and in
         ' chkOutputIndex_Changed.
-        rbtnIndexEndofProjectItem.IsEnabled = AddInGlobals.AppSettings.ts.btx
-        rbtnIndexEndofProject.IsEnabled = AddInGlobals.AppSettings.ts.btx
-        rbtnIndexEndofSolution.IsEnabled = AddInGlobals.AppSettings.ts.btx
-        rbtnIndexEndofOutput.IsEnabled = AddInGlobals.AppSettings.ts.btx
+        rbtnIndexEndofProjectItem.IsEnabled = AddInGlobals.ActiveSink.ts.btx
+        rbtnIndexEndofProject.IsEnabled = AddInGlobals.ActiveSink.ts.btx
+        rbtnIndexEndofSolution.IsEnabled = AddInGlobals.ActiveSink.ts.btx
+        rbtnIndexEndofOutput.IsEnabled = AddInGlobals.ActiveSink.ts.btx
         AddHandler chkOutputIndex.Checked, AddressOf chkOutputIndex_Changed
         AddHandler chkOutputIndex.Unchecked, AddressOf chkOutputIndex_Changed
         ' Unchecked also runs these handlers, so switching buttons runs both the cleared button's
@@ -350,13 +350,13 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.ts.btx = chkOutputIndex.IsChecked.Value
-                rbtnIndexEndofProjectItem.IsEnabled = AddInGlobals.AppSettings.ts.btx
-                rbtnIndexEndofProject.IsEnabled = AddInGlobals.AppSettings.ts.btx
-                rbtnIndexEndofSolution.IsEnabled = AddInGlobals.AppSettings.ts.btx
-                rbtnIndexEndofOutput.IsEnabled = AddInGlobals.AppSettings.ts.btx
+                AddInGlobals.ActiveSink.ts.btx = chkOutputIndex.IsChecked.Value
+                rbtnIndexEndofProjectItem.IsEnabled = AddInGlobals.ActiveSink.ts.btx
+                rbtnIndexEndofProject.IsEnabled = AddInGlobals.ActiveSink.ts.btx
+                rbtnIndexEndofSolution.IsEnabled = AddInGlobals.ActiveSink.ts.btx
+                rbtnIndexEndofOutput.IsEnabled = AddInGlobals.ActiveSink.ts.btx
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -364,9 +364,9 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.ts.bty = AddInGlobals.SideKind.fxOutput
+                AddInGlobals.ActiveSink.ts.bty = AddInGlobals.SideKind.fxOutput
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -374,9 +374,9 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.ts.bty = AddInGlobals.SideKind.fxProjectItem
+                AddInGlobals.ActiveSink.ts.bty = AddInGlobals.SideKind.fxProjectItem
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -384,9 +384,9 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.ts.bty = AddInGlobals.SideKind.fxProject
+                AddInGlobals.ActiveSink.ts.bty = AddInGlobals.SideKind.fxProject
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -394,9 +394,9 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.ts.bty = AddInGlobals.SideKind.fxSolution
+                AddInGlobals.ActiveSink.ts.bty = AddInGlobals.SideKind.fxSolution
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -404,16 +404,16 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.ty.bvk = chkOutputlineNumbers.IsChecked.Value
+                AddInGlobals.ActiveSink.ty.bvk = chkOutputlineNumbers.IsChecked.Value
                 ' The interval and reset options are shown only while line numbers are output.
-                If AddInGlobals.AppSettings.ty.bvk = True Then
+                If AddInGlobals.ActiveSink.ty.bvk = True Then
                     pnlOutputlineNumbers.Visibility = System.Windows.Visibility.Visible
                 Else
                     pnlOutputlineNumbers.Visibility = System.Windows.Visibility.Collapsed
                 End If
                 QueueInitialization()
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -421,10 +421,10 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.ty.bvl = AddInGlobals.StyleKind.Never
+                AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.Never
                 QueueInitialization()
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -432,10 +432,10 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.ty.bvl = AddInGlobals.StyleKind.StartOfProcedure
+                AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.StartOfProcedure
                 QueueInitialization()
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -443,10 +443,10 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.AppSettings.ty.bvl = AddInGlobals.StyleKind.StartOfProjectItem
+                AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.StartOfProjectItem
                 QueueInitialization()
             Catch ex As Exception
-                AddInGlobals.aig(ex, msg)
+                AddInGlobals.ShowMessage(ex, msg)
             End Try
         End If
     End Sub
@@ -455,19 +455,19 @@ Partial Friend Class PrintOptionsWindow
             ' Same guard as in chkOutputComments_Changed: changes raised during the write and
             ' refresh return early.
             AddInGlobals.IsPreviewing = True
-            AddInGlobals.AppSettings.ty.bvm = value
+            AddInGlobals.ActiveSink.ty.bvm = value
             QueueInitialization()
             AddInGlobals.IsPreviewing = False
         End If
     End Sub
     Private Sub BindLineNumberOptions()
-        AddInGlobals.ControlBinder.sp(Me, chkOutputlineNumbers, lbllineNumberInterval, grpResetlineNumber, rbtnlineNumbersResetNever, rbtnlineNumbersResetStartOfProcedure, rbtnlineNumbersResetStartOfProjectItem)
-        chkOutputlineNumbers.IsChecked = AddInGlobals.AppSettings.ty.bvk
-        If AddInGlobals.AppSettings.ty.bvl = AddInGlobals.StyleKind.StartOfProcedure Then
+        AddInGlobals.ActiveHandler.Translate(Me, chkOutputlineNumbers, lbllineNumberInterval, grpResetlineNumber, rbtnlineNumbersResetNever, rbtnlineNumbersResetStartOfProcedure, rbtnlineNumbersResetStartOfProjectItem)
+        chkOutputlineNumbers.IsChecked = AddInGlobals.ActiveSink.ty.bvk
+        If AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.StartOfProcedure Then
             rbtnlineNumbersResetStartOfProcedure.IsChecked = True
-        ElseIf AddInGlobals.AppSettings.ty.bvl = AddInGlobals.StyleKind.StartOfProjectItem Then
+        ElseIf AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.StartOfProjectItem Then
             rbtnlineNumbersResetStartOfProjectItem.IsChecked = True
-        ElseIf AddInGlobals.AppSettings.ty.bvl = AddInGlobals.StyleKind.Never Then
+        ElseIf AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.Never Then
             rbtnlineNumbersResetNever.IsChecked = True
         Else
             rbtnlineNumbersResetStartOfProjectItem.IsChecked = True
@@ -480,7 +480,7 @@ Partial Friend Class PrintOptionsWindow
         End With
         ' Set after the limits above and before the ValueChanged handler is attached, so loading
         ' neither writes bvm back nor queues a refresh.
-        txtlineNumberInterval.Value = AddInGlobals.AppSettings.ty.bvm
+        txtlineNumberInterval.Value = AddInGlobals.ActiveSink.ty.bvm
         AddHandler chkOutputlineNumbers.Checked, AddressOf chkOutputlineNumbers_Changed
         AddHandler chkOutputlineNumbers.Unchecked, AddressOf chkOutputlineNumbers_Changed
         ' Checked and Unchecked both run these handlers, so switching buttons writes bvl twice and

@@ -6,7 +6,7 @@ Imports App
 Imports Microsoft.CodeAnalysis
 Imports Microsoft.VisualBasic.CompilerServices
 Imports Microsoft.VisualStudio.Shell
-Imports Outlines
+Imports BelveNex.Outlines
 Imports BelveNex.Controls
 Imports BelveNex.SolutionEnumerator
 
@@ -107,7 +107,7 @@ Partial Friend Class SmartFormatProgressWindow
             Me.SolutionPercentComplete = CInt((CompletedProjects / NumberOfProjects) * 100)
         End If
         Me.SolutionName = ProjectName
-        AddInGlobals.ThrowAndCatchInMainThread()
+        AddInGlobals.RefreshUi()
     End Sub
 
     ''' <summary>

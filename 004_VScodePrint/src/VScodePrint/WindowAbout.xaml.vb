@@ -67,6 +67,7 @@ Class AboutWindow
     End Sub
 
     Private Sub LoadDocumentation()
+        AddInGlobals.ActiveHandler.Translate(Me, grpRegistrationDetails, lblRegistedTo, lblPurchaseDate, btnClose, btnBuyNow)
     End Sub
 
     Private ReadOnly Property isDTESupported As Boolean
@@ -97,7 +98,7 @@ Class AboutWindow
         Next i
 
         If sCodeString Is Nothing Then
-            AddInGlobals.Logger.Write(String.Format(StringTable.GetString(66180)))
+            AddInGlobals.Logger.WriteMessage(String.Format(StringTable.GetString(66180)))
             Return AddInGlobals.PrintCommand.eTryway
         End If
 
@@ -118,7 +119,7 @@ Class AboutWindow
         Dim strMajor = Integer.Parse(VerCode.Substring(0, 2), Globalization.NumberStyles.HexNumber)
         Dim strMinor = Integer.Parse(VerCode.Substring(2), Globalization.NumberStyles.HexNumber)
 
-        AddInGlobals.Logger.Write(String.Format(StringTable.GetString(66235), My.Application.Info.Version.Major, strMajor))
+        AddInGlobals.Logger.WriteMessage(String.Format(StringTable.GetString(66235), My.Application.Info.Version.Major, strMajor))
 
         ' The licence covers every add-in major version up to the encoded one. With 15 encoded,
         ' add-in 14 or 15 keeps pRegLevel, and 16 gets eNone.

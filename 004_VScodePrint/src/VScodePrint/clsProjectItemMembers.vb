@@ -52,7 +52,7 @@ Namespace VScodePrint
                     lvWindow.SetStatusText(String.Format(App.StringTable.GetString(21667), a.ElementText, lvMembers.Count))
                 End If
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, lsPrefix)
+                App.AddInGlobals.ShowMessage(ex, lsPrefix)
             End Try
         End Sub
         ''' <summary>
@@ -63,7 +63,7 @@ Namespace VScodePrint
         Private Sub CollectCodeElement(e As CodeElement, p As ProjectItem)
             Dim lsPrefix As String = ""
             Try
-                App.AddInGlobals.Logger.WriteLine(App.StringTable.GetString(12478), App.StringTable.GetString(21797), "")
+                App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12478), App.StringTable.GetString(21797), "")
                 Dim li As CodeElements = Nothing
                 Dim lc As CodeElement
                 Dim lm As App.AddInGlobals.CodeElementInfo
@@ -229,7 +229,7 @@ Namespace VScodePrint
                     End If
                 End If
             Catch ex As Exception
-                App.AddInGlobals.HandleException(ex, lsPrefix)
+                App.AddInGlobals.ShowMessage(ex, lsPrefix)
             End Try
         End Sub
         ''' <summary>
@@ -244,7 +244,7 @@ Namespace VScodePrint
         ''' later line starting with the closing text plus kind name. ByRef passes the results back.
         ''' </summary>
         Private Sub ResolveMemberLines(ByRef a As App.AddInGlobals.CodeElementInfo)
-            App.AddInGlobals.Logger.WriteLine(App.StringTable.GetString(12478), App.StringTable.GetString(21867), "")
+            App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12478), App.StringTable.GetString(21867), "")
             Dim ls2 As String = ""
             Dim llLineNumCtr As Integer
 
@@ -307,7 +307,7 @@ Namespace VScodePrint
             Dim lsPrefix As String = ""
             lvWindow = rn
             Try
-                App.AddInGlobals.Logger.WriteLine(App.StringTable.GetString(12478), App.StringTable.GetString(21950), "")
+                App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12478), App.StringTable.GetString(21950), "")
                 Dim lbAlreadyOpen As Boolean = False
                 lpi = a
                 If lpi Is Nothing Then Return False
@@ -343,7 +343,7 @@ Namespace VScodePrint
                     End If
                     If lpi1 Is Nothing Then
                         Dim ls3 As String = String.Format(App.StringTable.GetString(22307), App.AddInGlobals.ActiveProject, FullPathandFileName)
-                        App.AddInGlobals.StatusLog.Write(ls3)
+                        App.AddInGlobals.Logger.WriteMessage(ls3)
                         Return False
                     End If
                     ' lbAlreadyOpen tells whether the window existed before, so only a window
@@ -368,7 +368,7 @@ Namespace VScodePrint
                                         Next
                                         lvWindow.SetStatusText(String.Format(App.StringTable.GetString(22453), lvMembers.Count))
                                     Catch ex As Exception
-                                        App.AddInGlobals.HandleException(ex, lsPrefix)
+                                        App.AddInGlobals.ShowMessage(ex, lsPrefix)
                                     End Try
                                 End If
                             End If
@@ -389,7 +389,7 @@ Namespace VScodePrint
                 Return True
             Catch ex As Exception
 
-                App.AddInGlobals.HandleException(ex, lsPrefix)
+                App.AddInGlobals.ShowMessage(ex, lsPrefix)
                 Return False
             End Try
         End Function

@@ -45,7 +45,7 @@ Namespace VScodePrint
                 End If
             Catch ex As Exception
                 ' errorInfo is never filled, so the exception alone carries the detail.
-                AddInGlobals.HandleError(ex, errorInfo)
+                AddInGlobals.ShowMessage(ex, errorInfo)
             End Try
         End Sub
 
@@ -128,7 +128,7 @@ Namespace VScodePrint
             Dim language As AddInGlobals.SourceLanguage = AddInGlobals.SourceLanguage.UNKNOWN
             If item IsNot Nothing Then
                 ' Path.GetExtension keeps the leading dot, so stored keys need it, e.g. ".VB".
-                Dim extension As String = Path.GetExtension(AddInGlobals.GetItemFileName(item))
+                Dim extension As String = Path.GetExtension(AddInGlobals.GetFullPath(item))
                 ' The lookup goes through the global instance, not this one.
                 language = AddInGlobals.SupportedFileType.GetLanguageByExtension(extension.ToUpper(AddInGlobals.InvariantCulture))
             End If
@@ -138,7 +138,7 @@ Namespace VScodePrint
         Friend Function IsSupportedItem(ByVal item As EnvDTE.ProjectItem) As Boolean
             Dim supported As Boolean
             If item IsNot Nothing Then
-                Dim extension As String = Path.GetExtension(AddInGlobals.GetItemFileName(item)).ToUpper(AddInGlobals.InvariantCulture)
+                Dim extension As String = Path.GetExtension(AddInGlobals.GetFullPath(item)).ToUpper(AddInGlobals.InvariantCulture)
                 supported = Not (AddInGlobals.SupportedFileType.GetLanguageByExtension(extension.ToUpper(AddInGlobals.InvariantCulture)) = AddInGlobals.SourceLanguage.UNKNOWN)
             Else
                 supported = False

@@ -163,7 +163,7 @@ Partial Friend Class PrintOptionsWindow
         Dim i As Integer
 
         For i = 0 To cboPreviewLanguage.Items.Count - 1
-            If CType(cboPreviewLanguage.Items(i), LanguageItem).Value = Language Then
+            If CType(cboPreviewLanguage.Items(i), LanguageItem).Code = Language Then
                 Exit For
             End If
         Next
@@ -196,7 +196,7 @@ Partial Friend Class PrintOptionsWindow
             ' the preview re-initialises don't re-enter this handler.
             AddInGlobals.IsPreviewing = True
 
-            Dim language As PrintState.FontWeight = CType(CInt(item.Value), PrintState.FontWeight)
+            Dim language As PrintState.FontWeight = CType(CInt(item.Code), PrintState.FontWeight)
 
             AddInGlobals.ActiveSink.General.PreviewLanguage = language
 
@@ -205,7 +205,7 @@ Partial Friend Class PrintOptionsWindow
             AddInGlobals.IsPreviewing = False
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -249,7 +249,7 @@ Partial Friend Class PrintOptionsWindow
 
 
     Private Sub LocalizeControls()
-        AddInGlobals.ActiveHandler.Localize(Me,
+        AddInGlobals.ActiveHandler.Translate(Me,
                    btnCancel, btnDone, btnRestore, btnSaveAs,
                    expAlternativeLineColor, expBitmaps, expConnectingLines, expCoversheet, expDividers,
                    expExcludeFilesAndFolders, expFontsAndColors, expGeneral, expIndex, explineNumbers,
@@ -471,7 +471,7 @@ Partial Friend Class PrintOptionsWindow
             expAlternativeLineColor.Focus()
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -520,7 +520,7 @@ Partial Friend Class PrintOptionsWindow
 
         Try
 
-            AddInGlobals.Logger.Log(StringTable.GetString(12689), StringTable.GetString(21221), "")
+            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), StringTable.GetString(21221), "")
 
             ' The buttons are disabled while the settings are saved, so a second close cannot
             ' start mid-save.
@@ -534,7 +534,7 @@ Partial Friend Class PrintOptionsWindow
             Me.Cursor = Input.Cursors.None
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -547,7 +547,7 @@ Partial Friend Class PrintOptionsWindow
 
         Try
 
-            AddInGlobals.Logger.Log(StringTable.GetString(12689), StringTable.GetString(21221), "")
+            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), StringTable.GetString(21221), "")
 
             Dim pSaveFileDialog As New System.Windows.Forms.SaveFileDialog
             pSaveFileDialog.Filter = StringTable.GetString(51340)
@@ -569,7 +569,7 @@ Partial Friend Class PrintOptionsWindow
             pSaveFileDialog = Nothing
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -580,7 +580,7 @@ Partial Friend Class PrintOptionsWindow
 
         ' The state snapshot lives in the temp folder. Its file name is the host assembly name
         ' plus a fixed suffix.
-        Dim f As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), AppInfo.CurrentHost.Info.AssemblyName & StringTable.GetString(2231))
+        Dim f As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), My.Application.Info.AssemblyName & StringTable.GetString(2231))
 
         ' The buttons are disabled first so the user cannot press Done or Cancel again during the
         ' rollback.
@@ -590,7 +590,7 @@ Partial Friend Class PrintOptionsWindow
         Dim tracker As New AttributeTracker
 
         ' Puts the instance state back from the snapshot, undoing changes made in this window.
-        Dim restored As Boolean = tracker.Restore(f, AddInGlobals.GetInstanceState())
+        Dim restored As Boolean = tracker.Restore(f, AddInGlobals.SettingsFile())
 
         ' Persists the rolled-back state, so a cancelled session leaves the saved settings as they
         ' were.
@@ -658,7 +658,7 @@ Partial Friend Class PrintOptionsWindow
 
             QueueInitialization()
 
-            AddInGlobals.AlertMsg(StringTable.GetString(51491), StringTable.GetString(51500), MsgBoxStyle.Information)
+            AddInGlobals.ShowMessage(StringTable.GetString(51491), StringTable.GetString(51500), MsgBoxStyle.Information)
         End If
 
         aWin.Close()
@@ -706,7 +706,7 @@ Partial Friend Class PrintOptionsWindow
 
         Try
 
-            AddInGlobals.ActiveHandler.Localize(Me, lblExcludeFilesAndFolders, tbExcludeFilesAndFolders)
+            AddInGlobals.ActiveHandler.Translate(Me, lblExcludeFilesAndFolders, tbExcludeFilesAndFolders)
 
             txtAdditionalFileTypesToProcess.Text = AddInGlobals.ActiveSink.AdditionalFileTypes
 
@@ -717,7 +717,7 @@ Partial Friend Class PrintOptionsWindow
             txtAdditionalFileTypesToProcess.Focus()
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -738,12 +738,12 @@ Partial Friend Class PrintOptionsWindow
             AddInGlobals.IsPreviewing = True
 
             ' The default colour is LightSlateGray and the default alpha blend is 30.
-            clrAlternativeLineColor.SelectedColor = ColorConverter.ColorMapColor(System.Drawing.Color.LightSlateGray)
+            clrAlternativeLineColor.SelectedColor = ColorConverter.ToMediaColor(System.Drawing.Color.LightSlateGray)
             txtAlternativeLineColorAlphaBlend.Value = 30
 
             ' The colour is read back from the picker, so the stored value is the same one the
             ' control shows.
-            AddInGlobals.ActiveSink.AlternativeLine.Color = ColorConverter.ColorMapDrawingColor(clrAlternativeLineColor.SelectedColor)
+            AddInGlobals.ActiveSink.AlternativeLine.Color = ColorConverter.ToStoredColor(clrAlternativeLineColor.SelectedColor)
             AddInGlobals.ActiveSink.AlternativeLine.AlphaBlend = txtAlternativeLineColorAlphaBlend.Value
 
             QueueInitialization()
@@ -751,7 +751,7 @@ Partial Friend Class PrintOptionsWindow
             AddInGlobals.IsPreviewing = False
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -791,7 +791,7 @@ Partial Friend Class PrintOptionsWindow
             AddInGlobals.IsPreviewing = False
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -806,7 +806,7 @@ Partial Friend Class PrintOptionsWindow
         Try
 
             ' The WPF colour is mapped to a System.Drawing colour before it is stored.
-            AddInGlobals.ActiveSink.AlternativeLine.Color = ColorConverter.ColorMapDrawingColor(selectedColor)
+            AddInGlobals.ActiveSink.AlternativeLine.Color = ColorConverter.ToStoredColor(selectedColor)
 
             AddInGlobals.IsPreviewing = True
 
@@ -815,7 +815,7 @@ Partial Friend Class PrintOptionsWindow
             AddInGlobals.IsPreviewing = False
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -844,7 +844,7 @@ Partial Friend Class PrintOptionsWindow
             End If
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -857,11 +857,11 @@ Partial Friend Class PrintOptionsWindow
 
         Try
 
-            AddInGlobals.ActiveHandler.Localize(Me, btnAlternativeLineColorDefault, chkUseAlternativeLineColors, lblAlternativeLineBackgroundColor, lblTransparency, txtAlternativeLineColorAlphaBlend)
+            AddInGlobals.ActiveHandler.Translate(Me, btnAlternativeLineColorDefault, chkUseAlternativeLineColors, lblAlternativeLineBackgroundColor, lblTransparency, txtAlternativeLineColorAlphaBlend)
 
             ' Values are loaded before the handlers are attached below, so loading them does not
             ' write back or queue a preview.
-            clrAlternativeLineColor.SelectedColor = ColorConverter.ColorMapColor(AddInGlobals.ActiveSink.AlternativeLine.Color)
+            clrAlternativeLineColor.SelectedColor = ColorConverter.ToMediaColor(AddInGlobals.ActiveSink.AlternativeLine.Color)
             txtAlternativeLineColorAlphaBlend.Value = AddInGlobals.ActiveSink.AlternativeLine.AlphaBlend
             chkUseAlternativeLineColors.IsChecked = AddInGlobals.ActiveSink.AlternativeLine.UseColors
 
@@ -884,7 +884,7 @@ Partial Friend Class PrintOptionsWindow
             chkUseAlternativeLineColors.Focus()
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -896,7 +896,7 @@ Partial Friend Class PrintOptionsWindow
         Dim sFolder As String = ""
         Dim objDlg As New System.Windows.Forms.FolderBrowserDialog
 
-        objDlg.Description = AddInGlobals.ActiveHandler.Localize(AddInGlobals.CommandCode.SHBmp, StringTable.GetString(51559))
+        objDlg.Description = AddInGlobals.ActiveHandler.Translate(AddInGlobals.CommandCode.SHBmp, StringTable.GetString(51559))
         objDlg.ShowNewFolderButton = False
 
         ' The browser opens at the currently stored bitmap folder.
@@ -939,7 +939,7 @@ Partial Friend Class PrintOptionsWindow
             txtBitmapsFolderName.IsEnabled = AddInGlobals.ActiveSink.Bitmaps.OutputBitmaps
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -960,7 +960,7 @@ Partial Friend Class PrintOptionsWindow
             End If
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -979,7 +979,7 @@ Partial Friend Class PrintOptionsWindow
             End If
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -998,7 +998,7 @@ Partial Friend Class PrintOptionsWindow
             End If
 
         Catch ex As System.Exception
-            AddInGlobals.ErrorReport(ex, ThisMethod)
+            AddInGlobals.ShowMessage(ex, ThisMethod)
 
         End Try
 
@@ -1007,7 +1007,7 @@ Partial Friend Class PrintOptionsWindow
 
     Private Sub InitBitmapOptions()
 
-        AddInGlobals.ActiveHandler.Localize(Me, chkOutputBitmaps, txtBitmapsFolderName, rbtnBitmapsAlignmentLeft, rbtnBitmapsAlignmentCenter, rbtnBitmapsAlignmentRight)
+        AddInGlobals.ActiveHandler.Translate(Me, chkOutputBitmaps, txtBitmapsFolderName, rbtnBitmapsAlignmentLeft, rbtnBitmapsAlignmentCenter, rbtnBitmapsAlignmentRight)
 
         txtBitmapsFolderName.Text = AddInGlobals.ActiveSink.Bitmaps.FolderName
         chkOutputBitmaps.IsChecked = AddInGlobals.ActiveSink.Bitmaps.OutputBitmaps

@@ -86,7 +86,7 @@ Namespace VScodePrint
         Dim sMessage As String = ""
 
         Try
-            AddInGlobals.Logger.LogCategory(COMPONENT_NAME, THIS_METHOD, "")
+            AddInGlobals.Logger.WriteEntry(COMPONENT_NAME, THIS_METHOD, "")
 
 
             AddInGlobals.IsSuspended = False
@@ -114,15 +114,15 @@ Namespace VScodePrint
             ' Initialize_Objects later resets IsExpanded to False and disables both buttons again.
             tbSave.IsEnabled = AddInGlobals.IsExpanded
             tbPrint.IsEnabled = AddInGlobals.IsExpanded
-            m_S1PrintPreviewControl.ZoomMode = AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomMode
-            m_S1PrintPreviewControl.ZoomFactor = AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomFactor
+            m_S1PrintPreviewControl.ZoomMode = AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomMode
+            m_S1PrintPreviewControl.ZoomFactor = AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomFactor
 
 
             ' Setting SelectedItem raises cboZoom_SelectionChanged, which reapplies that item's
             ' zoom and writes it back to settings unless m_ZoomFactorChanging is set. If no tag
             ' equals the saved factor, nothing is selected.
             For Each cbo As Controls.ComboBoxItem In cboZoom.Items
-                If cbo.Tag = AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomFactor Then
+                If cbo.Tag = AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomFactor Then
                     cboZoom.SelectedItem = cbo
                 End If
             Next
@@ -131,7 +131,7 @@ Namespace VScodePrint
             ucWindowTitle.Version = AddInGlobals.TempPath
 
         Catch ex As Exception
-            AddInGlobals.LogError(ex, sMessage)
+            AddInGlobals.ShowMessage(ex, sMessage)
         End Try
 
     End Sub
@@ -164,11 +164,11 @@ Namespace VScodePrint
         ' Both branches store the current factor, so a fit mode such as Page Width also saves the
         ' factor it produced.
         If m_S1PrintPreviewControl.ZoomMode = C1.Win.C1Preview.ZoomModeEnum.Custom Then
-            AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomFactor = m_S1PrintPreviewControl.ZoomFactor
-            AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomMode = C1.Win.C1Preview.ZoomModeEnum.Custom
+            AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomFactor = m_S1PrintPreviewControl.ZoomFactor
+            AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomMode = C1.Win.C1Preview.ZoomModeEnum.Custom
         Else
-            AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomFactor = m_S1PrintPreviewControl.ZoomFactor
-            AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomMode = m_S1PrintPreviewControl.ZoomMode
+            AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomFactor = m_S1PrintPreviewControl.ZoomFactor
+            AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomMode = m_S1PrintPreviewControl.ZoomMode
         End If
 
     End Sub
@@ -190,11 +190,11 @@ Namespace VScodePrint
             ' Zoom changes made inside the pane are written to settings immediately, not only when
             ' the window closes.
             Case "ZoomMode"
-                AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomMode = m_PrintPreviewPane.ZoomMode
-                AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomFactor = m_PrintPreviewPane.ZoomFactor
+                AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomMode = m_PrintPreviewPane.ZoomMode
+                AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomFactor = m_PrintPreviewPane.ZoomFactor
             Case "ZoomFactor"
-                AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomMode = m_PrintPreviewPane.ZoomMode
-                AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomFactor = m_PrintPreviewPane.ZoomFactor
+                AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomMode = m_PrintPreviewPane.ZoomMode
+                AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomFactor = m_PrintPreviewPane.ZoomFactor
         End Select
 
         m_PreviewScrollBarChanging = False
@@ -285,16 +285,16 @@ Namespace VScodePrint
                 ' example, 100, 50, 700, 900 gives "100" & FS_DELIM & "50" & FS_DELIM & "700" &
                 ' FS_DELIM & "900". CStr formats fractional values with the current culture's
                 ' decimal separator.
-                AddInGlobals.AppSettings.WindowSpecificSettings.PreviewWindowPosition = CStr(Me.Left) & FS_DELIM & CStr(Me.Top) & FS_DELIM & CStr(Me.Height) & FS_DELIM & CStr(Me.Width)
-                AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomMode = m_S1PrintPreviewControl.ZoomMode
-                AddInGlobals.AppSettings.WindowSpecificSettings.PreviewZoomFactor = m_S1PrintPreviewControl.ZoomFactor
-                AddInGlobals.AppSettings.WindowSpecificSettings.PreviewOutlineTabWidth = m_S1PrintPreviewControl.PreviewOutlineTabWidth
+                AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewWindowPosition = CStr(Me.Left) & FS_DELIM & CStr(Me.Top) & FS_DELIM & CStr(Me.Height) & FS_DELIM & CStr(Me.Width)
+                AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomMode = m_S1PrintPreviewControl.ZoomMode
+                AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomFactor = m_S1PrintPreviewControl.ZoomFactor
+                AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewOutlineTabWidth = m_S1PrintPreviewControl.PreviewOutlineTabWidth
                 ' The document is detached before the temporary report pages are deleted below.
                 m_S1PrintPreviewControl.Document = Nothing
 
-                AddInGlobals.Logger.LogEvent(COMPONENT_NAME, "winPrintPreview_Closing", "Close Beginning")
-                AddInGlobals.AppSettings.DeleteTempReportPages("winPrintPreview_Closing", "")
-                AddInGlobals.Logger.LogEvent(COMPONENT_NAME, "winPrintPreview_Closing", "Close Ending")
+                AddInGlobals.Logger.WriteEntry(COMPONENT_NAME, "winPrintPreview_Closing", "Close Beginning")
+                AddInGlobals.ActiveSink.DeleteTempReportPages("winPrintPreview_Closing", "")
+                AddInGlobals.Logger.WriteEntry(COMPONENT_NAME, "winPrintPreview_Closing", "Close Ending")
                 Return
             End If
             ' Reached when IsTracing is False: the close is cancelled and nothing is saved.
@@ -307,7 +307,7 @@ Namespace VScodePrint
         Const THIS_METHOD As String = "frmPrintPreview.Initialize_Objects"
 
         Try
-            AddInGlobals.Logger.LogCategory(COMPONENT_NAME, THIS_METHOD, "")
+            AddInGlobals.Logger.WriteEntry(COMPONENT_NAME, THIS_METHOD, "")
 
             ucWindowTitle.Version = AddInGlobals.TempPath
 
@@ -326,7 +326,7 @@ Namespace VScodePrint
             m_PreviewScrollBarChanging = False
 
         Catch ex As Exception
-            AddInGlobals.Logger.WriteError(String.Format("Initialize_Objects failed: {0}", ex.ToString()))
+            AddInGlobals.Logger.WriteMessage(String.Format("Initialize_Objects failed: {0}", ex.ToString()))
         End Try
     End Sub
 

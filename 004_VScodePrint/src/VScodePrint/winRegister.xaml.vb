@@ -58,7 +58,7 @@ Partial Friend Class RegistrationWindow
     ''' Releasing the mouse capture first lets Windows act on the WM_NCLBUTTONDOWN/HT_CAPTION
     ''' message as a press on the title bar and move the window with the mouse.
     ''' </summary>
-    Private Sub Window_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+    Private Sub Window_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseDown
         If e.LeftButton = System.Windows.Input.MouseButtonState.Pressed Then
             Dim success As Boolean = ReleaseCapture()
             Dim res As Integer = SendMessage(CType(System.Windows.PresentationSource.FromVisual(Me), System.Windows.Interop.HwndSource).Handle, WM_NCLBUTTONDOWN, HT_CAPTION, 0)
@@ -66,7 +66,7 @@ Partial Friend Class RegistrationWindow
     End Sub
 
     Private Sub FormInitialise()
-
+        App.AddInGlobals.ActiveHandler.Translate(Me, grpRegistranDetails, lblRegisteredTo, lblRegisteredCode, grpUpgradeFrom, lblUpgrade_RegisteredTo, lblUpgrade_RegistrationCode, btnApply, btnClose)
     End Sub
 
     Private Sub btnClose_Click(sender As System.Object, e As System.Windows.RoutedEventArgs)
@@ -106,16 +106,16 @@ Partial Friend Class RegistrationWindow
     Private Sub coPutInit()
         Dim sCommand As String = String.Format(App.StringTable.GetString(68492), App.StringTable.GetString(68549), App.StringTable.GetString(68566))
         Try
-            If App.AddInGlobals.AppSettings.ud.FileSize Mod 1 = 0 Then
+            If App.AddInGlobals.ActiveSink.ud.UsageCount Mod 1 = 0 Then
                 Dim Product As String = App.StringTable.GetString(1047)
-                RegisteredTo = Trim$(App.AddInGlobals.AppSettings.ud.FileName)
-                RegisteredCode = Trim$(App.AddInGlobals.AppSettings.ud.FileTitle)
+                RegisteredTo = Trim$(App.AddInGlobals.ActiveSink.ud.RegisteredTo)
+                RegisteredCode = Trim$(App.AddInGlobals.ActiveSink.ud.LicenseKey)
                 App.AppEntry.Track(Product, New String() {App.AddInGlobals.OutputPath, App.AddInGlobals.TempPath, RegisteredTo, RegisteredCode, App.StringTable.GetString(2017), App.StringTable.GetString(68566)})
             End If
             ' Counter for number of operations
-            App.AddInGlobals.AppSettings.ud.FileSize += 1
+            App.AddInGlobals.ActiveSink.ud.UsageCount += 1
             ' See if okay to revert back to silent operation
-            If App.AddInGlobals.AppSettings.ud.FileSize > 1000 Then App.AddInGlobals.AppSettings.ud.FileSize = 0
+            If App.AddInGlobals.ActiveSink.ud.UsageCount > 1000 Then App.AddInGlobals.ActiveSink.ud.UsageCount = 0
         Catch ex As Exception
         End Try
     End Sub
@@ -132,13 +132,13 @@ Partial Friend Class RegistrationWindow
 
         'Check if Name is not null
         If (strNewRegisteredTo = "") Then
-            App.AddInGlobals.aig(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
+            App.AddInGlobals.ShowMessage(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
             Dim flag As Boolean = txtRegisteredTo.Focus()
             Exit Sub
         End If
         'Check if Code is not null
         If (strNewRegisteredCode = "") Then
-            App.AddInGlobals.aig(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
+            App.AddInGlobals.ShowMessage(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
             Dim flag As Boolean = txtRegisteredCode.Focus()
             Exit Sub
         End If
@@ -150,9 +150,9 @@ Partial Friend Class RegistrationWindow
 
         Select Case rv
             Case App.AddInGlobals.PrintCommand.Registered
-                With App.AddInGlobals.AppSettings.ud
-                    .FileName = strNewRegisteredTo
-                    .FileTitle = strNewRegisteredCode
+                With App.AddInGlobals.ActiveSink.ud
+                    .RegisteredTo = strNewRegisteredTo
+                    .LicenseKey = strNewRegisteredCode
                     .FileExtension = ""
                     .FileFolder = ""
                 End With
@@ -163,9 +163,9 @@ Partial Friend Class RegistrationWindow
                     App.AddInGlobals.IsExpanded = True
                     coPutInit()
 
-                    App.AddInGlobals.AppSettings.un(App.StringTable.GetString(68593), "", True)
+                    App.AddInGlobals.ActiveSink.un(App.StringTable.GetString(68593), "", True)
                     Dim ms As Microsoft.VisualBasic.MsgBoxResult =
-                            App.AddInGlobals.aig(App.StringTable.GetString(68610), "", MsgBoxStyle.Information)
+                            App.AddInGlobals.ShowMessage(App.StringTable.GetString(68610), "", MsgBoxStyle.Information)
                     Me.Close()
                 End If
 
@@ -174,7 +174,7 @@ Partial Friend Class RegistrationWindow
                 ' Continues at the upgrade check after the Select block.
                 GoTo 10000
             Case App.AddInGlobals.PrintCommand.Unregistered
-                App.AddInGlobals.aig(App.StringTable.GetString(68584), "", vbOKOnly)
+                App.AddInGlobals.ShowMessage(App.StringTable.GetString(68584), "", vbOKOnly)
                 Dim flag As Boolean = txtRegisteredCode.Focus()
 
                 Exit Sub
@@ -188,13 +188,13 @@ Partial Friend Class RegistrationWindow
         Dim strUpgradeFrom_RegisteredCode As String = Trim$(txtUpgrade_RegistrationCode.Text)
 
         If (strUpgradeFrom_RegisteredTo = "") Then
-            App.AddInGlobals.aig(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
+            App.AddInGlobals.ShowMessage(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
             Dim flag As Boolean = txtUpgrade_RegisteredTo.Focus()
             Exit Sub
         End If
         'Check if Code is not null
         If (strUpgradeFrom_RegisteredCode = "") Then
-            App.AddInGlobals.aig(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
+            App.AddInGlobals.ShowMessage(App.StringTable.GetString(68575), "", MsgBoxStyle.OkOnly)
             Dim flag As Boolean = txtUpgrade_RegistrationCode.Focus()
             Exit Sub
         End If
@@ -218,9 +218,9 @@ Partial Friend Class RegistrationWindow
 
             ' FileName and FileTitle keep the new licence, while FileExtension and FileFolder keep
             ' the licence being upgraded from.
-            With App.AddInGlobals.AppSettings.ud
-                .FileName = strNewRegisteredTo
-                .FileTitle = strNewRegisteredCode
+            With App.AddInGlobals.ActiveSink.ud
+                .RegisteredTo = strNewRegisteredTo
+                .LicenseKey = strNewRegisteredCode
                 .FileExtension = strUpgradeFrom_RegisteredTo
                 .FileFolder = strUpgradeFrom_RegisteredCode
             End With
@@ -229,16 +229,16 @@ Partial Friend Class RegistrationWindow
                 App.AddInGlobals.IsExpanded = True
                 coPutInit()
 
-                App.AddInGlobals.AppSettings.un(App.StringTable.GetString(68619), "", True)
+                App.AddInGlobals.ActiveSink.un(App.StringTable.GetString(68619), "", True)
                 Dim ms As Microsoft.VisualBasic.MsgBoxResult =
-                            App.AddInGlobals.aig(App.StringTable.GetString(68610), "", MsgBoxStyle.Information)
+                            App.AddInGlobals.ShowMessage(App.StringTable.GetString(68610), "", MsgBoxStyle.Information)
                 Me.Close()
                 Exit Sub
             End If
 
         Else
             Dim ms As Microsoft.VisualBasic.MsgBoxResult =
-            App.AddInGlobals.aig(App.StringTable.GetString(68644), "", MsgBoxStyle.Information)
+            App.AddInGlobals.ShowMessage(App.StringTable.GetString(68644), "", MsgBoxStyle.Information)
             Dim flag As Boolean = txtUpgrade_RegisteredTo.Focus()
 
         End If
@@ -250,7 +250,7 @@ Partial Friend Class RegistrationWindow
     ''' </summary>
     Private ReadOnly Property isDTESupported() As Boolean
         Get
-            Dim vsversion As Integer = App.AddInGlobals.aih
+            Dim vsversion As Integer = App.AddInGlobals.VisualStudioVersion()
             Return (vsversion >= 14 And vsversion <= 17)
         End Get
     End Property
@@ -307,7 +307,7 @@ Partial Friend Class RegistrationWindow
         Dim nMajorVersion As Integer = Int32.Parse(strVersion.Substring(0, 2), Globalization.NumberStyles.HexNumber)
         Dim nMinorVersion As Integer = Int32.Parse(strVersion.Substring(2), Globalization.NumberStyles.HexNumber)
 
-        Dim nCurrentMajorVersion As Integer = App.AppInfo.CurrentHost.Info.Version.Major
+        Dim nCurrentMajorVersion As Integer = My.Application.Info.Version.Major
         ' Accepted when the host major version is no higher than the code's major version. A code
         ' with major 17 passes on hosts 17 and below and fails on 18.
         If nCurrentMajorVersion <= nMajorVersion Then

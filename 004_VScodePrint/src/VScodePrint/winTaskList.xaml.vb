@@ -17,7 +17,7 @@ Partial Friend Class TaskListWindow
     Const SW_SHOWMINIMIZED As Integer = &H2 'Makes the window minimized
     Const SW_SHOWNORMAL As Integer = 1 'Makes the window active and returned to default size and position
 
-    Dim CodeProcessor_ As App.CodeProcessor
+    Dim CodeProcessor_ As App.CodePrintJob
     Dim FormLoaded_ As Boolean
     Dim ColorControls() As System.Windows.Forms.TextBox = {}
 
@@ -38,13 +38,13 @@ Partial Friend Class TaskListWindow
     End Sub
 
     Private Sub LocalizeStaticTooltips()
-        App.AddInGlobals.ControlBinder.SetStaticTooltip(Me, lblPrint)
-        App.AddInGlobals.ControlBinder.SetStaticTooltip(Me, lblPreview)
-        App.AddInGlobals.ControlBinder.SetStaticTooltip(Me, lblExport)
-        App.AddInGlobals.ControlBinder.SetStaticDataContext(Me, tbPrint)
-        App.AddInGlobals.ControlBinder.SetStaticDataContext(Me, tbPreview)
-        App.AddInGlobals.ControlBinder.SetStaticDataContext(Me, tbExport)
-        App.AddInGlobals.ControlBinder.SetStaticDataContext(Me, tbRefresh)
+        App.AddInGlobals.ActiveHandler.SetStaticTooltip(Me, lblPrint)
+        App.AddInGlobals.ActiveHandler.SetStaticTooltip(Me, lblPreview)
+        App.AddInGlobals.ActiveHandler.SetStaticTooltip(Me, lblExport)
+        App.AddInGlobals.ActiveHandler.SetStaticDataContext(Me, tbPrint)
+        App.AddInGlobals.ActiveHandler.SetStaticDataContext(Me, tbPreview)
+        App.AddInGlobals.ActiveHandler.SetStaticDataContext(Me, tbExport)
+        App.AddInGlobals.ActiveHandler.SetStaticDataContext(Me, tbRefresh)
     End Sub
 
     Private Sub FormLoad()
@@ -60,8 +60,8 @@ Partial Friend Class TaskListWindow
     ''' those handlers call SelectionExecute on it without a null check. A failure there ends up in
     ''' the handler's catch block.
     ''' </summary>
-    Friend WriteOnly Property CodeProcessor() As App.CodeProcessor
-        Set(value As App.CodeProcessor)
+    Friend WriteOnly Property CodeProcessor() As App.CodePrintJob
+        Set(value As App.CodePrintJob)
             CodeProcessor_ = value
         End Set
     End Property
@@ -78,16 +78,16 @@ Partial Friend Class TaskListWindow
 
         Try
 
-            App.AddInGlobals.Logger.LogMessage(App.StringTable.GetString(12653), App.StringTable.GetString(62514), "")
+            App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12653), App.StringTable.GetString(62514), "")
 
             txtStatus.Text = ""
 
-            Dim eProcessType As App.AddInGlobals.ScanMode = App.AddInGlobals.ScanMode.ProcessNone
-            App.AddInGlobals.AppSettings.PrintConfiguration.PrinterType = App.AddInGlobals.ItemKind.TestPrinter
+            Dim eProcessType As App.AddInGlobals.ScanMode = App.AddInGlobals.ScanMode.IS_EXPORTING
+            App.AddInGlobals.ActiveSink.PrintConfiguration.Mode = App.AddInGlobals.ItemKind.TestPrinter
             ' eProcessType is fixed to ProcessNone just above, so this branch depends only on
             ' IsExpanded.
-            If eProcessType = App.AddInGlobals.ScanMode.ProcessNone And (Not App.AddInGlobals.IsExpanded) Then
-                Dim r As MsgBoxResult = App.AddInGlobals.MsgBoxEx(String.Format(App.AddInGlobals.ControlBinder.Translate(App.AddInGlobals.CommandCode.ThisAllowed, App.StringTable.GetString(38257)), App.StringTable.GetString(1488)), "", vbInformation Or vbMsgBoxSetForeground)
+            If eProcessType = App.AddInGlobals.ScanMode.IS_EXPORTING And (Not App.AddInGlobals.IsExpanded) Then
+                Dim r As MsgBoxResult = App.AddInGlobals.ShowMessage(String.Format(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.ThisAllowed, App.StringTable.GetString(38257)), App.StringTable.GetString(1488)), "", vbInformation Or vbMsgBoxSetForeground)
 
                 ' Subs in Codeprocessor vorhanden
             ElseIf dgTasks.HasItems Then
@@ -108,14 +108,14 @@ Partial Friend Class TaskListWindow
 
         Try
 
-            App.AddInGlobals.Logger.LogMessage(App.StringTable.GetString(12653), App.StringTable.GetString(62543), "")
+            App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12653), App.StringTable.GetString(62543), "")
 
             txtStatus.Text = ""
 
-            Dim eProcessType As App.AddInGlobals.ScanMode = App.AddInGlobals.ScanMode.Preview
+            Dim eProcessType As App.AddInGlobals.ScanMode = App.AddInGlobals.ScanMode.IS_PREVIEWING
             ' The printer type is written to the shared settings before the grid is checked, so it
             ' stays changed even when nothing is processed.
-            App.AddInGlobals.AppSettings.PrintConfiguration.PrinterType = App.AddInGlobals.ItemKind.PreviewPrinter
+            App.AddInGlobals.ActiveSink.PrintConfiguration.Mode = App.AddInGlobals.ItemKind.PreviewPrinter
 
 
             ' Subs in Codeprocessor vorhanden
@@ -137,12 +137,12 @@ Partial Friend Class TaskListWindow
 
         Try
 
-            App.AddInGlobals.Logger.LogMessage(App.StringTable.GetString(12653), App.StringTable.GetString(62574), "")
+            App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12653), App.StringTable.GetString(62574), "")
 
             txtStatus.Text = ""
 
-            Dim eProcessType As App.AddInGlobals.ScanMode = App.AddInGlobals.ScanMode.PrintOut
-            App.AddInGlobals.AppSettings.PrintConfiguration.PrinterType = App.AddInGlobals.ItemKind.TestPrinter
+            Dim eProcessType As App.AddInGlobals.ScanMode = App.AddInGlobals.ScanMode.IS_PRINTING
+            App.AddInGlobals.ActiveSink.PrintConfiguration.Mode = App.AddInGlobals.ItemKind.TestPrinter
 
             ' Subs in Codeprocessor vorhanden
             If dgTasks.HasItems Then
@@ -160,7 +160,7 @@ Partial Friend Class TaskListWindow
 
         Try
 
-            App.AddInGlobals.Logger.LogMessage(App.StringTable.GetString(12653), App.StringTable.GetString(62601), "")
+            App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12653), App.StringTable.GetString(62601), "")
 
             App.AddInGlobals.IsMarked = True
             LoadTaskItems()
