@@ -152,9 +152,10 @@ namespace C1.C1Preview
     {
         internal RenderTableFragment(RenderTable table, Page page) : base(table, page) { }
         public new RenderTable RenderObject => (RenderTable)base.RenderObject;
+        internal int HeaderRows, FooterRows;
         public int RowCount => Count;
-        public int TopHeaderRowCount => 0;
-        public int BottomFooterRowCount => 0;
+        public int TopHeaderRowCount => HeaderRows;
+        public int BottomFooterRowCount => FooterRows;
     }
 
     /// <summary>Base of everything that can be put in a document.</summary>
@@ -170,6 +171,8 @@ namespace C1.C1Preview
 
         public Style Style { get; }
         public object UserData { get; set; }
+        /// <summary>Page: what follows this object starts on a new page.</summary>
+        public BreakEnum BreakAfter { get; set; }
         public RenderObject Parent { get; internal set; }
         public TableCell TableCell { get; internal set; }
         public List<RenderFragment> Fragments { get; } = new List<RenderFragment>();
@@ -262,6 +265,12 @@ namespace C1.C1Preview
             p.Y += h;
         }
 
+        internal void PlaceAndBreak(Paginator p, double dx, double width, Action<RenderFragment> attach)
+        {
+            Place(p, dx, width, attach);
+            if (BreakAfter == BreakEnum.Page) p.Break();
+        }
+
         internal void DrawFragment(RenderFragment f, DrawContext dc)
         {
             Color back = Style.BackColor;
@@ -286,6 +295,14 @@ namespace C1.C1Preview
         internal virtual void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width) { }
     }
 
+    /// <summary>A piece of text in one style.</summary>
+    public class ParagraphText
+    {
+        internal ParagraphText(string text, Style style) { Text = text; Style = style; }
+        public string Text { get; set; }
+        public Style Style { get; }
+    }
+
     /// <summary>Text, wrapped to its width, split between pages by lines.</summary>
     public class RenderText : RenderObject
     {
@@ -307,78 +324,116 @@ namespace C1.C1Preview
 
         public string Text { get; set; } = "";
 
-        internal double LineHeight => Measure.LineHeight(Style.Font);
+        /// <summary>The styled pieces of the text, in order.</summary>
+        internal virtual List<ParagraphText> Runs() => new List<ParagraphText> { new ParagraphText(Text ?? "", Style) };
 
-        internal List<string> Lines(double width)
+        internal double LineHeight(List<ParagraphText> line)
         {
-            var lines = new List<string>();
-            Font font = Style.Font;
+            double h = 0;
+            foreach (ParagraphText r in line) h = Math.Max(h, Measure.LineHeight(r.Style.Font));
+            return h > 0 ? h : Measure.LineHeight(Style.Font);
+        }
+
+        private static double Width(List<ParagraphText> line)
+        {
+            double w = 0;
+            foreach (ParagraphText r in line) w += Measure.TextWidth(r.Text, r.Style.Font);
+            return w;
+        }
+
+        /// <summary>The text broken into lines of styled pieces, wrapped at words to width (0: no wrap).</summary>
+        internal List<List<ParagraphText>> Lines(double width)
+        {
+            var lines = new List<List<ParagraphText>>();
             bool wrap = Style.WordWrap && Style.TextAngle == 0 && width > 0;
-            foreach (string raw in (Text ?? "").Replace("\r\n", "\n").Split('\n'))
+            var cur = new List<ParagraphText>();
+            double curW = 0;
+            foreach (ParagraphText run in Runs())
             {
-                if (!wrap || Measure.TextWidth(raw, font) <= width) { lines.Add(raw); continue; }
-                string cur = "";
-                foreach (Match m in s_words.Matches(raw))
+                string[] parts = (run.Text ?? "").Replace("\r\n", "\n").Split('\n');
+                for (int i = 0; i < parts.Length; i++)
                 {
-                    string token = m.Value;
-                    if (Measure.TextWidth(cur + token, font) <= width) { cur += token; continue; }
-                    if (cur.Length > 0) { lines.Add(cur); cur = ""; }
-                    while (token.Length > 1 && Measure.TextWidth(token, font) > width)
+                    if (i > 0) { lines.Add(cur); cur = new List<ParagraphText>(); curW = 0; }
+                    Font font = run.Style.Font;
+                    foreach (Match m in s_words.Matches(parts[i]))
                     {
-                        int n = token.Length - 1;
-                        while (n > 1 && Measure.TextWidth(token.Substring(0, n), font) > width) n--;
-                        lines.Add(token.Substring(0, n));
-                        token = token.Substring(n);
+                        string token = m.Value;
+                        double tw = Measure.TextWidth(token, font);
+                        if (wrap && curW + tw > width && cur.Count > 0) { lines.Add(cur); cur = new List<ParagraphText>(); curW = 0; }
+                        while (wrap && token.Length > 1 && tw > width)
+                        {
+                            int n = token.Length - 1;
+                            while (n > 1 && Measure.TextWidth(token.Substring(0, n), font) > width) n--;
+                            lines.Add(new List<ParagraphText> { new ParagraphText(token.Substring(0, n), run.Style) });
+                            token = token.Substring(n);
+                            tw = Measure.TextWidth(token, font);
+                        }
+                        cur.Add(new ParagraphText(token, run.Style));
+                        curW += tw;
                     }
-                    cur = token;
                 }
-                lines.Add(cur);
             }
+            lines.Add(cur);
             return lines;
         }
 
         internal double NaturalTextWidth()
         {
             double w = 0;
-            foreach (string l in (Text ?? "").Replace("\r\n", "\n").Split('\n')) w = Math.Max(w, Measure.TextWidth(l, Style.Font));
+            foreach (List<ParagraphText> l in Lines(0)) w = Math.Max(w, Width(l));
             return w;
         }
 
-        internal override double ContentNaturalWidth() => Style.TextAngle != 0 ? Lines(0).Count * LineHeight : NaturalTextWidth();
+        private double Height(List<List<ParagraphText>> lines, int from, int count)
+        {
+            double h = 0;
+            for (int i = from; i < from + count; i++) h += LineHeight(lines[i]);
+            return h;
+        }
 
-        internal override double ContentHeight(double width) => Style.TextAngle != 0 ? NaturalTextWidth() : Lines(width).Count * LineHeight;
+        internal override double ContentNaturalWidth() => Style.TextAngle != 0 ? LineHeight(Runs()) : NaturalTextWidth();
+
+        internal override double ContentHeight(double width)
+        {
+            if (Style.TextAngle != 0) return NaturalTextWidth();
+            List<List<ParagraphText>> lines = Lines(width);
+            return Height(lines, 0, lines.Count);
+        }
 
         internal override void Place(Paginator p, double dx, double width, Action<RenderFragment> attach)
         {
             if (Style.TextAngle != 0) { base.Place(p, dx, width, attach); return; }
             Edges s = SpacingEdges, i = InnerEdges;
-            List<string> lines = Lines(width - s.H - i.H);
-            double lh = LineHeight;
+            List<List<ParagraphText>> lines = Lines(width - s.H - i.H);
             int idx = 0;
             bool first = true;
             while (true)
             {
                 double top = first ? s.T + i.T : 0, bottom = i.B + s.B;
                 int rest = lines.Count - idx;
-                if (top + rest * lh + bottom <= p.Remaining || (p.AtTop && top + rest * lh <= p.Remaining) || (p.AtTop && rest == 1))
+                double restH = Height(lines, idx, rest);
+                if (top + restH + bottom <= p.Remaining || (p.AtTop && top + restH <= p.Remaining) || (p.AtTop && rest == 1))
                 {
-                    Add(p, dx, width, attach, lines, idx, rest, first, true, top + rest * lh + bottom);
+                    Add(p, dx, width, attach, lines, idx, rest, first, true, top + restH + bottom);
                     return;
                 }
-                int n = (int)Math.Floor((p.Remaining - top) / lh);
-                if (n <= 0)
+                int n = 0;
+                double h = top;
+                while (n < rest && h + LineHeight(lines[idx + n]) <= p.Remaining) h += LineHeight(lines[idx + n++]);
+                if (n == 0)
                 {
                     if (!p.AtTop) { p.Break(); continue; }
+                    h += LineHeight(lines[idx]);
                     n = 1;
                 }
-                Add(p, dx, width, attach, lines, idx, n, first, false, top + n * lh);
+                Add(p, dx, width, attach, lines, idx, n, first, false, h);
                 idx += n;
                 first = false;
                 p.Break();
             }
         }
 
-        private void Add(Paginator p, double dx, double width, Action<RenderFragment> attach, List<string> lines, int idx, int n, bool first, bool last, double height)
+        private void Add(Paginator p, double dx, double width, Action<RenderFragment> attach, List<List<ParagraphText>> lines, int idx, int n, bool first, bool last, double height)
         {
             Edges s = SpacingEdges;
             RenderFragment f = NewFragment(p, dx, width, height);
@@ -395,39 +450,72 @@ namespace C1.C1Preview
 
         internal override void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width)
         {
-            Font font = Style.Font;
-            using (var brush = new SolidBrush(dc.C(Style.TextColor)))
+            if (Style.TextAngle != 0)
             {
-                Font pf = dc.PixelFont(font);
-                double lh = LineHeight;
-                if (Style.TextAngle != 0)
+                using (var brush = new SolidBrush(dc.C(Style.TextColor)))
                 {
                     var state = dc.G.Save();
                     dc.G.TranslateTransform(dc.PX(x), dc.PY(y + NaturalTextWidth()));
                     dc.G.RotateTransform(-Style.TextAngle);
-                    dc.G.DrawString(f.Page.ReplaceTags(Text), pf, brush, 0, 0, Measure.Format);
+                    dc.G.DrawString(f.Page.ReplaceTags(Text), dc.PixelFont(Style.Font), brush, 0, 0, Measure.Format);
                     dc.G.Restore(state);
-                    return;
                 }
-                var lines = (List<string>)f.Data ?? Lines(width);
-                int count = f.Data == null ? lines.Count : f.Count;
-                for (int k = 0; k < count; k++)
+                return;
+            }
+            var lines = (List<List<ParagraphText>>)f.Data ?? Lines(width);
+            int count = f.Data == null ? lines.Count : f.Count;
+            for (int k = 0; k < count; k++)
+            {
+                var line = new List<ParagraphText>();
+                foreach (ParagraphText r in lines[f.First + k]) line.Add(new ParagraphText(f.Page.ReplaceTags(r.Text), r.Style));
+                double lx = x, lh = LineHeight(line);
+                AlignHorzEnum a = Style.TextAlignHorz;
+                if (a == AlignHorzEnum.Right) lx += width - Width(line);
+                else if (a == AlignHorzEnum.Center) lx += (width - Width(line)) / 2;
+                foreach (ParagraphText r in line)
                 {
-                    string line = f.Page.ReplaceTags(lines[f.First + k]);
-                    double lx = x;
-                    AlignHorzEnum a = Style.TextAlignHorz;
-                    if (a == AlignHorzEnum.Right) lx += width - Measure.TextWidth(line, font);
-                    else if (a == AlignHorzEnum.Center) lx += (width - Measure.TextWidth(line, font)) / 2;
-                    dc.G.DrawString(line, pf, brush, dc.PX(lx), dc.PY(y + k * lh), Measure.Format);
+                    double w = Measure.TextWidth(r.Text, r.Style.Font);
+                    if (!ReferenceEquals(r.Style, Style) && r.Style.BackColor.A > 0)
+                        using (var back = new SolidBrush(dc.C(r.Style.BackColor))) dc.G.FillRectangle(back, dc.Rect(lx, y, w, lh));
+                    using (var brush = new SolidBrush(dc.C(r.Style.TextColor)))
+                        dc.G.DrawString(r.Text, dc.PixelFont(r.Style.Font), brush, dc.PX(lx), dc.PY(y + lh - Measure.LineHeight(r.Style.Font)), Measure.Format);
+                    lx += w;
                 }
+                y += lh;
             }
         }
     }
 
-    /// <summary>A paragraph of text in one style.</summary>
+    /// <summary>A paragraph: pieces of text each in its own style (Content), in the paragraph's style.</summary>
     public class RenderParagraph : RenderText
     {
-        public RenderParagraph(Style style) { Style.Parent = style; }
+        public RenderParagraph(Style style)
+        {
+            Style.Parent = style;
+            Content = new ParagraphContent(this);
+        }
+
+        public ParagraphContent Content { get; }
+
+        internal override List<ParagraphText> Runs() => Content.List.Count == 0 ? base.Runs() : Content.List;
+    }
+
+    public class ParagraphContent
+    {
+        private readonly RenderParagraph _owner;
+        internal readonly List<ParagraphText> List = new List<ParagraphText>();
+        internal ParagraphContent(RenderParagraph owner) { _owner = owner; }
+
+        /// <summary>Adds a piece of text; attributes its style does not set come from the paragraph.</summary>
+        public ParagraphText AddText(string text, Style style)
+        {
+            var s = new Style { Parent = style, Containers = () => new[] { _owner.Style } };
+            var t = new ParagraphText(text, s);
+            List.Add(t);
+            return t;
+        }
+
+        public int Count => List.Count;
     }
 
     public class RenderObjectCollection
@@ -490,7 +578,7 @@ namespace C1.C1Preview
                 area.H = Math.Max(area.H, f.Y + f.H + f.RenderObject.SpacingEdges.B + i.B - area.Y);
             };
             p.Y += s.T + i.T;
-            foreach (RenderObject c in Children.List.ToArray()) c.Place(p, dx + s.L + i.L, width - s.H - i.H, attachChild);
+            foreach (RenderObject c in Children.List.ToArray()) c.PlaceAndBreak(p, dx + s.L + i.L, width - s.H - i.H, attachChild);
             p.Y += i.B + s.B;
         }
     }

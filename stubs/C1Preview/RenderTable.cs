@@ -147,12 +147,19 @@ namespace C1.C1Preview
         }
     }
 
+    public enum TableHeaderEnum { None, Page }
+    public enum TableFooterEnum { None, Page }
+
     public class TableVectorGroup
     {
         internal TableVectorGroup(int start, int count) { Start = start; Count = count; }
         public int Start { get; }
         public int Count { get; }
         public Style Style { get; } = new Style();
+        /// <summary>Page: these rows are repeated at the top of every page the table is on.</summary>
+        public TableHeaderEnum Header { get; set; }
+        /// <summary>Page: these rows are repeated at the bottom of every page the table is on.</summary>
+        public TableFooterEnum Footer { get; set; }
     }
 
     public class TableVectorGroupCollection
@@ -239,54 +246,88 @@ namespace C1.C1Preview
             return w;
         }
 
+        private List<int> GroupRows(bool header)
+        {
+            var rows = new List<int>();
+            foreach (TableVectorGroup g in RowGroups.List)
+                if (header ? g.Header == TableHeaderEnum.Page : g.Footer == TableFooterEnum.Page)
+                    for (int r = g.Start; r < g.Start + g.Count && r < Rows.Count; r++) if (!rows.Contains(r)) rows.Add(r);
+            return rows;
+        }
+
+        private static double Sum(double[] v, List<int> rows)
+        {
+            double s = 0;
+            foreach (int r in rows) s += v[r];
+            return s;
+        }
+
+        /// <summary>Rows flow down the page; page header and footer rows repeat on every page.</summary>
         internal override void Place(Paginator p, double dx, double width, Action<RenderFragment> attach)
         {
             Edges s = SpacingEdges, i = InnerEdges;
             double[] cw = ColWidths(width - s.H - i.H);
             double[] rh = RowHeights(cw);
-            int r = 0;
+            List<int> heads = GroupRows(true), feet = GroupRows(false);
+            var body = new List<int>();
+            for (int r = 0; r < rh.Length; r++) if (!heads.Contains(r) && !feet.Contains(r)) body.Add(r);
+            double fixedH = Sum(rh, heads) + Sum(rh, feet);
+            int next = 0;
             bool first = true;
             do
             {
                 double top = first ? s.T + i.T : 0;
-                if (top + (rh.Length > 0 ? rh[0] : 0) > p.Remaining && !p.AtTop && first) p.Break();
-                double y = top;
-                int start = r;
-                while (r < rh.Length && (y + rh[r] <= p.Remaining || r == start && p.AtTop)) y += rh[r++];
-                if (r == start && r < rh.Length) { p.Break(); continue; }
-                bool last = r >= rh.Length;
+                if (first && top + fixedH + (body.Count > 0 ? rh[body[0]] : 0) > p.Remaining && !p.AtTop) p.Break();
+                double y = top + fixedH;
+                int start = next;
+                while (next < body.Count && (y + rh[body[next]] <= p.Remaining || next == start && p.AtTop)) y += rh[body[next++]];
+                if (next == start && next < body.Count) { p.Break(); continue; }
+                bool last = next >= body.Count;
                 if (last) y += i.B + s.B;
+                var rows = new List<int>(heads);
+                rows.AddRange(body.GetRange(start, next - start));
+                rows.AddRange(feet);
                 var f = (RenderTableFragment)NewFragment(p, dx, width, y);
                 f.Y = p.Y + (first ? s.T : 0);
                 f.H = y - (first ? s.T : 0) - (last ? s.B : 0);
                 f.First = start;
-                f.Count = r - start;
+                f.Count = rows.Count;
+                f.HeaderRows = heads.Count;
+                f.FooterRows = feet.Count;
                 f.IsFirst = first;
                 f.IsLast = last;
                 attach(f);
-                AddCells(f, cw, rh, f.X + i.L, f.Y + (first ? i.T : 0));
+                AddCells(f, rows, cw, rh, f.X + i.L, f.Y + (first ? i.T : 0));
                 p.Y += y;
                 first = false;
                 if (!last) p.Break();
-            } while (r < rh.Length);
+            } while (next < body.Count);
         }
 
-        private void AddCells(RenderTableFragment f, double[] cw, double[] rh, double x0, double y0)
+        private void AddCells(RenderTableFragment f, List<int> rows, double[] cw, double[] rh, double x0, double y0)
         {
-            int end = f.First + f.Count;
             var boxes = new List<KeyValuePair<TableCell, System.Drawing.RectangleF>>();
             f.Data = boxes;
-            for (int r = 0; r < end; r++)
+            var top = new Dictionary<int, double>();
+            double y = y0;
+            foreach (int r in rows) { top[r] = y; y += rh[r]; }
+            int firstRow = rows.Count > f.HeaderRows ? rows[f.HeaderRows] : -1;
+            for (int r = 0; r < Rows.Count; r++)
                 foreach (TableCell c in Rows.List[r].Cells.Values)
                 {
-                    if (r + c.SpanRows <= f.First) continue;
-                    int r0 = Math.Max(r, f.First), r1 = Math.Min(end, r + c.SpanRows);
-                    double x = x0 + Span(cw, 0, c.Col), w = Span(cw, c.Col, c.SpanCols);
-                    double y = y0 + Span(rh, f.First, r0 - f.First), h = Span(rh, r0, r1 - r0);
-                    boxes.Add(new KeyValuePair<TableCell, System.Drawing.RectangleF>(c, new System.Drawing.RectangleF((float)x, (float)y, (float)w, (float)h)));
+                    int r0 = r;
+                    if (!top.ContainsKey(r))
+                    {
+                        if (firstRow < 0 || r > firstRow || r + c.SpanRows <= firstRow) continue;
+                        r0 = firstRow;
+                    }
+                    double h = 0;
+                    for (int k = r0; k < r + c.SpanRows && top.ContainsKey(k); k++) h += rh[k];
+                    double x = x0 + Span(cw, 0, c.Col), w = Span(cw, c.Col, c.SpanCols), cy = top[r0];
+                    boxes.Add(new KeyValuePair<TableCell, System.Drawing.RectangleF>(c, new System.Drawing.RectangleF((float)x, (float)cy, (float)w, (float)h)));
                     RenderObject ro = c.RenderObject;
                     if (ro == null) continue;
-                    var cf = new RenderFragment(ro, f.Page) { X = x, Y = y, W = w, H = h };
+                    var cf = new RenderFragment(ro, f.Page) { X = x, Y = cy, W = w, H = h };
                     if (!(ro is RenderShapeBase))
                     {
                         Edges s = ro.SpacingEdges;
@@ -295,7 +336,7 @@ namespace C1.C1Preview
                         double off = v == AlignVertEnum.Bottom ? h - need : v == AlignVertEnum.Center ? (h - need) / 2 : 0;
                         cf.X = x + s.L;
                         cf.W = w - s.H;
-                        cf.Y = y + Math.Max(0, off) + s.T;
+                        cf.Y = cy + Math.Max(0, off) + s.T;
                         cf.H = need - s.V;
                     }
                     f.AddChild(cf);

@@ -13,6 +13,7 @@ namespace C1.C1Preview
     public enum MeasurementDeviceEnum { Screen, Printer }
     public enum SplitBehaviorEnum { Never, SplitIfNeeded, SplitIfLarge }
     public enum TableSizingModeEnum { Auto, Fixed }
+    public enum BreakEnum { None, Page }
 
     /// <summary>A length with its unit; Auto (and Char) mean "size to the content".</summary>
     public struct Unit

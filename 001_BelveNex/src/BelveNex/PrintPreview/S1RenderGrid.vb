@@ -256,7 +256,7 @@ Namespace BelveNex.PrintPreview
             ' The new row goes before the current last row, so the last row stays last.
             Me.Rows.Insert(i, 1)
             Me.Rows(i).SplitBehavior = SplitBehaviorEnum.SplitIfLarge
-            _CurrentRowIndex = Me.Rows.Count
+            _CurrentRowIndex = i
             _CurrentColumnIndex = 0
         End Sub
 
