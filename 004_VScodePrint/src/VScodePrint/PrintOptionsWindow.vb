@@ -532,7 +532,7 @@ Partial Friend Class PrintOptionsWindow
         ' Outside custom colouring, only the single SelectedItem changes, and both the editor and
         ' the custom font sets get the name. In custom mode every selected row changes, but only
         ' in the custom set.
-        If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.cuCustom Then
+        If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
             liFontItemAtRow = CType(CType(lstDisplayItems.SelectedItem, System.Windows.Controls.ListBoxItem).Content, LanguageItem)
 
             If liFontItemAtRow IsNot Nothing Then
@@ -581,7 +581,7 @@ Partial Friend Class PrintOptionsWindow
 
             Dim liFontItem As clsFontItem = Nothing
 
-            If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.cuCustom Then
+            If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
                 liFontItemAtRow = CType(CType(lstDisplayItems.SelectedItem, System.Windows.Controls.ListBoxItem).Content, LanguageItem)
 
                 If liFontItemAtRow IsNot Nothing Then
@@ -634,7 +634,7 @@ Partial Friend Class PrintOptionsWindow
                     ' Outside custom colouring, both the editor and custom sets change; in custom
                     ' mode only the custom set does. Unlike the name and size handlers, every
                     ' selected row is changed in both modes.
-                    If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.cuCustom Then
+                    If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
                         AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems.Font(liFontItemAtRow.Code).Bold = chkFontBold.IsChecked
                         AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code).Bold = chkFontBold.IsChecked
                     Else

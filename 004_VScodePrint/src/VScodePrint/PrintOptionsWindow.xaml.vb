@@ -41,7 +41,7 @@ Partial Friend Class PrintOptionsWindow
                     ' When colours are not user-defined, SelectFontItem shows the editor set, so
                     ' the colour is written there and also to the custom set. Under UserDefined
                     ' only the custom set changes.
-                    If AddInGlobals.ActiveSink.tu.ColorUsing <> enColorUsing.UserDefined Then
+                    If AddInGlobals.ActiveSink.tu.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
                         AddInGlobals.ActiveSink.tu.EditorFontItems(item.Code).Background = App.ColorConverter.ToStoredColor(color)
                         AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Background = App.ColorConverter.ToStoredColor(color)
                     Else
@@ -66,7 +66,7 @@ Partial Friend Class PrintOptionsWindow
                 Dim item As LanguageItem
                 For Each li As ListBoxItem In lstDisplayItems.SelectedItems
                     item = DirectCast(li.Content, LanguageItem)
-                    If AddInGlobals.ActiveSink.tu.ColorUsing <> enColorUsing.UserDefined Then
+                    If AddInGlobals.ActiveSink.tu.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
                         AddInGlobals.ActiveSink.tu.EditorFontItems(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
                         AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
                     Else
@@ -195,7 +195,7 @@ Partial Friend Class PrintOptionsWindow
             Dim font As clsFontItem
             ' Under UserDefined the custom set is shown, otherwise the editor set. This matches
             ' where ApplyBackground and ApplyForeground write.
-            If AddInGlobals.ActiveSink.tu.ColorUsing = enColorUsing.UserDefined Then
+            If AddInGlobals.ActiveSink.tu.ColorUsing = enColorUsing.CUSTOM_FONTS_AND_COLORS Then
                 font = AddInGlobals.ActiveSink.tu.CustomFontItems.Font(fontFor)
             Else
                 font = AddInGlobals.ActiveSink.tu.EditorFontItems.Font(fontFor)
