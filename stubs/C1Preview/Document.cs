@@ -139,7 +139,7 @@ namespace C1.C1Preview
         {
             g.PageUnit = GraphicsUnit.Pixel;
             g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias;
-            using (var dc = new DrawContext { G = g, DpiX = dpiX, DpiY = dpiY, OX = originPx.X, OY = originPx.Y, Page = this, Mono = !Color })
+            using (var dc = new DrawContext { G = g, DpiX = dpiX, DpiY = dpiY, OX = originPx.X, OY = originPx.Y, Page = this, Params = new PageDrawParams(this), Mono = !Color })
                 foreach (RenderFragment f in Fragments) f.RenderObject.DrawFragment(f, dc);
         }
 

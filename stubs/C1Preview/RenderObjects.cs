@@ -13,7 +13,7 @@ namespace C1.C1Preview
         public double V => T + B;
     }
 
-    /// <summary>Text measuring in twips through a point-unit Graphics.</summary>
+    /// <summary>Text measuring in twips through a pixel-unit Graphics.</summary>
     internal static class Measure
     {
         private static readonly Bitmap s_bmp = new Bitmap(1, 1);
@@ -23,7 +23,7 @@ namespace C1.C1Preview
         private static Graphics CreateGraphics()
         {
             Graphics g = Graphics.FromImage(s_bmp);
-            g.PageUnit = GraphicsUnit.Point;
+            g.PageUnit = GraphicsUnit.Pixel;
             return g;
         }
 
@@ -37,12 +37,12 @@ namespace C1.C1Preview
         internal static double TextWidth(string s, Font font)
         {
             if (string.IsNullOrEmpty(s)) return 0;
-            lock (s_g) return s_g.MeasureString(s, font, PointF.Empty, Format).Width * 20.0;
+            lock (s_g) return s_g.MeasureString(s, font, PointF.Empty, Format).Width * 1440.0 / s_g.DpiX;
         }
 
         internal static double LineHeight(Font font)
         {
-            lock (s_g) return font.GetHeight(s_g) * 20.0;
+            lock (s_g) return font.GetHeight(s_g) * 1440.0 / s_g.DpiY;
         }
     }
 
@@ -53,6 +53,7 @@ namespace C1.C1Preview
         internal Graphics G;
         internal float DpiX, DpiY, OX, OY;
         internal Page Page;
+        internal PageDrawParams Params;
         internal bool Mono;
 
         internal float PX(double tw) => OX + (float)(tw * DpiX / 1440.0);
@@ -374,7 +375,18 @@ namespace C1.C1Preview
                 }
             }
             lines.Add(cur);
+            for (int i = 0; i < lines.Count; i++) lines[i] = Join(lines[i]);
             return lines;
+        }
+
+        /// <summary>Neighbouring pieces in the same style made one.</summary>
+        private static List<ParagraphText> Join(List<ParagraphText> line)
+        {
+            var joined = new List<ParagraphText>();
+            foreach (ParagraphText r in line)
+                if (joined.Count > 0 && ReferenceEquals(joined[joined.Count - 1].Style, r.Style)) joined[joined.Count - 1].Text += r.Text;
+                else joined.Add(new ParagraphText(r.Text, r.Style));
+            return joined;
         }
 
         internal double NaturalTextWidth()
@@ -597,7 +609,7 @@ namespace C1.C1Preview
         internal override void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width)
         {
             var r = Rectangle.Round(dc.Rect(f.X, f.Y, f.W, f.H));
-            DrawShape(dc.G, r, new ShapeParams { Context = f }, new PageDrawParams(f.Page));
+            DrawShape(dc.G, r, new ShapeParams { Context = f }, dc.Params);
         }
     }
 

@@ -93,7 +93,7 @@ namespace C1.C1Preview
         public Color Color { get; }
     }
 
-    /// <summary>Parameters of one page drawing.</summary>
+    /// <summary>Parameters of one page drawing (the same object for every shape drawn in it).</summary>
     public class PageDrawParams
     {
         internal PageDrawParams(Page page) { Page = page; }

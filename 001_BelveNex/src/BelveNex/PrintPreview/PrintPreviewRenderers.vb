@@ -18,6 +18,11 @@ Public Class S1RenderContinuationMarker
     ''' value.
     ''' </summary>
     Protected Shared m_rowHeight As Integer = -1
+    ''' <summary>
+    ''' The page drawing m_rowHeight was taken in; a new drawing (other zoom or resolution) takes it
+    ''' again from its first marker.
+    ''' </summary>
+    Protected Shared m_rowHeightDrawing As PageDrawParams
 
     Public Sub New()
         MyBase.New()
@@ -29,6 +34,7 @@ Public Class S1RenderContinuationMarker
         Dim myPen As Drawing.Pen = New Drawing.Pen(lt, 1)
 
         'draw borders
+        If pdp IsNot m_rowHeightDrawing Then m_rowHeight = -1 : m_rowHeightDrawing = pdp
         If m_rowHeight = -1 Then m_rowHeight = CInt(drawBoundsPx.Height + drawBoundsPx.Height / 2)
 
         'draw text for debugging

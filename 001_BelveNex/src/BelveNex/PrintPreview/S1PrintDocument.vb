@@ -511,7 +511,7 @@ Namespace BelveNex.PrintPreview
             'SO, ONLY SET THIS UP ONCE PER PAGE STYLE, OR DONT BOTHER AT ALL
 
             Me.PageLayout.PageHeader = Me.CreateParagraph(HeaderText, Me.getStyle(enFonts.TOKEN_Page_Header))
-            Me.PageLayout.PageFooter = Me.CreateParagraphOld(FooterText, Me.getStyle(enFonts.TOKEN_Page_Header))
+            Me.PageLayout.PageFooter = Me.CreateParagraphOld(FooterText, Me.getStyle(enFonts.TOKEN_Page_Footer))
 
             ' Each call adds Columns more columns to the current layout, so calling this again
             ' keeps adding to the columns already there.

@@ -107,11 +107,16 @@ Public Class S1RenderSourceCode
     End Property
 
     ''' <summary>
+    ''' The connection lines' "width color" (see S1RenderConnectionLine); empty draws none.
+    ''' </summary>
+    Public Property ConnectionLineFormat() As String = CONNECTION_USERDATA
+
+    ''' <summary>
     ''' Starts the printed line of source line LineNumber (1-based). Returns False when the line
     ''' is not printed (inside a collapsed outline, whose banner is printed at its start line);
     ''' segments added then are dropped.
     ''' </summary>
-    Public Function AddLine(ByVal LineNumber As Integer) As Boolean
+    Public Function AddLine(ByVal LineNumber As Integer, Optional ByVal Label As String = Nothing) As Boolean
         m_Line = Nothing
         If LineNumber <= m_HiddenToLine Then Return False
         CloseConnections(LineNumber - 1)
@@ -119,7 +124,7 @@ Public Class S1RenderSourceCode
         Dim objOutline As Outline = Nothing
         If m_Outlines IsNot Nothing AndAlso m_Outlines.ContainsKey(LineNumber) Then objOutline = CType(m_Outlines(LineNumber), Outline)
 
-        NewRow(LineNumber)
+        NewRow(If(Label, CStr(LineNumber)))
         If objOutline IsNot Nothing AndAlso objOutline.IsCollapsed AndAlso Not m_OutputCodeInClosedOutlines Then
             MarkOutline(enOutlineKind.Closed)
             Dim banner As String = If(String.IsNullOrEmpty(objOutline.BannerText), "...", objOutline.BannerText)
@@ -166,23 +171,28 @@ Public Class S1RenderSourceCode
     End Sub
 
     ''' <summary>
-    ''' How this listing ends: nothing, a line under it, or a new page after it.
+    ''' How this listing ends: nothing, a line under it, or a new page after it; a line while a
+    ''' line is current goes above that line.
     ''' </summary>
     Public Sub AddDivider(ByVal Divider As S1RenderDivider)
         Select Case Divider.Kind
             Case S1RenderDivider.DIVIDER_Kind.DIVIDER_LINE
-                Me.Style.Borders.Bottom = New LineDef(New Unit(Divider.LineThickness, UnitTypeEnum.Point), Divider.LineColor)
+                If m_Line IsNot Nothing Then
+                    Me.CurrentRow.Style.Borders.Top = New LineDef(New Unit(Divider.LineThickness, UnitTypeEnum.Point), Divider.LineColor)
+                Else
+                    Me.Style.Borders.Bottom = New LineDef(New Unit(Divider.LineThickness, UnitTypeEnum.Point), Divider.LineColor)
+                End If
             Case S1RenderDivider.DIVIDER_Kind.DIVIDER_NEW_PAGE
                 Me.BreakAfter = BreakEnum.Page
         End Select
     End Sub
 
-    Private Sub NewRow(ByVal LineNumber As Integer)
+    Private Sub NewRow(ByVal Label As String)
         InsertRow()
         m_FooterGroup.Footer = TableFooterEnum.None
         m_FooterGroup = Me.RowGroups(Me.Rows.Count - 1, 1)
         m_FooterGroup.Footer = TableFooterEnum.Page
-        Me.Cells(CurrentRowIndex, COL_LINE_NUMBER).RenderObject = New RenderText(CStr(LineNumber), m_LineNumberStyle)
+        Me.Cells(CurrentRowIndex, COL_LINE_NUMBER).RenderObject = New RenderText(Label, m_LineNumberStyle)
         Me.Cells(CurrentRowIndex, COL_MARKER).RenderObject = New S1RenderContinuationMarker
         For Each objConnection As OpenConnection In m_Connections
             If objConnection.Column >= 0 Then Me.Cells(objConnection.StartRow, objConnection.Column).SpanRows = CurrentRowIndex - objConnection.StartRow + 1
@@ -199,8 +209,8 @@ Public Class S1RenderSourceCode
         For intX As Integer = COL_FIRST_CONNECTION To COL_FIRST_CONNECTION + CONNECTION_COLUMNS - 1
             If Not m_Connections.Exists(Function(c) c.Column = intX) Then objConnection.Column = intX : Exit For
         Next
-        If objConnection.Column >= 0 Then
-            Dim line As New S1RenderConnectionLine With {.UserData = CONNECTION_USERDATA}
+        If objConnection.Column >= 0 AndAlso Not String.IsNullOrEmpty(ConnectionLineFormat) Then
+            Dim line As New S1RenderConnectionLine With {.UserData = ConnectionLineFormat}
             Me.Cells(CurrentRowIndex, objConnection.Column).RenderObject = line
         End If
         m_Connections.Add(objConnection)
