@@ -69,6 +69,7 @@ Partial Class NagWindow
     End Sub
 
     Private Sub sp()
+        ActiveHandler.Translate(Me, lblNotice, btnClose, btnBuyNow)
     End Sub
 
 End Class

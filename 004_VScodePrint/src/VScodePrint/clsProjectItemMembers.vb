@@ -337,7 +337,7 @@ Namespace VScodePrint
                     lvMembers.Clear()
                     ' The instance found by full path replaces the one passed in.
                     Dim lpi1 As ProjectItem = App.AddInGlobals.HostDte.Solution.FindProjectItem(FullPathandFileName)
-                    lvWindow.Status = App.StringTable.GetString(22226)
+                    lvWindow.SetStatusText(App.StringTable.GetString(22226))
                     If Not Object.ReferenceEquals(lpi, lpi1) Then
                         lpi = lpi1
                     End If
@@ -377,7 +377,7 @@ Namespace VScodePrint
                         ' The path is cached only after a code-model walk. A file without a code
                         ' model is rebuilt on every call.
                         lsProjectItemFileName = App.AddInGlobals.GetFullPath(lpi)
-                        lvWindow.Status = ""
+                        lvWindow.SetStatusText("")
 
                         If Not lbAlreadyOpen Then
                             ' vsSaveChangesNo closes the window without a save prompt.

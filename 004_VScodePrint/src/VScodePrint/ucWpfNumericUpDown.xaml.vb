@@ -5,7 +5,7 @@ Namespace VScodePrint
 ''' </summary>
 Public Class ucWpfNumericUpDown
 
-    Private mNumericUpDown As Windows.Forms.NumericUpDown
+    Private mNumericUpDown As System.Windows.Forms.NumericUpDown
 
 
     Public Event ValueChanged(NewValue As Decimal)
@@ -76,9 +76,9 @@ Public Class ucWpfNumericUpDown
     ''' This must run after InitializeComponent, since grdNumericUpDown exists only from then on.
     ''' </summary>
     Private Sub CreateNumericBox()
-        Dim oNumericUpDownWrapper As New Windows.Forms.Integration.WindowsFormsHost
+        Dim oNumericUpDownWrapper As New System.Windows.Forms.Integration.WindowsFormsHost
 
-        mNumericUpDown = New Windows.Forms.NumericUpDown
+        mNumericUpDown = New System.Windows.Forms.NumericUpDown
         AddHandler mNumericUpDown.ValueChanged, AddressOf NumericUpDown_ValueChanged
         oNumericUpDownWrapper.Child = mNumericUpDown
         Me.grdNumericUpDown.Children.Add(oNumericUpDownWrapper)
