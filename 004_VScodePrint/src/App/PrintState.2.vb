@@ -75,6 +75,16 @@ Namespace App
         End Sub
 
         ''' <summary>
+        ''' True when the last line ended inside a tag, a comment, a value or a script, style or
+        ''' server block.
+        ''' </summary>
+        Friend ReadOnly Property IsOpen As Boolean
+            Get
+                Return adleft OrElse adCursor.InComment OrElse adCursor.InString OrElse adcurrentSectionHandleType <> adoldSectionHandleType
+            End Get
+        End Property
+
+        ''' <summary>
         ''' Splits one markup line into runs: tag marks, element and attribute names, "=", values,
         ''' entities, comments, CDATA, declarations and text. A tag, comment or value left open
         ''' goes on in the next line. In HTML the content of a script or style element is one run

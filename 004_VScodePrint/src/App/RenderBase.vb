@@ -123,5 +123,183 @@ Friend Class RenderBase
         End Get
     End Property
 
+    ''' <summary>
+    ''' The mark in a comment that starts a new page at its line, and the words in a #Region line
+    ''' that open designer-generated code.
+    ''' </summary>
+    Private Const PageBreakTag As String = "<PageBreak>"
+    Private Const DesignerTag As String = "generated code"
+
+    Private mDocument As BelveNex.PrintPreview.S1PrintDocument
+    Private mMembers As SortedList
+    Private mIndex As IndexCache
+    Private mStyles As New Dictionary(Of BelveNex.PrintPreview.enFonts, C1.C1Preview.Style)
+    Private mBlankLines As Integer
+    Private mDesignerDepth As Integer
+    Private mRowCount As Integer
+
+    ''' <summary>
+    ''' Starts a project item: the document whose styles colour it, its members (the CodeElementInfo
+    ''' of clsProjectItemMembers by start line, or Nothing) and the index that collects them. Line
+    ''' numbers start again unless they never restart.
+    ''' </summary>
+    Protected Sub BeginRender(ByVal document As BelveNex.PrintPreview.S1PrintDocument, ByVal members As SortedList, ByVal index As IndexCache)
+        mDocument = document
+        mMembers = members
+        mIndex = index
+        mStyles.Clear()
+        mBlankLines = 1
+        mDesignerDepth = 0
+        mRowCount = 0
+        mRenderFlag = True
+        With AddInGlobals.ActiveSink.ConnectingLineOptions
+            mRenderSource.ConnectionLineFormat = If(.DrawConnectingLines, .ConnectingLineFormat.Amount.ToString(AddInGlobals.InvariantCulture) & " " & .ConnectingLineFormat.Color.R & "," & .ConnectingLineFormat.Color.G & "," & .ConnectingLineFormat.Color.B, "")
+        End With
+        If AddInGlobals.ActiveSink.ty.bvl <> AddInGlobals.StyleKind.Never OrElse Not mInitialized Then mCurrentLine = 0
+        mInitialized = False
+    End Sub
+
+    ''' <summary>
+    ''' Prints one parsed line as the settings say: designer-generated code and comments left out
+    ''' when they are off, runs of blank lines cut to one, a page break at a page-break tag, line
+    ''' numbers at their interval, dividers and index entries at members, the alternative line
+    ''' colour and the connecting line mark.
+    ''' </summary>
+    Protected Sub OutputLine(ByVal line As AddInGlobals.SourceLine, ByVal connection As BelveNex.PrintPreview.ConnectionKind)
+        With AddInGlobals.ActiveSink
+            If Not .Options.bui AndAlso IsDesignerCode(line) Then Return
+
+            Dim runs As New List(Of PrintState.FontRun)
+            Dim pageBreak As Boolean = False
+            For Each run As PrintState.FontRun In line.Runs
+                If run.Code = PrintState.CODE_COMMENT Then
+                    If .Options.bus AndAlso run.Text.IndexOf(PageBreakTag, StringComparison.OrdinalIgnoreCase) >= 0 Then pageBreak = True
+                    If Not .Options.buk Then Continue For
+                End If
+                runs.Add(run)
+            Next
+            Dim blank As Boolean = runs.All(Function(r) r.Text.Trim.Length = 0)
+            If blank AndAlso line.Text.Trim.Length > 0 Then Return
+            mBlankLines = If(blank, mBlankLines + 1, 0)
+            If blank AndAlso .Options.buq AndAlso mBlankLines > 1 Then Return
+
+            Dim element As Object = Nothing
+            If mMembers IsNot Nothing AndAlso mMembers.ContainsKey(line.Number) Then element = mMembers(line.Number)
+            If element IsNot Nothing AndAlso .ty.bvl = AddInGlobals.StyleKind.StartOfProcedure AndAlso IsProcedure(element) Then mCurrentLine = 0
+            mCurrentLine += 1
+            Dim number As Integer = If(.ty.bvl = AddInGlobals.StyleKind.StartOfProjectItem, line.Number, mCurrentLine)
+            Dim label As String = ""
+            If .ty.bvk AndAlso (number = 1 OrElse number Mod Math.Max(1, CInt(.ty.bvm)) = 0) Then label = CStr(number)
+
+            If Not mRenderSource.AddLine(line.Number, label) Then Return
+
+            If pageBreak Then
+                AddDivider(AddInGlobals.SortOrder.dlsPageBreak, Nothing)
+            ElseIf element IsNot Nothing Then
+                AddDivider(.BlockDividers(If(IsProcedure(element), 1, 2)).FirstKind, .BlockDividers(If(IsProcedure(element), 1, 2)).SecondKind)
+            End If
+            If element IsNot Nothing AndAlso .ts.btx AndAlso mIndex IsNot Nothing Then
+                mIndex.Add(CType(element, AddInGlobals.CodeElementInfo).ElementText, mRenderSource.Cells(mRenderSource.CurrentRowIndex, 0).RenderObject)
+            End If
+
+            mRowCount += 1
+            If .AlternativeLine.UseColors AndAlso mRowCount Mod 2 = 0 Then
+                mRenderSource.CurrentRow.Style.BackColor = Color.FromArgb(CInt(Math.Min(255, 255 * .AlternativeLine.AlphaBlend / 100)), .AlternativeLine.Color)
+            End If
+            If .ConnectingLineOptions.DrawConnectingLines AndAlso connection <> BelveNex.PrintPreview.ConnectionKind.None Then
+                mRenderSource.MarkConnection(connection)
+            End If
+
+            For Each run As PrintState.FontRun In runs
+                mRenderSource.AddSegment(run.Text, StyleOf(run))
+            Next
+        End With
+    End Sub
+
+    Private Sub AddDivider(ByVal kind As AddInGlobals.SortOrder, ByVal format As AddInGlobals.ShadeSettings)
+        If kind = AddInGlobals.SortOrder.dlsNone Then Return
+        Using divider As New BelveNex.PrintPreview.S1RenderDivider
+            If kind = AddInGlobals.SortOrder.dlsPageBreak Then
+                divider.Kind = BelveNex.PrintPreview.S1RenderDivider.DIVIDER_Kind.DIVIDER_NEW_PAGE
+            Else
+                divider.Kind = BelveNex.PrintPreview.S1RenderDivider.DIVIDER_Kind.DIVIDER_LINE
+                divider.LineColor = format.Color
+                divider.LineThickness = format.Amount
+            End If
+            mRenderSource.AddDivider(divider)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' True for a procedure (function, property, event, delegate); classes and other types give
+    ''' False.
+    ''' </summary>
+    Private Shared Function IsProcedure(ByVal element As Object) As Boolean
+        Select Case CType(element, AddInGlobals.CodeElementInfo).ElementKind
+            Case EnvDTE.vsCMElement.vsCMElementFunction, EnvDTE.vsCMElement.vsCMElementProperty, EnvDTE.vsCMElement.vsCMElementEvent, EnvDTE.vsCMElement.vsCMElementDelegate
+                Return True
+        End Select
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Tracks #Region lines: from a region whose name holds DesignerTag to its #End Region every
+    ''' line is designer-generated code.
+    ''' </summary>
+    Private Function IsDesignerCode(ByVal line As AddInGlobals.SourceLine) As Boolean
+        Dim directive As String = line.Text.Trim.Replace(" ", "").ToLowerInvariant
+        If directive.StartsWith("#region", StringComparison.Ordinal) Then
+            If mDesignerDepth > 0 OrElse line.Text.IndexOf(DesignerTag, StringComparison.OrdinalIgnoreCase) >= 0 Then mDesignerDepth += 1
+        ElseIf mDesignerDepth > 0 AndAlso (directive.StartsWith("#endregion", StringComparison.Ordinal)) Then
+            mDesignerDepth -= 1
+            Return True
+        End If
+        Return mDesignerDepth > 0
+    End Function
+
+    ''' <summary>
+    ''' The style of a run of a code language: its TOKEN_ style by kind, the source code style for
+    ''' plain text.
+    ''' </summary>
+    Protected Overridable Function StyleOf(ByVal run As PrintState.FontRun) As C1.C1Preview.Style
+        Select Case run.Code
+            Case PrintState.CODE_KEYWORD
+                Return GetStyle(BelveNex.PrintPreview.enFonts.TOKEN_Keyword)
+            Case PrintState.CODE_COMMENT
+                Return GetStyle(BelveNex.PrintPreview.enFonts.TOKEN_Comment)
+            Case PrintState.CODE_STRING
+                Return GetStyle(BelveNex.PrintPreview.enFonts.TOKEN_String)
+            Case PrintState.CODE_NUMBER
+                Return GetStyle(BelveNex.PrintPreview.enFonts.TOKEN_Number)
+            Case PrintState.CODE_IDENTIFIER
+                Return GetStyle(BelveNex.PrintPreview.enFonts.TOKEN_Identifier)
+            Case PrintState.CODE_OPERATOR
+                Return GetStyle(BelveNex.PrintPreview.enFonts.TOKEN_Operator)
+            Case PrintState.CODE_PREPROCESSOR
+                Return GetStyle(BelveNex.PrintPreview.enFonts.TOKEN_Preprocessor)
+            Case PrintState.CODE_TYPE
+                Return GetStyle(BelveNex.PrintPreview.enFonts.TOKEN_Type)
+        End Select
+        Return GetStyle(BelveNex.PrintPreview.enFonts.TOKEN_Source_Code)
+    End Function
+
+    ''' <summary>
+    ''' The document's style for a font id, looked up once per project item.
+    ''' </summary>
+    Protected Function GetStyle(ByVal id As BelveNex.PrintPreview.enFonts) As C1.C1Preview.Style
+        If Not mStyles.ContainsKey(id) Then mStyles(id) = mDocument.getStyle(id)
+        Return mStyles(id)
+    End Function
+
+    ''' <summary>
+    ''' Ends the project item's rendering and lets go of its document, members and styles.
+    ''' </summary>
+    Protected Sub EndRender()
+        mRenderFlag = False
+        mStyles.Clear()
+        mMembers = Nothing
+        mDocument = Nothing
+    End Sub
+
 End Class
 End Namespace

@@ -75,6 +75,7 @@ Partial Friend Class SqlRenderer
         pCollectionOfStyleHandles = New SortedList
 
         pSourceCode = sourceCode
+        pExportSheet = cache
 
         pConnected = False
         ' Starting unreset with no handler connected means the first render must draw the main

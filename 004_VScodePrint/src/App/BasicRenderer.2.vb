@@ -1,0 +1,37 @@
+Imports BelveNex.PrintPreview
+
+Namespace App
+Partial Friend Class BasicRenderer
+
+    ''' <summary>
+    ''' Renders a project item's lines (Visual Basic) into the source listing with the document's
+    ''' styles. members holds the item's CodeElementInfo by start line (clsProjectItemMembers'
+    ''' ElementsByLine), or Nothing.
+    ''' </summary>
+    Friend Sub Render(ByVal document As S1PrintDocument, ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage, ByVal members As SortedList)
+        mParser.Load(lines, language)
+        mParser.Detail = True
+        Owner = mParser.Rules.Settings
+        mAnalyser.Initialize()
+        mLineCount = lines.Length
+        BeginRender(document, members, mRenderTransform)
+        Do Until mParser.AtEnd
+            mColorLine = mParser.ParseLine()
+            OutputLine(mColorLine, mAnalyser.Analyse(mColorLine))
+        Loop
+        EndRender()
+    End Sub
+
+    Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
+        If Not mDisposedValue Then
+            If disposing Then
+                mAnalyser.Dispose()
+                mOutputCode.Clear()
+                mLineStarts.Clear()
+                mColorLine = Nothing
+            End If
+        End If
+        mDisposedValue = True
+    End Sub
+End Class
+End Namespace
