@@ -101,7 +101,8 @@ Namespace App
         ''' The folder the extension is installed in.
         ''' </summary>
         Friend Function InstallFolder() As String
-            Return Path.GetDirectoryName(GetType(AddInGlobals).Assembly.Location)
+            ' CodeBase names the original file even where the assembly runs from a shadow copy.
+            Return Path.GetDirectoryName(New Uri(GetType(AddInGlobals).Assembly.CodeBase).LocalPath)
         End Function
 
         ''' <summary>
