@@ -152,4 +152,40 @@ Public Class ParserTests
         Assert.Equal("Face0:< Face1:Grid Face23:xmlns:x Face3:= Face7:""u"" Face18:x:Name Face3:= Face7:""g"" Face32:Grid.Row Face3:= Face8:""{Binding R}"" Face0:/>",
                      Kinds(state.ParseMarkup("<Grid xmlns:x=""u"" x:Name=""g"" Grid.Row=""{Binding R}""/>")))
     End Sub
+    <Fact>
+    Public Sub SupportedTypesMapExtensionsToLanguages()
+        Dim types As New VScodePrint.clsSupportedFileType
+        types.LoadSupportedTypes()
+        Assert.Equal(Lang.BASIC, types.GetLanguageByExtension(".vb"))
+        Assert.Equal(Lang.Cpp, types.GetLanguageByExtension(".H"))
+        Assert.Equal(Lang.XML, types.GetLanguageByExtension(".xsd"))
+        Assert.Equal(Lang.UNKNOWN, types.GetLanguageByExtension(".exe"))
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionsOpenAndCloseAtBlocks()
+        Dim analyser As New ConnectionAnalyser
+        Dim vb = Parse(Lang.BASIC, "Public Sub Go()", "If x Then y = 1", "If x Then", "End If", "Exit Sub", "End Sub", "End")
+        Assert.Equal({BelveNex.PrintPreview.ConnectionKind.Open, BelveNex.PrintPreview.ConnectionKind.None, BelveNex.PrintPreview.ConnectionKind.Open,
+                      BelveNex.PrintPreview.ConnectionKind.Close, BelveNex.PrintPreview.ConnectionKind.None, BelveNex.PrintPreview.ConnectionKind.Close,
+                      BelveNex.PrintPreview.ConnectionKind.None}, vb.Select(Function(l) analyser.Analyse(l)).ToArray)
+        Dim parser As New SharpParser
+        parser.Load(New String() {"class A", "{", "  void F() { }", "}"}, Lang.CSHARP)
+        Dim kinds As New List(Of BelveNex.PrintPreview.ConnectionKind)
+        Do Until parser.AtEnd
+            kinds.Add(analyser.Analyse(parser.ParseLine()))
+        Loop
+        Assert.Equal({BelveNex.PrintPreview.ConnectionKind.None, BelveNex.PrintPreview.ConnectionKind.Open, BelveNex.PrintPreview.ConnectionKind.None,
+                      BelveNex.PrintPreview.ConnectionKind.Close}, kinds.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub IndexEntriesGatherOccurrencesInTermOrder()
+        Dim index As New IndexCache
+        index.Add("Run", New C1.C1Preview.RenderText("1"))
+        index.Add("apply", New C1.C1Preview.RenderText("2"))
+        index.Add("Run", New C1.C1Preview.RenderText("3"))
+        Assert.Equal({"apply", "Run"}, index.Entries.Select(Function(e) e.Text).ToArray)
+        Assert.Equal(2, index.Entries(1).Occurrences.Count)
+    End Sub
 End Class

@@ -57,4 +57,33 @@ Partial Friend Class TextRenderer
         End If
     End Sub
 End Class
+Partial Friend Class ExceptionLogger
+
+    ''' <summary>
+    ''' Appends the time, the text and the exception to the log stream, or to the trace when the
+    ''' stream could not be opened.
+    ''' </summary>
+    Friend Sub WriteErr(ByVal ex As Exception, ByVal text As String)
+        Dim entry As String = String.Format("{0} {1}: {2}{3}", Now, text, ex, Environment.NewLine)
+        If mStream Is Nothing Then
+            Trace.WriteLine(entry)
+            Return
+        End If
+        Dim bytes() As Byte = System.Text.Encoding.UTF8.GetBytes(entry)
+        mStream.Seek(0, System.IO.SeekOrigin.End)
+        mStream.Write(bytes, 0, bytes.Length)
+        mStream.Flush()
+    End Sub
+
+    ''' <summary>
+    ''' The log's name from its prefix and the time, without characters a file name cannot hold.
+    ''' </summary>
+    Private Shared Function CreateSafeFileName() As String
+        Dim name As String = pExceptionHandlerfile & Now.ToString("yyyyMMdd_HHmmss", AddInGlobals.InvariantCulture)
+        For Each c As Char In System.IO.Path.GetInvalidFileNameChars
+            name = name.Replace(c, "_"c)
+        Next
+        Return name
+    End Function
+End Class
 End Namespace
