@@ -1,0 +1,49 @@
+Imports App
+Imports VScodePrint
+Imports Xunit
+
+''' <summary>
+''' The translation of captions and texts through ResourceDocuments (AddInGlobals.ActiveHandler)
+''' and the language documents that it loads from the assembly.
+''' </summary>
+Public Class ResourceDocumentsTests
+
+    <Fact>
+    Public Sub MenuCaptionIsTakenFromTheLanguageDocument()
+        ' Commands.SampleBeforeQueryStatus: the Options entry.
+        Assert.Equal("Options...", New ResourceDocuments().Translate(StringTable.GetString(1989)))
+    End Sub
+
+    <Fact>
+    Public Sub UnknownTextIsShownAsItIs()
+        Dim handler As New ResourceDocuments()
+        Assert.Equal(StringTable.GetString(1462), handler.Translate(StringTable.GetString(1462)))
+        Assert.Equal(StringTable.GetString(62888), handler.Translate(AddInGlobals.CommandCode.eMessage, StringTable.GetString(62888)))
+    End Sub
+
+    <Fact>
+    Public Sub CommandCodeTextFallsBackToTheGeneralTexts()
+        Assert.Equal("About VScodePrint...", New ResourceDocuments().Translate(AddInGlobals.CommandCode.eCaption, StringTable.GetString(2043)))
+    End Sub
+
+    <Fact>
+    Public Sub SelectedLanguageLoadsItsDocument()
+        Dim culture As New clsCulture()
+        culture.SelectLanguage()
+        Dim handler As New ResourceDocuments()
+        Assert.False(handler.Loaded)
+        Assert.True(handler.LoadLanguage(culture.UiLanguage, False))
+        Assert.True(handler.Loaded)
+        Assert.Equal("En", handler.Culture)
+        Assert.Equal("En", handler.CultureDocument.DocumentElement.GetAttribute("Code"))
+    End Sub
+
+    <Fact>
+    Public Sub UnlistedLanguageGetsTheDefaultDocument()
+        Dim handler As New ResourceDocuments()
+        Assert.True(handler.LoadLanguage("De", False))
+        Assert.Equal("En", handler.Culture)
+        Assert.Equal("Options...", handler.Translate(StringTable.GetString(1989)))
+    End Sub
+
+End Class
