@@ -19,5 +19,23 @@ Namespace App
         Private mMemberTree As wpfTreeview
 
         Private mAnchor As C1.C1Preview.C1Anchor = Nothing
+
+        ''' <summary>
+        ''' Starts the contents in the document: its caption, then the list.
+        ''' </summary>
+        Friend Sub New(ByVal document As S1PrintDocument)
+            mDocument = document
+            mAnchor = New C1.C1Preview.C1Anchor(msCaption)
+            mDocument.Body.Children.Add(New RenderText(msCaption, mDocument.getStyle(enFonts.TOKEN_Page_Header)))
+            mToc = New C1.C1Preview.RenderToc
+            mDocument.Body.Children.Add(mToc)
+        End Sub
+
+        ''' <summary>
+        ''' A line of the contents: text, the page its target starts on, indented by level.
+        ''' </summary>
+        Friend Sub AddEntry(ByVal text As String, ByVal target As RenderObject, ByVal level As Integer)
+            mToc.AddItem(text, target, level)
+        End Sub
     End Class
 End Namespace
