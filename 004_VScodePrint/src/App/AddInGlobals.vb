@@ -226,6 +226,17 @@ Namespace App
         Friend Sub RefreshUi()
             System.Windows.Forms.Application.DoEvents()
         End Sub
+
+        ''' <summary>
+        ''' Makes sure the translator holds the documents of the UI language before texts are
+        ''' translated.
+        ''' </summary>
+        Friend Sub SetIniTranslationKeys()
+            If ActiveHandler Is Nothing Then ActiveHandler = New ResourceDocuments
+            If Not ActiveHandler.Loaded Then
+                ActiveHandler.LoadLanguage(If(CurrentCulture Is Nothing, "", CurrentCulture.UiLanguage), False)
+            End If
+        End Sub
 #End Region
 
 #Region " Messages and errors "
@@ -261,10 +272,17 @@ Namespace App
         End Sub
 
         ''' <summary>
-        ''' Logs the error and offers to report it by mail.
+        ''' Logs the error and offers to report it by mail, once per session; after a report was
+        ''' sent the error is shown in a message box.
         ''' </summary>
         Friend Sub MsgBoxMail(ByVal ex As Exception, ByVal source As String)
-            ShowMessage(ex, source)
+            If IsReady Then
+                ShowMessage(ex, source)
+            Else
+                HandleExceptionSilently(ex, source)
+                Dim reportWindow As New VScodePrint.ErrorReportWindow
+                reportWindow.ShowError(ex, source)
+            End If
         End Sub
 #End Region
 
@@ -647,7 +665,7 @@ Namespace App
         ''' outline pane width.
         ''' </summary>
         Friend Class ZoomState
-            Friend PreviewZoomMode As Integer = 0
+            Friend PreviewZoomMode As C1.Win.C1Preview.ZoomModeEnum = C1.Win.C1Preview.ZoomModeEnum.PageWidth
             Friend PreviewZoomFactor As Double = 1
             Friend PreviewWindowPosition As String = ""
             Friend PreviewOutlineTabWidth As Integer = 0
