@@ -40,7 +40,7 @@ Partial Friend Class ConnectionAnalyser
         For I As Integer = 0 To line.Runs.Count - 1
             Dim run As PrintState.FontRun = line.Runs(I)
             Select Case run.Code
-                Case PrintState.CODE_OPERATOR
+                Case PrintState.CODE_OPERATOR, PrintState.CODE_PLAIN
                     If run.Text = "{" Then balance += 1
                     If run.Text = "}" Then balance -= 1
                 Case PrintState.CODE_TAG
@@ -63,7 +63,8 @@ Partial Friend Class ConnectionAnalyser
         Dim first As PrintState.FontRun = line.Runs.FirstOrDefault(Function(r) r.Text.Trim.Length > 0)
         Dim sql As Boolean = first.Weight = PrintState.WeightOf(AddInGlobals.SourceLanguage.SQL)
         If (sql OrElse first.Weight = PrintState.WeightOf(AddInGlobals.SourceLanguage.BASIC)) AndAlso first.Code = PrintState.CODE_KEYWORD AndAlso Not words.Intersect(SkipWords).Any Then
-            balance += KeywordBalance(words.SkipWhile(Function(w) Modifiers.Contains(w)).ToList, sql)
+            Dim last As PrintState.FontRun = line.Runs.LastOrDefault(Function(r) r.Code <> PrintState.CODE_COMMENT AndAlso r.Text.Trim.Length > 0)
+            balance += KeywordBalance(words.SkipWhile(Function(w) Modifiers.Contains(w)).ToList, sql, String.Compare(last.Text, "Then", True) = 0)
         End If
 
         If balance > 0 Then
@@ -82,13 +83,13 @@ Partial Friend Class ConnectionAnalyser
     ''' +1 when the line's first keyword after the modifiers opens a block (If only when the line
     ''' ends in Then), -1 for End with a keyword, Next, Loop or Wend, and in SQL for END.
     ''' </summary>
-    Private Shared Function KeywordBalance(ByVal words As List(Of String), ByVal sql As Boolean) As Integer
+    Private Shared Function KeywordBalance(ByVal words As List(Of String), ByVal sql As Boolean, ByVal endsInThen As Boolean) As Integer
         If words.Count = 0 Then Return 0
         Dim first As String = words(0)
         If first = "END" Then Return If(words.Count > 1 OrElse sql, -1, 0)
         If CloseWords.Contains(first) Then Return -1
         If Not BlockWords.Contains(first) Then Return 0
-        If first = "IF" AndAlso words.Last <> "THEN" Then Return 0
+        If first = "IF" AndAlso Not endsInThen Then Return 0
         Return 1
     End Function
 
