@@ -4,7 +4,7 @@ Namespace PrintPreviewExample
 ''' <summary>
 ''' Prints a source file the way VScodePrint does: PrintPreview.exe source-file export-folder.
 ''' The file becomes an S1PrintDocument (styles from clsFonts, page header and footer, its lines
-''' in an S1RenderSourceCode, comments coloured), is shown in an S1PrintPreviewControl, exported
+''' in an S1RenderSourceCode, comments coloured, #Region blocks as outlines), is shown in an S1PrintPreviewControl, exported
 ''' to the folder as one image per page, and the window then closes.
 ''' </summary>
 Module Program
@@ -64,12 +64,13 @@ Module Program
         doc.Fonts = ExampleFonts()
         doc.SetPageHeaderFooter(IO.Path.GetFileName(sourceFile) & "||" & Date.Today.ToShortDateString(), "||Page (PageNo) of (PageCount)", 1, False, False)
 
+        Dim lines As String() = IO.File.ReadAllLines(sourceFile)
         Dim area As New S1RenderArea(doc)
-        Dim listing As New S1RenderSourceCode(area)
+        Dim listing As New S1RenderSourceCode(area) With {.OutlinesByStartLineNumber = RegionOutlines(lines)}
         Dim codeStyle = doc.getStyle(enFonts.TOKEN_Source_Code)
         Dim commentStyle = doc.getStyle(enFonts.TOKEN_Comment)
         Dim lineNumber As Integer = 0
-        For Each line As String In IO.File.ReadAllLines(sourceFile)
+        For Each line As String In lines
             lineNumber += 1
             If Not listing.AddLine(lineNumber) Then Continue For
             line = line.Replace(vbTab, "    ")
@@ -80,6 +81,23 @@ Module Program
         area.Children.Add(listing)
         doc.Body.Children.Add(area)
         Return doc
+    End Function
+
+    ''' <summary>
+    ''' The #Region blocks as outlines by start line, as the editor's outlining would give them.
+    ''' </summary>
+    Private Function RegionOutlines(ByVal lines As String()) As SortedList
+        Dim outlines As New SortedList
+        Dim open As New Stack(Of Integer)
+        For i As Integer = 0 To lines.Length - 1
+            Dim text As String = lines(i).Trim().ToLowerInvariant()
+            If text.StartsWith("#region") Then open.Push(i + 1)
+            If text.StartsWith("#end region") AndAlso open.Count > 0 Then
+                Dim start As Integer = open.Pop()
+                outlines.Add(start, New BelveNex.Outlines.Outline(start, 0, i + 1, 0, True, False, ""))
+            End If
+        Next
+        Return outlines
     End Function
 
     ''' <summary>

@@ -243,7 +243,7 @@ namespace C1.C1Preview
                     p.Y = p.Top;
                 };
                 p.StartPage();
-                foreach (RenderObject ro in Body.Children.List.ToArray()) ro.PlaceAndBreak(p, 0, cw, f => f.Page.Fragments.Add(f));
+                foreach (RenderObject ro in Body.Children.List.ToArray()) ro.Place(p, 0, cw, f => f.Page.Fragments.Add(f));
             }
             finally
             {

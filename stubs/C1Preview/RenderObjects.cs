@@ -154,6 +154,7 @@ namespace C1.C1Preview
         internal RenderTableFragment(RenderTable table, Page page) : base(table, page) { }
         public new RenderTable RenderObject => (RenderTable)base.RenderObject;
         internal int HeaderRows, FooterRows;
+        internal object Rows;
         public int RowCount => Count;
         public int TopHeaderRowCount => HeaderRows;
         public int BottomFooterRowCount => FooterRows;
@@ -172,8 +173,6 @@ namespace C1.C1Preview
 
         public Style Style { get; }
         public object UserData { get; set; }
-        /// <summary>Page: what follows this object starts on a new page.</summary>
-        public BreakEnum BreakAfter { get; set; }
         public RenderObject Parent { get; internal set; }
         public TableCell TableCell { get; internal set; }
         public List<RenderFragment> Fragments { get; } = new List<RenderFragment>();
@@ -264,12 +263,6 @@ namespace C1.C1Preview
             if (h > p.Remaining && !p.AtTop) p.Break();
             attach(NewFragment(p, dx, width, h));
             p.Y += h;
-        }
-
-        internal void PlaceAndBreak(Paginator p, double dx, double width, Action<RenderFragment> attach)
-        {
-            Place(p, dx, width, attach);
-            if (BreakAfter == BreakEnum.Page) p.Break();
         }
 
         internal void DrawFragment(RenderFragment f, DrawContext dc)
@@ -590,7 +583,7 @@ namespace C1.C1Preview
                 area.H = Math.Max(area.H, f.Y + f.H + f.RenderObject.SpacingEdges.B + i.B - area.Y);
             };
             p.Y += s.T + i.T;
-            foreach (RenderObject c in Children.List.ToArray()) c.PlaceAndBreak(p, dx + s.L + i.L, width - s.H - i.H, attachChild);
+            foreach (RenderObject c in Children.List.ToArray()) c.Place(p, dx + s.L + i.L, width - s.H - i.H, attachChild);
             p.Y += i.B + s.B;
         }
     }

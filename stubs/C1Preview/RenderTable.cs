@@ -64,6 +64,8 @@ namespace C1.C1Preview
         internal TableRow(RenderTable table) { Table = table; }
         public Style Style { get; } = new Style();
         public SplitBehaviorEnum SplitBehavior { get; set; } = SplitBehaviorEnum.SplitIfLarge;
+        /// <summary>Page: the row starts a new page.</summary>
+        public BreakEnum BreakBefore { get; set; }
     }
 
     public class TableCol
@@ -280,8 +282,9 @@ namespace C1.C1Preview
                 if (first && top + fixedH + (body.Count > 0 ? rh[body[0]] : 0) > p.Remaining && !p.AtTop) p.Break();
                 double y = top + fixedH;
                 int start = next;
-                while (next < body.Count && (y + rh[body[next]] <= p.Remaining || next == start && p.AtTop)) y += rh[body[next++]];
-                if (next == start && next < body.Count) { p.Break(); continue; }
+                while (next < body.Count && (y + rh[body[next]] <= p.Remaining || next == start && p.AtTop)
+                       && (next == start || Rows.List[body[next]].BreakBefore != BreakEnum.Page)) y += rh[body[next++]];
+                if (next == start && next < body.Count || first && next > 0 && Rows.List[body[start]].BreakBefore == BreakEnum.Page && !p.AtTop) { next = start; p.Break(); continue; }
                 bool last = next >= body.Count;
                 if (last) y += i.B + s.B;
                 var rows = new List<int>(heads);
@@ -310,7 +313,14 @@ namespace C1.C1Preview
             f.Data = boxes;
             var top = new Dictionary<int, double>();
             double y = y0;
-            foreach (int r in rows) { top[r] = y; y += rh[r]; }
+            var rowBoxes = new List<KeyValuePair<TableRow, System.Drawing.RectangleF>>();
+            f.Rows = rowBoxes;
+            foreach (int r in rows)
+            {
+                top[r] = y;
+                rowBoxes.Add(new KeyValuePair<TableRow, System.Drawing.RectangleF>(Rows.List[r], new System.Drawing.RectangleF((float)x0, (float)y, (float)Span(cw, 0, cw.Length), (float)rh[r])));
+                y += rh[r];
+            }
             int firstRow = rows.Count > f.HeaderRows ? rows[f.HeaderRows] : -1;
             for (int r = 0; r < Rows.Count; r++)
                 foreach (TableCell c in Rows.List[r].Cells.Values)
@@ -343,9 +353,22 @@ namespace C1.C1Preview
                 }
         }
 
-        /// <summary>Cell boxes: their background colours; the contents draw themselves.</summary>
+        /// <summary>Row backgrounds and lines, cell backgrounds; the contents draw themselves.</summary>
         internal override void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width)
         {
+            foreach (var row in (List<KeyValuePair<TableRow, System.Drawing.RectangleF>>)((RenderTableFragment)f).Rows)
+            {
+                System.Drawing.RectangleF r = row.Value;
+                Style st = row.Key.Style;
+                if (st.BackColor.A > 0)
+                    using (var b = new System.Drawing.SolidBrush(dc.C(st.BackColor))) dc.G.FillRectangle(b, dc.Rect(r.X, r.Y, r.Width, r.Height));
+                foreach (LineDef line in new[] { st.Borders.Top, st.Borders.Bottom })
+                {
+                    if (line == null) continue;
+                    float ly = dc.PY(line == st.Borders.Top ? r.Top : r.Bottom);
+                    using (var pen = new System.Drawing.Pen(dc.C(line.Color), Math.Max(1f, dc.LY(Tw(line.Width))))) dc.G.DrawLine(pen, dc.PX(r.Left), ly, dc.PX(r.Right), ly);
+                }
+            }
             foreach (var box in (List<KeyValuePair<TableCell, System.Drawing.RectangleF>>)f.Data)
                 foreach (Style st in new[] { box.Key.CellStyle, box.Key.Style })
                 {

@@ -136,6 +136,7 @@ Public Class PrintPreviewTests
             If listing.AddLine(n) Then
                 printed.Add(n)
                 listing.AddSegment("line " & n, doc.getStyle(enFonts.TOKEN_Comment))
+                If n = 9 Then listing.AddDivider(New S1RenderDivider With {.Kind = S1RenderDivider.DIVIDER_Kind.DIVIDER_NEW_PAGE})
             End If
         Next
         Assert.Equal({1, 2, 3, 4, 5, 9, 10}, printed.ToArray())
@@ -152,10 +153,13 @@ Public Class PrintPreviewTests
         Dim withCode As New S1RenderSourceCode(area) With {.OutlinesByStartLineNumber = outlines, .OutputCodeInClosedOutlines = True}
         Assert.True(Enumerable.Range(1, 10).All(Function(n) withCode.AddLine(n)))
 
+        ' Line 9 starts a new page, under the repeated header row.
         area.Children.Add(listing)
         doc.Body.Children.Add(area)
         doc.Generate()
-        Assert.Equal(1, doc.Pages.Count)
+        Assert.Equal(2, doc.Pages.Count)
+        Assert.Equal(2, listing.Fragments.Count)
+        Assert.Equal(1, CType(listing.Fragments(1), RenderTableFragment).TopHeaderRowCount)
     End Sub
 
     <Fact>

@@ -5,7 +5,7 @@ Imports BelveNex.Outlines
 Namespace BelveNex.PrintPreview
 ''' <summary>
 ''' The listing of one source file: a table with one row per printed line holding the line
-''' number, the outline mark, four connection-line columns, the code as coloured segments and a
+''' label, the outline mark, four connection-line columns, the code as coloured segments and a
 ''' continuation marker for wrapped lines. The first and the last row repeat at the top and the
 ''' bottom of every page and letter the connection lines that run on over the page break. A
 ''' collapsed outline prints its banner instead of its code unless OutputCodeInClosedOutlines.
@@ -171,19 +171,16 @@ Public Class S1RenderSourceCode
     End Sub
 
     ''' <summary>
-    ''' How this listing ends: nothing, a line under it, or a new page after it; a line while a
-    ''' line is current goes above that line.
+    ''' Divides the listing before the current line: with a line over it, or by starting it on a
+    ''' new page.
     ''' </summary>
     Public Sub AddDivider(ByVal Divider As S1RenderDivider)
+        If CurrentRowIndex < 1 Then Return
         Select Case Divider.Kind
             Case S1RenderDivider.DIVIDER_Kind.DIVIDER_LINE
-                If m_Line IsNot Nothing Then
-                    Me.CurrentRow.Style.Borders.Top = New LineDef(New Unit(Divider.LineThickness, UnitTypeEnum.Point), Divider.LineColor)
-                Else
-                    Me.Style.Borders.Bottom = New LineDef(New Unit(Divider.LineThickness, UnitTypeEnum.Point), Divider.LineColor)
-                End If
+                Me.CurrentRow.Style.Borders.Top = New LineDef(New Unit(Divider.LineThickness, UnitTypeEnum.Point), Divider.LineColor)
             Case S1RenderDivider.DIVIDER_Kind.DIVIDER_NEW_PAGE
-                Me.BreakAfter = BreakEnum.Page
+                Me.CurrentRow.BreakBefore = BreakEnum.Page
         End Select
     End Sub
 
