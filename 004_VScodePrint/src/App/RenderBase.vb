@@ -204,7 +204,9 @@ Friend Class RenderBase
 
             mRowCount += 1
             If .AlternativeLine.UseColors AndAlso mRowCount Mod 2 = 0 Then
-                mRenderSource.CurrentRow.Style.BackColor = Color.FromArgb(CInt(Math.Min(255, 255 * .AlternativeLine.AlphaBlend / 100)), .AlternativeLine.Color)
+                For Column As Integer = 0 To mRenderSource.Cols.Count - 1
+                    mRenderSource.CellBackColor(Column, Color.FromArgb(CInt(Math.Min(255, 255 * .AlternativeLine.AlphaBlend / 100)), .AlternativeLine.Color))
+                Next
             End If
             If .ConnectingLineOptions.DrawConnectingLines AndAlso connection <> BelveNex.PrintPreview.ConnectionKind.None Then
                 mRenderSource.MarkConnection(connection)
