@@ -1,6 +1,9 @@
 Imports BelveNex.PrintPreview
 Imports System.Drawing
 Imports Microsoft.VisualStudio.Shell
+Imports System.ComponentModel
+Imports System.Reflection
+Imports System.Xml
 
 Namespace App
 Partial Friend Class PrintOptions
@@ -28,34 +31,64 @@ Partial Friend Class PrintOptions
     Friend _headerText As String
     Friend _footerText As String
     Friend _orientation As AddInGlobals.ShadeSettings
-    Friend _pageSize As AddInGlobals.CodeFileInfo
+    Friend Bitmaps As AddInGlobals.CodeFileInfo
     Friend _margins As AddInGlobals.LineState
-    Friend _headerStyle As AddInGlobals.FlagText
-    Friend _footerItems() As AddInGlobals.PairInfo
-    Friend _lineNumbering As AddInGlobals.NamedFlag
-    Friend _wrapping As AddInGlobals.CountFlags
-    Friend _colouring As AddInGlobals.ToggleInfo
+    Friend PrintOptions As AddInGlobals.FlagText
+    Friend BlockDividers() As AddInGlobals.PairInfo
+    Friend ty As AddInGlobals.NamedFlag
+    Friend Options As AddInGlobals.CountFlags
+    Friend ConnectingLineOptions As AddInGlobals.ToggleInfo
     Friend _fontName As String
-    Friend _fonts As clsFonts = New clsFonts
-    Friend _spacing As AddInGlobals.PrintFlags
-    Friend _tabs As AddInGlobals.RangeAndSet
-    Friend _borders As AddInGlobals.PrintSettings
-    Friend _shading As AddInGlobals.FontFlagAmount
-    Friend _watermark As AddInGlobals.PageSetup
-    Friend _headers As AddInGlobals.ZoomState
-    Friend _footers As AddInGlobals.SingleText
-    Friend _columns As AddInGlobals.NameHolder
-    Friend _zoom As AddInGlobals.FileSpec
-    Friend _bookmarks As AddInGlobals.FourFlags
-    Friend _outline As AddInGlobals.LevelAndKind
-    Friend _exportSettings As AddInGlobals.OptionalText
-    Friend _preview As AddInGlobals.FlagPair
-    Friend _extras As Hashtable = New Hashtable
+    Friend CodeDisplayOptions As clsFonts = New clsFonts
+    Friend PrintConfiguration As AddInGlobals.PrintFlags
+    Friend HeaderFooter As AddInGlobals.RangeAndSet
+    Friend TaskList As AddInGlobals.PrintSettings
+    Friend AlternativeLine As AddInGlobals.FontFlagAmount
+    Friend PageSetup As AddInGlobals.PageSetup
+    Friend WindowSpecificSettings As AddInGlobals.ZoomState
+    Friend PrinterSetup As AddInGlobals.SingleText
+    Friend Watermark As AddInGlobals.NameHolder
+    Friend UserData As AddInGlobals.FileSpec
+    Friend TableOfContents As AddInGlobals.FourFlags
+    Friend ts As AddInGlobals.LevelAndKind
+    Friend ExportOptions As AddInGlobals.OptionalText
+    Friend General As AddInGlobals.FlagPair
+    Friend PaperSizeCache As Hashtable = New Hashtable
     Friend _useColour As Boolean = False
     Friend _printedAt As DateTime
+    Friend ExcludeFoldersAndFiles As String = ""
+    Friend AdditionalFileTypes As String = ""
+    ''' <summary>
+    ''' The attributes that a font item element holds; the element name is its FontFor.
+    ''' </summary>
+    Private Shared ReadOnly _fontAttributes() As String = {"ID", "DisplayName", "Name", "Size", "Foreground", "Background", "Bold", "Italic", "Underline", "isCodeFont", "AllowColorMaintenance", "ShowDisabled"}
 
+    ''' <summary>
+    ''' Starts with the shipped defaults, then reads the user's settings file over them.
+    ''' </summary>
     Public Sub New()
         _useColour = False
+        Bitmaps = New AddInGlobals.CodeFileInfo
+        PrintOptions = New AddInGlobals.FlagText
+        BlockDividers = New AddInGlobals.PairInfo() {New AddInGlobals.PairInfo, New AddInGlobals.PairInfo, New AddInGlobals.PairInfo}
+        ty = New AddInGlobals.NamedFlag
+        Options = New AddInGlobals.CountFlags
+        ConnectingLineOptions = New AddInGlobals.ToggleInfo
+        PrintConfiguration = New AddInGlobals.PrintFlags
+        HeaderFooter = New AddInGlobals.RangeAndSet
+        TaskList = New AddInGlobals.PrintSettings
+        AlternativeLine = New AddInGlobals.FontFlagAmount
+        PageSetup = New AddInGlobals.PageSetup
+        WindowSpecificSettings = New AddInGlobals.ZoomState
+        PrinterSetup = New AddInGlobals.SingleText
+        Watermark = New AddInGlobals.NameHolder
+        UserData = New AddInGlobals.FileSpec
+        TableOfContents = New AddInGlobals.FourFlags
+        ts = New AddInGlobals.LevelAndKind
+        ExportOptions = New AddInGlobals.OptionalText
+        General = New AddInGlobals.FlagPair
+        LoadSettings(AddInGlobals.DefaultOptionFile())
+        LoadSettings(AddInGlobals.SettingsFile())
     End Sub
 
     Friend Property LineSpacing() As Integer
@@ -238,6 +271,208 @@ Partial Friend Class PrintOptions
         End Set
     End Property
 
+#Region " Settings file "
+
+    ''' <summary>
+    ''' Run when the package loads: reads the settings file, or the defaults when there is none or
+    ''' it cannot be read, and then writes the settings file from them. False when neither reads.
+    ''' </summary>
+    Friend Function Verify() As Boolean
+        If LoadSettings(AddInGlobals.SettingsFile()) Then Return True
+        If Not LoadSettings(AddInGlobals.DefaultOptionFile()) Then Return False
+        Return SaveSettings("Verify")
+    End Function
+
+    ''' <summary>
+    ''' Starts a run over the whole solution; a command sets another scope after this.
+    ''' </summary>
+    Friend Sub Reset()
+        PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION
+    End Sub
+
+    ''' <summary>
+    ''' Adds the project file to the host's open solution unless it is already there. False when
+    ''' the file does not exist or the host refuses it.
+    ''' </summary>
+    Friend Function OpenProject(ByVal projectFile As String) As Boolean
+        Try
+            If Not IO.File.Exists(projectFile) Then Return False
+            For Each project As EnvDTE.Project In AddInGlobals.HostDte.Solution.Projects
+                If String.Equals(project.FullName, projectFile, StringComparison.OrdinalIgnoreCase) Then Return True
+            Next
+            AddInGlobals.HostDte.Solution.AddFromFile(projectFile, False)
+            Return True
+        Catch ex As Exception
+            AddInGlobals.HandleExceptionSilently(ex, cls_colorizesource)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Writes every settings group to fileName, or to the settings file when it is "". The tag
+    ''' names the occasion in the log. With showErrors a failure is shown, otherwise only logged.
+    ''' </summary>
+    Friend Function SaveSettings(ByVal tag As String, Optional ByVal fileName As String = "", Optional ByVal showErrors As Boolean = False) As Boolean
+        Try
+            If fileName = "" Then fileName = AddInGlobals.SettingsFile()
+            AddInGlobals.Logger.WriteEntry(cls_colorizesource, tag, fileName)
+            Dim document As New XmlDocument
+            Dim root As XmlElement = document.CreateElement(StringTable.GetString(23227))
+            document.AppendChild(root)
+            root.SetAttribute("ExcludeFoldersAndFiles", ExcludeFoldersAndFiles)
+            root.SetAttribute("AdditionalFileTypes", AdditionalFileTypes)
+            For Each group As FieldInfo In SettingsGroups()
+                WriteGroup(root, group.Name, group.GetValue(Me))
+            Next
+            document.Save(fileName)
+            Return True
+        Catch ex As Exception
+            If showErrors Then AddInGlobals.ShowMessage(ex, tag) Else AddInGlobals.HandleExceptionSilently(ex, tag)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Reads the groups that a settings file holds over the current values; values it lacks keep
+    ''' theirs. False when the file is missing, broken or not a settings document.
+    ''' </summary>
+    Friend Function LoadSettings(ByVal fileName As String) As Boolean
+        Try
+            If Not IO.File.Exists(fileName) Then Return False
+            Dim document As New XmlDocument
+            document.Load(fileName)
+            Dim root As XmlElement = document.DocumentElement
+            If root.Name <> StringTable.GetString(23227) Then Return False
+            If root.HasAttribute("ExcludeFoldersAndFiles") Then ExcludeFoldersAndFiles = root.GetAttribute("ExcludeFoldersAndFiles")
+            If root.HasAttribute("AdditionalFileTypes") Then AdditionalFileTypes = root.GetAttribute("AdditionalFileTypes")
+            For Each group As FieldInfo In SettingsGroups()
+                If root(group.Name) IsNot Nothing Then ReadGroup(root(group.Name), group.GetValue(Me))
+            Next
+            Return True
+        Catch ex As Exception
+            AddInGlobals.HandleExceptionSilently(ex, cls_colorizesource)
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The fields that hold a settings group: the fonts, and each AddInGlobals class or array of
+    ''' them that is set.
+    ''' </summary>
+    Private Function SettingsGroups() As List(Of FieldInfo)
+        Dim groups As New List(Of FieldInfo)
+        For Each field As FieldInfo In GetType(PrintOptions).GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            Dim fieldType As Type = If(field.FieldType.IsArray, field.FieldType.GetElementType, field.FieldType)
+            If field.GetValue(Me) IsNot Nothing AndAlso (fieldType Is GetType(clsFonts) OrElse fieldType.DeclaringType Is GetType(AddInGlobals)) Then groups.Add(field)
+        Next
+        Return groups
+    End Function
+
+    ''' <summary>
+    ''' True for a type stored as an attribute: text, numbers, flags, enums and colours.
+    ''' </summary>
+    Private Shared Function IsPlainValue(ByVal valueType As Type) As Boolean
+        Return valueType Is GetType(String) OrElse TypeDescriptor.GetConverter(valueType).CanConvertFrom(GetType(String))
+    End Function
+
+    ''' <summary>
+    ''' Writes one group as an element: its plain values as attributes, its parts as child
+    ''' elements, an array as one child per item, and the fonts as one child per font item.
+    ''' </summary>
+    Private Sub WriteGroup(ByVal parent As XmlElement, ByVal name As String, ByVal group As Object)
+        If group Is Nothing Then Return
+        Dim element As XmlElement = parent.OwnerDocument.CreateElement(name)
+        parent.AppendChild(element)
+        If TypeOf group Is clsFonts Then
+            Dim fonts As clsFonts = DirectCast(group, clsFonts)
+            element.SetAttribute("ColorUsing", fonts.ColorUsing.ToString)
+            element.SetAttribute("OutputInColor", fonts.OutputInColor.ToString)
+            WriteFontItems(element, "CustomFontItems", fonts.CustomFontItems)
+            WriteFontItems(element, "EditorFontItems", fonts.EditorFontItems)
+        ElseIf TypeOf group Is Array Then
+            For Each item As Object In DirectCast(group, Array)
+                WriteGroup(element, item.GetType.Name, item)
+            Next
+        Else
+            For Each field As FieldInfo In group.GetType.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+                If IsPlainValue(field.FieldType) Then
+                    element.SetAttribute(field.Name, TypeDescriptor.GetConverter(field.FieldType).ConvertToInvariantString(field.GetValue(group)))
+                Else
+                    WriteGroup(element, field.Name, field.GetValue(group))
+                End If
+            Next
+        End If
+    End Sub
+
+    Private Sub WriteFontItems(ByVal parent As XmlElement, ByVal name As String, ByVal items As clsFontItems)
+        Dim element As XmlElement = parent.OwnerDocument.CreateElement(name)
+        parent.AppendChild(element)
+        Dim sorted As New SortedList
+        For Each entry As DictionaryEntry In items
+            sorted.Add(DirectCast(entry.Value, clsFontItem).ID, entry.Value)
+        Next
+        For Each item As clsFontItem In sorted.Values
+            Dim itemElement As XmlElement = parent.OwnerDocument.CreateElement(item.FontFor)
+            element.AppendChild(itemElement)
+            For Each attribute As String In _fontAttributes
+                Dim itemProperty As PropertyInfo = GetType(clsFontItem).GetProperty(attribute)
+                itemElement.SetAttribute(attribute, TypeDescriptor.GetConverter(itemProperty.PropertyType).ConvertToInvariantString(itemProperty.GetValue(item, Nothing)))
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Reads an element written by WriteGroup into the group's values.
+    ''' </summary>
+    Private Sub ReadGroup(ByVal element As XmlElement, ByVal group As Object)
+        If group Is Nothing Then Return
+        If TypeOf group Is clsFonts Then
+            Dim fonts As clsFonts = DirectCast(group, clsFonts)
+            If element.HasAttribute("ColorUsing") Then fonts.ColorUsing = CType([Enum].Parse(GetType(enColorUsing), element.GetAttribute("ColorUsing")), enColorUsing)
+            If element.HasAttribute("OutputInColor") Then fonts.OutputInColor = CBool(element.GetAttribute("OutputInColor"))
+            If element("CustomFontItems") IsNot Nothing Then ReadFontItems(element("CustomFontItems"), fonts.CustomFontItems)
+            If element("EditorFontItems") IsNot Nothing Then ReadFontItems(element("EditorFontItems"), fonts.EditorFontItems)
+        ElseIf TypeOf group Is Array Then
+            Dim items As Array = DirectCast(group, Array)
+            Dim index As Integer = 0
+            For Each child As XmlNode In element.ChildNodes
+                If TypeOf child Is XmlElement AndAlso index < items.Length Then
+                    ReadGroup(DirectCast(child, XmlElement), items.GetValue(index))
+                    index += 1
+                End If
+            Next
+        Else
+            For Each field As FieldInfo In group.GetType.GetFields(BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+                If IsPlainValue(field.FieldType) Then
+                    If element.HasAttribute(field.Name) Then field.SetValue(group, TypeDescriptor.GetConverter(field.FieldType).ConvertFromInvariantString(element.GetAttribute(field.Name)))
+                ElseIf element(field.Name) IsNot Nothing Then
+                    ReadGroup(element(field.Name), field.GetValue(group))
+                End If
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Adds or replaces one font item per child element; the element name is the item's FontFor.
+    ''' </summary>
+    Private Sub ReadFontItems(ByVal element As XmlElement, ByVal items As clsFontItems)
+        For Each child As XmlNode In element.ChildNodes
+            If TypeOf child Is XmlElement Then
+                Dim item As New clsFontItem With {.FontFor = child.Name}
+                For Each attribute As String In _fontAttributes
+                    Dim itemProperty As PropertyInfo = GetType(clsFontItem).GetProperty(attribute)
+                    If DirectCast(child, XmlElement).HasAttribute(attribute) Then
+                        itemProperty.SetValue(item, TypeDescriptor.GetConverter(itemProperty.PropertyType).ConvertFromInvariantString(DirectCast(child, XmlElement).GetAttribute(attribute)), Nothing)
+                    End If
+                Next
+                item.hasChanged = False
+                items.Replace(item)
+            End If
+        Next
+    End Sub
+
+#End Region
+
 #Region " IDisposable implementation "
 
     ' Track whether Dispose has been called.
@@ -251,7 +486,8 @@ Partial Friend Class PrintOptions
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If ______calledDispose Then Exit Sub
         If disposing Then
-            _extras.Clear()
+            PaperSizeCache.Clear()
+            CodeDisplayOptions.Dispose()
         End If
         ______calledDispose = True
     End Sub

@@ -70,7 +70,7 @@ Class BrowseOptionsWindow
                     txtFilename.Focus()
                     Exit Sub
                 End If
-                If _objRestoreOptions.RestoreFromRegistry(txtFilename.Text, AddInGlobals.SettingsFile()) Then
+                If _objRestoreOptions.Restore(txtFilename.Text, AddInGlobals.SettingsFile()) Then
                     ' Only a successful restore sets DialogResult to True, which closes the
                     ' dialog. A False return keeps it open.
                     Me.DialogResult = True

@@ -672,7 +672,7 @@ Namespace VScodePrint
 
                     Case cmdArgument_CUSTOMSELECTION
                         aAction = ACTIONS.CUSTOM_SELECTION
-                        AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_ALL_PROJECTITEMS
+                        AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_ALL_PROJECTITEMS
 
                     Case cmdArgument_OPTIONS
                         aAction = ACTIONS.OPTIONS
@@ -739,7 +739,7 @@ Namespace VScodePrint
                         ' states apply to the fresh tree.
                         objActionsManager.LoadCheckStates(projectItemFullFileName)
                         ProgressWindow.PostStatus(String.Format(StringTable.GetString(982), projectItemFullFileName), 0)
-                        AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_ALL_PROJECTITEMS
+                        AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_ALL_PROJECTITEMS
                     End If
 
                 End If
@@ -749,8 +749,8 @@ Namespace VScodePrint
                 ' changes what is recorded.
                 Try
                     Dim iHightlyUsedItem As String = StringTable.GetString(1047)
-                    verificationStatusCode = Trim(AddInGlobals.ActiveSink._zoom.RegisteredTo)
-                    licenseKey = Trim(AddInGlobals.ActiveSink._zoom.LicenseKey)
+                    verificationStatusCode = Trim(AddInGlobals.ActiveSink.UserData.RegisteredTo)
+                    licenseKey = Trim(AddInGlobals.ActiveSink.UserData.LicenseKey)
                     Dim user As WindowsIdentity = WindowsIdentity.GetCurrent()
                     Dim chunkAfterSlash As String = user.Name.Substring(user.Name.IndexOf(StringTable.GetString(1134)) + 1)
                     AppEntry.Track(iHightlyUsedItem, AddInGlobals.OutputPath, AddInGlobals.TempPath, verificationStatusCode, licenseKey, System.Enum.GetName(GetType(ACTIONS), aAction),
@@ -759,7 +759,7 @@ Namespace VScodePrint
                     AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(240), String.Format(StringTable.GetString(1137), System.Enum.GetName(GetType(ACTIONS), aAction), System.Enum.GetName(GetType(ACTION_ITEMS), aItem)))
 
                     ' The count wraps to 0 once it exceeds 1000.
-                    If AddInGlobals.ActiveSink._zoom.UsageCount > 1000 Then AddInGlobals.ActiveSink._zoom.UsageCount = 0
+                    If AddInGlobals.ActiveSink.UserData.UsageCount > 1000 Then AddInGlobals.ActiveSink.UserData.UsageCount = 0
                 Catch ex As Exception
                 End Try
 
@@ -1101,7 +1101,7 @@ Namespace VScodePrint
                 ' AttributeTracker.Restore.
                 strPreviewReportFileName = Path.Combine(Path.GetTempPath, My.Application.Info.AssemblyName & StringTable.GetString(2231))
 
-                AddInGlobals.ActiveSink.ExtractResource(StringTable.GetString(2240), strPreviewReportFileName, True)
+                AddInGlobals.ActiveSink.SaveSettings(StringTable.GetString(2240), strPreviewReportFileName, True)
 
                 objOptDlgBox.ShowDialog()
 
@@ -1111,7 +1111,7 @@ Namespace VScodePrint
 
                     AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2386))
 
-                    AddInGlobals.ActiveSink.ExtractResource(StringTable.GetString(2485), "", True)
+                    AddInGlobals.ActiveSink.SaveSettings(StringTable.GetString(2485), "", True)
 
                     AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(2204), StringTable.GetString(2586))
                     AddInGlobals.IsMarked = True
@@ -1160,29 +1160,29 @@ Namespace VScodePrint
         Private Sub SetItemKind(ByVal aItem As ACTION_ITEMS)
             Select Case aItem
                 Case ACTION_ITEMS.SOLUTION
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION
                 Case ACTION_ITEMS.SOLUTION_TASK_LIST
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION_TASK_LIST
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION_TASK_LIST
                 Case ACTION_ITEMS.SELECTION
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SELECTION
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SELECTION
                 Case ACTION_ITEMS.PROJECT
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECT
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECT
                 Case ACTION_ITEMS.PROJECT_TASK_LIST
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECT_TASK_LIST
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECT_TASK_LIST
                 Case ACTION_ITEMS.PROJECTITEM
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECTITEM
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECTITEM
                 Case ACTION_ITEMS.PROJECTITEM_TASK_LIST
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECTITEM_TASK_LIST
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECTITEM_TASK_LIST
                 Case ACTION_ITEMS.NAMESPACE
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_NAMESPACE
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_NAMESPACE
                 Case ACTION_ITEMS.CLASS
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_CLASS
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_CLASS
                 Case ACTION_ITEMS.PROCEDURE
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROCEDURE
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROCEDURE
                 Case ACTION_ITEMS.SOLUTION_DETAILS
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION_DETAILS
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION_DETAILS
                 Case ACTION_ITEMS.PROJECT_DETAILS
-                    AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECT_DETAILS
+                    AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECT_DETAILS
                 Case ACTION_ITEMS.MODULE, ACTION_ITEMS.CUSTOM_SELECTION
             End Select
 
@@ -1207,8 +1207,8 @@ Namespace VScodePrint
         Private Sub DoCheckRegistration()
             Dim sVerificationStatusCode = ""
             Dim sLicenseKey = ""
-            sVerificationStatusCode = Trim(AddInGlobals.ActiveSink._zoom.RegisteredTo)
-            sLicenseKey = Trim(AddInGlobals.ActiveSink._zoom.LicenseKey)
+            sVerificationStatusCode = Trim(AddInGlobals.ActiveSink.UserData.RegisteredTo)
+            sLicenseKey = Trim(AddInGlobals.ActiveSink.UserData.LicenseKey)
 
             If sVerificationStatusCode <> "" Then
                 ' Only bLICENSE_IS_OK and bLICENSE_EXPIRED change IsExpanded, and both set it the

@@ -118,14 +118,14 @@ Partial Public Class PrintOptionsWindow
 
             ' Header and footer settings are different types, RangeSet and PositionSet, with
             ' different member names for the three positions.
-            Dim ReportPage As App.AddInGlobals.RangeSet = App.AddInGlobals.ActiveSink.PageLayout.Header
+            Dim ReportPage As App.AddInGlobals.RangeSet = App.AddInGlobals.ActiveSink.HeaderFooter.Header
 
             ' The text is set before any handler is attached below, so these assignments do not
             ' raise HeaderTextChanged or FooterTextChanged.
             cboHeaderLeft.Text = ReportPage.RangeMiddle.Text
             cboHeaderCenter.Text = ReportPage.RangeStart.Text
             cboHeaderRight.Text = ReportPage.RangeEnd.Text
-            Dim FooterReportPage As App.AddInGlobals.PositionSet = App.AddInGlobals.ActiveSink.PageLayout.Footer
+            Dim FooterReportPage As App.AddInGlobals.PositionSet = App.AddInGlobals.ActiveSink.HeaderFooter.Footer
             cboFooterLeft.Text = FooterReportPage.Middle.Text
             cboFooterCenter.Text = FooterReportPage.Start.Text
             cboFooterRight.Text = FooterReportPage.End.Text

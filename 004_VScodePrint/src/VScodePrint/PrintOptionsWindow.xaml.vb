@@ -41,11 +41,11 @@ Partial Friend Class PrintOptionsWindow
                     ' When colours are not user-defined, SelectFontItem shows the editor set, so
                     ' the colour is written there and also to the custom set. Under UserDefined
                     ' only the custom set changes.
-                    If AddInGlobals.ActiveSink.tu.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
-                        AddInGlobals.ActiveSink.tu.EditorFontItems(item.Code).Background = App.ColorConverter.ToStoredColor(color)
-                        AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Background = App.ColorConverter.ToStoredColor(color)
+                    If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems(item.Code).Background = App.ColorConverter.ToStoredColor(color)
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(item.Code).Background = App.ColorConverter.ToStoredColor(color)
                     Else
-                        AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Background = App.ColorConverter.ToStoredColor(color)
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(item.Code).Background = App.ColorConverter.ToStoredColor(color)
                     End If
                 Next
                 ' While SelectFontItem is filling the controls, the colour is stored but no
@@ -66,11 +66,11 @@ Partial Friend Class PrintOptionsWindow
                 Dim item As LanguageItem
                 For Each li As ListBoxItem In lstDisplayItems.SelectedItems
                     item = DirectCast(li.Content, LanguageItem)
-                    If AddInGlobals.ActiveSink.tu.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
-                        AddInGlobals.ActiveSink.tu.EditorFontItems(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
-                        AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
+                    If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
                     Else
-                        AddInGlobals.ActiveSink.tu.CustomFontItems.Font(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
+                        AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(item.Code).Foreground = App.ColorConverter.ToStoredColor(color)
                     End If
                 Next
                 If AddInGlobals.IsPrinting = True Then
@@ -115,9 +115,9 @@ Partial Friend Class PrintOptionsWindow
             ' Refreshes only when no preview is running, so opening the options during a preview
             ' does not queue another.
             SelectFontItem(item.Code, AddInGlobals.IsPreviewing = False)
-            chkOutputInColor.IsChecked = AddInGlobals.ActiveSink.tu.OutputInColor
+            chkOutputInColor.IsChecked = AddInGlobals.ActiveSink.CodeDisplayOptions.OutputInColor
             ' The colour pickers are shown only while output in colour is on.
-            If AddInGlobals.ActiveSink.tu.OutputInColor = True Then
+            If AddInGlobals.ActiveSink.CodeDisplayOptions.OutputInColor = True Then
                 pnlOutputInColor.Visibility = System.Windows.Visibility.Visible
             Else
                 pnlOutputInColor.Visibility = System.Windows.Visibility.Collapsed
@@ -141,7 +141,7 @@ Partial Friend Class PrintOptionsWindow
         With lstDisplayItems
             .Items.Clear()
             Dim f As clsFontItem
-            Dim fontItems As IDictionaryEnumerator = DirectCast(AddInGlobals.ActiveSink.tu.CurrentFontItems, DictionaryBase).GetEnumerator()
+            Dim fontItems As IDictionaryEnumerator = DirectCast(AddInGlobals.ActiveSink.CodeDisplayOptions.CurrentFontItems, DictionaryBase).GetEnumerator()
             For x = 1 To _displayItems.Count
                 ' Collection indexes from 1 and the For bound is read once, so removing item 1
                 ' Count times empties it. With 3 items, item 1 is removed three times.
@@ -195,10 +195,10 @@ Partial Friend Class PrintOptionsWindow
             Dim font As clsFontItem
             ' Under UserDefined the custom set is shown, otherwise the editor set. This matches
             ' where ApplyBackground and ApplyForeground write.
-            If AddInGlobals.ActiveSink.tu.ColorUsing = enColorUsing.CUSTOM_FONTS_AND_COLORS Then
-                font = AddInGlobals.ActiveSink.tu.CustomFontItems.Font(fontFor)
+            If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing = enColorUsing.CUSTOM_FONTS_AND_COLORS Then
+                font = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(fontFor)
             Else
-                font = AddInGlobals.ActiveSink.tu.EditorFontItems.Font(fontFor)
+                font = AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems.Font(fontFor)
             End If
             Dim text As String = Trim(font.Name)
             cboFontNames.SelectedIndex = cboFontNames.Items.IndexOf(text)
@@ -236,7 +236,7 @@ Partial Friend Class PrintOptionsWindow
             Try
                 ' IsChecked is a nullable Boolean. In the null state .Value throws, and the catch
                 ' below receives it.
-                AddInGlobals.ActiveSink.tv.OutputCodeInClosedOutlines = chkOutputCollapsedOutlines.IsChecked.Value
+                AddInGlobals.ActiveSink.Options.OutputCodeInClosedOutlines = chkOutputCollapsedOutlines.IsChecked.Value
             Catch ex As Exception
                 AddInGlobals.ShowMessage(ex, msg)
             End Try
@@ -249,7 +249,7 @@ Partial Friend Class PrintOptionsWindow
                 ' Raised for the duration of the write and refresh, so any handler fired meanwhile
                 ' returns at its own IsPreviewing check.
                 AddInGlobals.IsPreviewing = True
-                AddInGlobals.ActiveSink.tv.buk = chkOutputComments.IsChecked.Value
+                AddInGlobals.ActiveSink.Options.buk = chkOutputComments.IsChecked.Value
                 QueueInitialization()
                 AddInGlobals.IsPreviewing = False
             Catch ex As Exception
@@ -262,7 +262,7 @@ Partial Friend Class PrintOptionsWindow
         If AddInGlobals.IsPreviewing = False Then
             Try
                 AddInGlobals.IsPreviewing = True
-                AddInGlobals.ActiveSink.tv.buq = chkManageBlankLines.IsChecked.Value
+                AddInGlobals.ActiveSink.Options.buq = chkManageBlankLines.IsChecked.Value
                 QueueInitialization()
                 AddInGlobals.IsPreviewing = False
             Catch ex As Exception
@@ -274,7 +274,7 @@ Partial Friend Class PrintOptionsWindow
         Dim msg As String = ""
         If AddInGlobals.IsPreviewing = False Then
             Try
-                AddInGlobals.ActiveSink.tv.bui = chkOutputDesignerGeneratedSourceCode.IsChecked.Value
+                AddInGlobals.ActiveSink.Options.bui = chkOutputDesignerGeneratedSourceCode.IsChecked.Value
             Catch ex As Exception
                 AddInGlobals.ShowMessage(ex, msg)
             End Try
@@ -285,7 +285,7 @@ Partial Friend Class PrintOptionsWindow
         If AddInGlobals.IsPreviewing = False Then
             Try
                 AddInGlobals.IsPreviewing = True
-                AddInGlobals.ActiveSink.tv.bus = chkAllowPageBreakTagsInComments.IsChecked.Value
+                AddInGlobals.ActiveSink.Options.bus = chkAllowPageBreakTagsInComments.IsChecked.Value
                 AddInGlobals.IsPreviewing = False
             Catch ex As Exception
                 AddInGlobals.ShowMessage(ex, msg)
@@ -294,10 +294,10 @@ Partial Friend Class PrintOptionsWindow
     End Sub
     Private Sub BindOutputOptions()
         AddInGlobals.ActiveHandler.Translate(Me, chkOutputDesignerGeneratedSourceCode, chkOutputComments, chkOutputCollapsedOutlines)
-        chkOutputComments.IsChecked = AddInGlobals.ActiveSink.tv.buk
-        chkOutputCollapsedOutlines.IsChecked = AddInGlobals.ActiveSink.tv.OutputCodeInClosedOutlines
-        chkOutputDesignerGeneratedSourceCode.IsChecked = AddInGlobals.ActiveSink.tv.bui
-        chkAllowPageBreakTagsInComments.IsChecked = AddInGlobals.ActiveSink.tv.bus
+        chkOutputComments.IsChecked = AddInGlobals.ActiveSink.Options.buk
+        chkOutputCollapsedOutlines.IsChecked = AddInGlobals.ActiveSink.Options.OutputCodeInClosedOutlines
+        chkOutputDesignerGeneratedSourceCode.IsChecked = AddInGlobals.ActiveSink.Options.bui
+        chkAllowPageBreakTagsInComments.IsChecked = AddInGlobals.ActiveSink.Options.bus
         AddHandler chkManageBlankLines.Checked, AddressOf chkManageBlankLines_Changed
         AddHandler chkManageBlankLines.Unchecked, AddressOf chkManageBlankLines_Changed
         AddHandler chkOutputComments.Checked, AddressOf chkOutputComments_Changed

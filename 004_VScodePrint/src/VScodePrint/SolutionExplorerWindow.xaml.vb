@@ -195,7 +195,7 @@ Partial Friend Class SolutionExplorerWindow
                 Return
             End If
             ' Another command may have changed the scope since this window was opened.
-            AddInGlobals.ActiveSink._spacing.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_ALL_PROJECTITEMS
+            AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_ALL_PROJECTITEMS
             m_CodeProcessor.Run(mode, Me, "")
         Catch ex As Exception
             AddInGlobals.ShowMessage(ex, COMPONENT_NAME)

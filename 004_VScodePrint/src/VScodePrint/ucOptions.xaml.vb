@@ -217,11 +217,11 @@ Partial Friend Class PrintOptionsWindow
         ' selection is expected, because SelectedItem.ToString needs a non-null item.
         If AddInGlobals.IsPreviewing Then Return
 
-        AddInGlobals.ActiveSink.Printer.OutputDevice = cboOutputDevices.SelectedItem.ToString()
+        AddInGlobals.ActiveSink.PrinterSetup.OutputDevice = cboOutputDevices.SelectedItem.ToString()
 
         ' The stored value is the same text as the selected item, so selecting it again leaves the
         ' list as it is.
-        SelectOutputDevice(AddInGlobals.ActiveSink.Printer.OutputDevice)
+        SelectOutputDevice(AddInGlobals.ActiveSink.PrinterSetup.OutputDevice)
 
         QueueInitialization()
 
@@ -459,7 +459,7 @@ Partial Friend Class PrintOptionsWindow
             CreatePrintPreviewHost()
 
             ' Itemised options
-            SelectOutputDevice(Trim(AddInGlobals.ActiveSink.Printer.OutputDevice))
+            SelectOutputDevice(Trim(AddInGlobals.ActiveSink.PrinterSetup.OutputDevice))
 
             ' From here on IsPreviewing is False. The selections go through the SelectionChanged
             ' handlers, which store the printer and language and queue a preview.

@@ -293,7 +293,7 @@ Namespace VScodePrint
                 m_S1PrintPreviewControl.Document = Nothing
 
                 AddInGlobals.Logger.WriteEntry(COMPONENT_NAME, "winPrintPreview_Closing", "Close Beginning")
-                AddInGlobals.ActiveSink.DeleteTempReportPages("winPrintPreview_Closing", "")
+                AddInGlobals.ActiveSink.SaveSettings("winPrintPreview_Closing", "")
                 AddInGlobals.Logger.WriteEntry(COMPONENT_NAME, "winPrintPreview_Closing", "Close Ending")
                 Return
             End If

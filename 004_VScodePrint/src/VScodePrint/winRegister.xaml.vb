@@ -106,16 +106,16 @@ Partial Friend Class RegistrationWindow
     Private Sub coPutInit()
         Dim sCommand As String = String.Format(App.StringTable.GetString(68492), App.StringTable.GetString(68549), App.StringTable.GetString(68566))
         Try
-            If App.AddInGlobals.ActiveSink.ud.UsageCount Mod 1 = 0 Then
+            If App.AddInGlobals.ActiveSink.UserData.UsageCount Mod 1 = 0 Then
                 Dim Product As String = App.StringTable.GetString(1047)
-                RegisteredTo = Trim$(App.AddInGlobals.ActiveSink.ud.RegisteredTo)
-                RegisteredCode = Trim$(App.AddInGlobals.ActiveSink.ud.LicenseKey)
+                RegisteredTo = Trim$(App.AddInGlobals.ActiveSink.UserData.RegisteredTo)
+                RegisteredCode = Trim$(App.AddInGlobals.ActiveSink.UserData.LicenseKey)
                 App.AppEntry.Track(Product, New String() {App.AddInGlobals.OutputPath, App.AddInGlobals.TempPath, RegisteredTo, RegisteredCode, App.StringTable.GetString(2017), App.StringTable.GetString(68566)})
             End If
             ' Counter for number of operations
-            App.AddInGlobals.ActiveSink.ud.UsageCount += 1
+            App.AddInGlobals.ActiveSink.UserData.UsageCount += 1
             ' See if okay to revert back to silent operation
-            If App.AddInGlobals.ActiveSink.ud.UsageCount > 1000 Then App.AddInGlobals.ActiveSink.ud.UsageCount = 0
+            If App.AddInGlobals.ActiveSink.UserData.UsageCount > 1000 Then App.AddInGlobals.ActiveSink.UserData.UsageCount = 0
         Catch ex As Exception
         End Try
     End Sub
@@ -150,7 +150,7 @@ Partial Friend Class RegistrationWindow
 
         Select Case rv
             Case App.AddInGlobals.PrintCommand.Registered
-                With App.AddInGlobals.ActiveSink.ud
+                With App.AddInGlobals.ActiveSink.UserData
                     .RegisteredTo = strNewRegisteredTo
                     .LicenseKey = strNewRegisteredCode
                     .FileExtension = ""
@@ -163,7 +163,7 @@ Partial Friend Class RegistrationWindow
                     App.AddInGlobals.IsExpanded = True
                     coPutInit()
 
-                    App.AddInGlobals.ActiveSink.un(App.StringTable.GetString(68593), "", True)
+                    App.AddInGlobals.ActiveSink.SaveSettings(App.StringTable.GetString(68593), "", True)
                     Dim ms As Microsoft.VisualBasic.MsgBoxResult =
                             App.AddInGlobals.ShowMessage(App.StringTable.GetString(68610), "", MsgBoxStyle.Information)
                     Me.Close()
@@ -218,7 +218,7 @@ Partial Friend Class RegistrationWindow
 
             ' FileName and FileTitle keep the new licence, while FileExtension and FileFolder keep
             ' the licence being upgraded from.
-            With App.AddInGlobals.ActiveSink.ud
+            With App.AddInGlobals.ActiveSink.UserData
                 .RegisteredTo = strNewRegisteredTo
                 .LicenseKey = strNewRegisteredCode
                 .FileExtension = strUpgradeFrom_RegisteredTo
@@ -229,7 +229,7 @@ Partial Friend Class RegistrationWindow
                 App.AddInGlobals.IsExpanded = True
                 coPutInit()
 
-                App.AddInGlobals.ActiveSink.un(App.StringTable.GetString(68619), "", True)
+                App.AddInGlobals.ActiveSink.SaveSettings(App.StringTable.GetString(68619), "", True)
                 Dim ms As Microsoft.VisualBasic.MsgBoxResult =
                             App.AddInGlobals.ShowMessage(App.StringTable.GetString(68610), "", MsgBoxStyle.Information)
                 Me.Close()
