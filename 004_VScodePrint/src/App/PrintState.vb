@@ -170,12 +170,12 @@ Partial Friend Class PrintState
         ' The sample source languages of the options preview, one per sample.
         LANG_ENGLISH = 0
         LANG_HUNGARIAN = 1
-        LANG_JAPANESE = 2
-        LANG_TRADITIONALCHINESE = 3
-        LANG_CHINESE = 5
+        LANG_JAPANESE = 5
+        LANG_TRADITIONALCHINESE = 8
+        LANG_CHINESE = 3
         LANG_PORTUGUESE = 6
         LANG_SPANISH = 7
-        LANG_KOREAN = 8
+        LANG_KOREAN = 2
     End Enum
 
     ''' <summary>
