@@ -271,10 +271,12 @@ Public Class S1PrintPreviewControl
     End Property
 
     ''' <summary>
-    ''' Prints the shown pages on the default printer, or on the one picked in the print dialog.
+    ''' Prints the shown pages on the document's printer (the default one when it names none), or
+    ''' on the one picked in the print dialog.
     ''' </summary>
     Public Sub Print(ByVal ShowDialog As Boolean)
         Dim settings As New PrinterSettings
+        If PrintDocument IsNot Nothing AndAlso Not String.IsNullOrEmpty(PrintDocument.Printer) Then settings.PrinterName = PrintDocument.Printer
         settings.DefaultPageSettings.Color = m_ColorMode
         If ShowDialog Then
             Using dlg As New PrintDialog With {.PrinterSettings = settings, .UseEXDialog = True}
