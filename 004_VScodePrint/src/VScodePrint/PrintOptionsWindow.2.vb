@@ -1,45 +1,8 @@
 Imports System.ComponentModel
+Imports App
 Namespace VScodePrint
-Partial Public Class PrintOptionsWindow
+Partial Friend Class PrintOptionsWindow
     Inherits System.Windows.Window
-
-    Friend WithEvents grpHeader As System.Windows.Controls.GroupBox
-    Friend WithEvents lblHeaderLeft As System.Windows.Controls.Label
-    Friend WithEvents cboHeaderLeft As System.Windows.Controls.ComboBox
-    Friend WithEvents lblHeaderCenter As System.Windows.Controls.Label
-    Friend WithEvents cboHeaderCenter As System.Windows.Controls.ComboBox
-    Friend WithEvents lblHeaderRight As System.Windows.Controls.Label
-    Friend WithEvents grpFooter As System.Windows.Controls.GroupBox
-    Friend WithEvents lblFooterLeft As System.Windows.Controls.Label
-    Friend WithEvents cboFooterLeft As System.Windows.Controls.ComboBox
-    Friend WithEvents lblFooterCenter As System.Windows.Controls.Label
-    Friend WithEvents cboFooterCenter As System.Windows.Controls.ComboBox
-    Friend WithEvents lblFooterRight As System.Windows.Controls.Label
-    Friend WithEvents cboFooterRight As System.Windows.Controls.ComboBox
-    Friend WithEvents chkOutputTOC As System.Windows.Controls.CheckBox
-    Friend WithEvents chkTocIncludeMethods As System.Windows.Controls.CheckBox
-    Friend WithEvents chkTocIncludeProperties As System.Windows.Controls.CheckBox
-    Friend WithEvents chkTOCSortMethodsAndProperties As System.Windows.Controls.CheckBox
-    Friend WithEvents chkOutputTaskList As System.Windows.Controls.CheckBox
-    Friend WithEvents chkOutputWatermark As System.Windows.Controls.CheckBox
-    Friend WithEvents lblWatermarkFilename As System.Windows.Controls.Label
-    Friend WithEvents btnBrowseWatermarkFilename As System.Windows.Controls.Button
-    Friend WithEvents txtWatermarkFilename As System.Windows.Controls.TextBox
-    Friend WithEvents grdPrintPreview As System.Windows.Controls.Grid
-
-#Region " Windows API calls "
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SetWindowLong")> _
-    Private Shared Function SetWindowLong(ByVal hwnd As IntPtr, _
-                                          ByVal nIndex As Integer, _
-                                          ByVal dwNewLong As Integer) As Integer
-    End Function
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SendMessage")> _
-    Public Shared Function SendMessage(ByVal hwnd As IntPtr, _
-                                       ByVal wMsg As Integer, _
-                                       ByVal wParam As Integer, _
-                                       ByVal lParam As Integer) As Integer
-    End Function
-#End Region
 
     ''' <summary>
     ''' Fills the six header/footer combo boxes, loads their text from the saved page layout and
@@ -378,7 +341,7 @@ Partial Public Class PrintOptionsWindow
     ''' returned operation is not kept or awaited.
     ''' </summary>
     Public Sub QueueInitialization()
-        Dim test As System.Windows.Threading.DispatcherOperation = Dispatcher.BeginInvoke(New App.UpdateCallback(AddressOf ShowPrintPreview))
+        Dim test As System.Windows.Threading.DispatcherOperation = Dispatcher.BeginInvoke(New App.UpdateCallback(AddressOf RefreshPreview))
     End Sub
 
     ''' <summary>

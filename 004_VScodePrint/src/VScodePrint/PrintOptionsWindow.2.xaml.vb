@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Imports System.Drawing.Printing
 Imports App
 Imports App.AddInGlobals
@@ -6,40 +5,6 @@ Imports App.AddInGlobals
 Namespace VScodePrint
 Partial Class PrintOptionsWindow
     Inherits System.Windows.Window
-
-    <DllImport("user32.dll", EntryPoint:="SendMessage")> _
-    Public Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-    End Function
-
-    <DllImport("user32.dll", EntryPoint:="GetWindowLong")> _
-    Private Shared Function GetWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As Integer) As Integer
-    End Function
-
-    <DllImport("user32.dll", EntryPoint:="SetWindowLong")> _
-    Private Shared Function SetWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
-    End Function
-
-    Friend WithEvents lblPaperSize As System.Windows.Controls.Label
-
-    Friend WithEvents cboPaperSizes As System.Windows.Controls.ComboBox
-
-    Friend WithEvents lblOrientation As System.Windows.Controls.Label
-
-    Friend WithEvents rbtnPageOrientationPortrait As System.Windows.Controls.RadioButton
-
-    Friend WithEvents rbtnPageOrientationLandscape As System.Windows.Controls.RadioButton
-
-    Friend WithEvents txtMarginLeft As VScodePrint.ucWpfNumericUpDown
-
-    Friend WithEvents txtMarginRight As VScodePrint.ucWpfNumericUpDown
-
-    Friend WithEvents txtMarginTop As VScodePrint.ucWpfNumericUpDown
-
-    Friend WithEvents txtMarginBottom As VScodePrint.ucWpfNumericUpDown
-
-    Friend WithEvents lblUnits As System.Windows.Controls.Label
-
-    Friend WithEvents cboMarginUnits As System.Windows.Controls.ComboBox
 
     ''' <summary>
     ''' Order matters here. Paper sizes are loaded before one is selected, and each margin box gets

@@ -1,20 +1,12 @@
 Imports EnvDTE
+Imports App
 Imports System.Windows
 Imports Forms = System.Windows.Forms
 
 Namespace VScodePrint
 Partial Friend Class PrintOptionsWindow
 
-    Inherits Window
-    ''' <summary>
-    ''' The message parameters are declared as Integer, so only 32-bit values can be passed.
-    ''' </summary>
-    Public Declare Function SendMessage Lib "user32.dll" (ByVal Hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-    ''' <summary>
-    ''' dwNewLong is declared as Integer, so only 32-bit values can be written.
-    ''' </summary>
-    Private Declare Function SetWindowLong Lib "user32.dll" (ByVal Hwnd As IntPtr, ByVal nIndex As Integer, ByVal dwNewLong As Integer) As Integer
-
+    Inherits System.Windows.Window
     Friend Sub RefreshPreview(Optional bShowDuringCoding As Boolean = False, Optional eCodeToPreview As App.PrintState.FontWeight = CType(3, App.PrintState.FontWeight))
         Dim sOptionName As String = ""
         ' If no language item is selected, the value stays 0 and the 0 sample is previewed.
@@ -380,12 +372,6 @@ Partial Friend Class PrintOptionsWindow
 
     End Sub
 
-
-    ''' <summary>
-    ''' The selected item is expected to be a LanguageItem. Any other item is treated as no
-    ''' selection.
-    ''' </summary>
-    Friend WithEvents cboPreviewLanguage As Global.System.Windows.Controls.ComboBox
 
 End Class
 End Namespace

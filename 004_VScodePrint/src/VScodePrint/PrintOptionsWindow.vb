@@ -668,19 +668,6 @@ Partial Friend Class PrintOptionsWindow
 
         QueueInitialization()
     End Sub
-    Private Sub chkOutputInColor_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
-        If AddInGlobals.IsPreviewing = True Then Exit Sub
-
-        AddInGlobals.ActiveSink.CodeDisplayOptions.OutputInColor = chkOutputInColor.IsChecked
-
-        If AddInGlobals.ActiveSink.CodeDisplayOptions.OutputInColor = True Then
-            pnlOutputInColor.Visibility = Visibility.Visible
-        Else
-            pnlOutputInColor.Visibility = Visibility.Collapsed
-        End If
-
-        QueueInitialization()
-    End Sub
 #End Region
 End Class
 End Namespace

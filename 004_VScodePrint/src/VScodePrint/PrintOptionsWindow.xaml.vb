@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Imports System.Windows.Controls
 Imports BelveNex.PrintPreview
 Imports App
@@ -6,28 +5,6 @@ Imports App
 Namespace VScodePrint
 Partial Friend Class PrintOptionsWindow
     Inherits System.Windows.Window
-
-    <DllImport("user32.dll", EntryPoint:="SendMessage")>
-    Public Shared Function SendMessage(hWnd As IntPtr, msg As Integer, wParam As Integer, lParam As Integer) As Integer
-    End Function
-    <DllImport("user32.dll", EntryPoint:="GetWindowLong")>
-    Private Shared Function GetWindowLong(hWnd As IntPtr, nIndex As Integer) As Integer
-    End Function
-    <DllImport("user32.dll", EntryPoint:="SetWindowLong")>
-    Private Shared Function SetWindowLong(hWnd As IntPtr, nIndex As Integer, dwNewLong As Integer) As Integer
-    End Function
-
-    Friend WithEvents rbtnIndexEndofProject As System.Windows.Controls.RadioButton
-    Friend WithEvents rbtnIndexEndofSolution As System.Windows.Controls.RadioButton
-    Friend WithEvents rbtnIndexEndofOutput As System.Windows.Controls.RadioButton
-    Friend WithEvents chkOutputlineNumbers As System.Windows.Controls.CheckBox
-    Friend WithEvents pnlOutputlineNumbers As System.Windows.Controls.StackPanel
-    Friend WithEvents txtlineNumberInterval As ucWpfNumericUpDown
-    Friend WithEvents lbllineNumberInterval As System.Windows.Controls.Label
-    Friend WithEvents grpResetlineNumber As System.Windows.Controls.GroupBox
-    Friend WithEvents rbtnlineNumbersResetNever As System.Windows.Controls.RadioButton
-    Friend WithEvents rbtnlineNumbersResetStartOfProcedure As System.Windows.Controls.RadioButton
-    Friend WithEvents rbtnlineNumbersResetStartOfProjectItem As System.Windows.Controls.RadioButton
 
     Private Sub ApplyBackground(color As System.Windows.Media.Color)
         Dim msg As String = ""

@@ -821,6 +821,23 @@ Partial Friend Class PrintOptionsWindow
 
     End Sub
 
+    ''' <summary>
+    ''' Hands the colour picked in a section's colour picker to the setting it belongs to.
+    ''' </summary>
+    Private Sub ColorPicker_SelectedColorChanged(sender As Object, e As RoutedPropertyChangedEventArgs(Of System.Windows.Media.Color))
+        If sender Is clrAlternativeLineColor Then
+            SetAlternativeLineColor(e.NewValue)
+        ElseIf sender Is clrConnectingLines Then
+            SetConnectingLinesColor(e.NewValue)
+        ElseIf sender Is clrDividerLineColor Then
+            SetDividerColor(e.NewValue)
+        ElseIf sender Is clrFontForeground Then
+            ApplyForeground(e.NewValue)
+        ElseIf sender Is clrFontBackground Then
+            ApplyBackground(e.NewValue)
+        End If
+    End Sub
+
     Private Sub SetAlternativeLineBlend(value As Decimal)
         Dim ThisMethod As String = ""
 
