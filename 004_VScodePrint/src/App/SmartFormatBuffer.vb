@@ -135,22 +135,7 @@ Namespace App
         Private Function IsCodeFile(ByVal item As ProjectItem) As Boolean
             If item.Kind <> EnvDTE.Constants.vsProjectItemKindPhysicalFile Then Return False
             If Not AddInGlobals.SupportedFileType.IsSupportedItem(item) Then Return False
-            Return Not IsExcluded(AddInGlobals.GetFullPath(item), AddInGlobals.ActiveSink.ExcludeFoldersAndFiles)
-        End Function
-
-        ''' <summary>
-        ''' True when the file's name, or the name of a folder on its path, matches an entry of the
-        ''' exclusion list (wildcards allowed, case ignored).
-        ''' </summary>
-        Private Shared Function IsExcluded(ByVal fileName As String, ByVal exclusions As String) As Boolean
-            If String.IsNullOrEmpty(exclusions) Then Return False
-            Dim parts() As String = fileName.ToLowerInvariant.Split(New Char() {"\"c, "/"c}, StringSplitOptions.RemoveEmptyEntries)
-            For Each pattern As String In exclusions.ToLowerInvariant.Split(New Char() {";"c, ","c, "|"c, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
-                pattern = pattern.Trim.TrimEnd("\"c, "/"c)
-                If pattern = "" Then Continue For
-                If fileName.ToLowerInvariant Like pattern OrElse parts.Any(Function(part) part Like pattern) Then Return True
-            Next
-            Return False
+            Return Not CodePrintJob.Rules.IsExcluded(AddInGlobals.GetFullPath(item), AddInGlobals.ActiveSink.ExcludeFoldersAndFiles)
         End Function
 
         Private Sub FormatItems(ByVal projectName As String, ByVal items As List(Of ProjectItem), ByVal progress As VScodePrint.SmartFormatProgressWindow)
@@ -265,7 +250,11 @@ Namespace App
             mReplacementList.Clear()
             For index As Integer = 0 To lines.Count - 1
                 Dim gap As Integer = -1
-                If nextText(index) <> -1 AndAlso Not inside.TryGetValue(nextText(index), gap) Then around.TryGetValue(nextText(index), gap)
+                If inside.ContainsKey(nextText(index)) Then
+                    gap = inside(nextText(index))
+                ElseIf around.ContainsKey(nextText(index)) Then
+                    gap = around(nextText(index))
+                End If
                 If lines(index).Trim = "" Then
                     ' Blank lines of a ruled gap give way to the rule's count.
                     If gap < 0 Then mReplacementList.Add(lines(index))
