@@ -131,6 +131,7 @@ Partial Friend Class PrintOptionsWindow
             ' Attached after IsChecked is loaded so that loading the stored value does not run the
             ' handler. Each call of this method adds another subscription.
             AddHandler chkDrawConnectingLines.Checked, AddressOf chkDrawConnectingLines_Changed
+            AddHandler chkDrawConnectingLines.Unchecked, AddressOf chkDrawConnectingLines_Changed
             chkDrawConnectingLines.Focus()
 
         Catch ex As Exception

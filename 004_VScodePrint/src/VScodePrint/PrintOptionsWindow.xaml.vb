@@ -275,6 +275,7 @@ Partial Friend Class PrintOptionsWindow
         chkOutputCollapsedOutlines.IsChecked = AddInGlobals.ActiveSink.Options.OutputCodeInClosedOutlines
         chkOutputDesignerGeneratedSourceCode.IsChecked = AddInGlobals.ActiveSink.Options.bui
         chkAllowPageBreakTagsInComments.IsChecked = AddInGlobals.ActiveSink.Options.bus
+        chkManageBlankLines.IsChecked = AddInGlobals.ActiveSink.Options.buq
         AddHandler chkManageBlankLines.Checked, AddressOf chkManageBlankLines_Changed
         AddHandler chkManageBlankLines.Unchecked, AddressOf chkManageBlankLines_Changed
         AddHandler chkOutputComments.Checked, AddressOf chkOutputComments_Changed

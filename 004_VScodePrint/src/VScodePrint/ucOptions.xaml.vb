@@ -628,12 +628,14 @@ Partial Friend Class PrintOptionsWindow
             _isCapturing = False
             _isExpanding = False
             _isLoadingSettings = False
+            _isSaving = False
             _isPreviewing = False
             _isUpdatingUi = False
             _isResizing = False
             _isSelectingColor = False
             _isAlternativeColorChanged = False
             _isFontChanging = False
+            _isPageLayoutChanging = False
             _isTocChanging = False
             _isHeaderFooterChanging = False
 
