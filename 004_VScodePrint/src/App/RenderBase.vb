@@ -137,11 +137,17 @@ Friend Class RenderBase
     Private mBlankLines As Integer
     Private mDesignerDepth As Integer
     Private mRowCount As Integer
+    ''' <summary>
+    ''' The print job's index (one per job) and its last line number, so that numbers that never
+    ''' restart run on through the job's project items.
+    ''' </summary>
+    Private Shared sJobIndex As IndexCache
+    Private Shared sJobLine As Integer
 
     ''' <summary>
     ''' Starts a project item: the document whose styles colour it, its members (the CodeElementInfo
     ''' of clsProjectItemMembers by start line, or Nothing) and the index that collects them. Line
-    ''' numbers start again unless they never restart.
+    ''' numbers start again unless they never restart within the job.
     ''' </summary>
     Protected Sub BeginRender(ByVal document As BelveNex.PrintPreview.S1PrintDocument, ByVal members As SortedList, ByVal index As IndexCache)
         mDocument = document
@@ -155,8 +161,9 @@ Friend Class RenderBase
         With AddInGlobals.ActiveSink.ConnectingLineOptions
             mRenderSource.ConnectionLineFormat = If(.DrawConnectingLines, .ConnectingLineFormat.Amount.ToString(AddInGlobals.InvariantCulture) & " " & .ConnectingLineFormat.Color.R & "," & .ConnectingLineFormat.Color.G & "," & .ConnectingLineFormat.Color.B, "")
         End With
-        If AddInGlobals.ActiveSink.ty.bvl <> AddInGlobals.StyleKind.Never OrElse Not mInitialized Then mCurrentLine = 0
-        mInitialized = False
+        If AddInGlobals.ActiveSink.ty.bvl <> AddInGlobals.StyleKind.Never OrElse index IsNot sJobIndex Then sJobLine = 0
+        sJobIndex = index
+        mCurrentLine = sJobLine
     End Sub
 
     ''' <summary>
@@ -297,6 +304,7 @@ Friend Class RenderBase
     ''' Ends the project item's rendering and lets go of its document, members and styles.
     ''' </summary>
     Protected Sub EndRender()
+        sJobLine = mCurrentLine
         mRenderFlag = False
         mStyles.Clear()
         mMembers = Nothing
