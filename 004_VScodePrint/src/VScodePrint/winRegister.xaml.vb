@@ -216,7 +216,7 @@ Partial Friend Class RegistrationWindow
             Or CheckCodeVSRegistered(strUpgradeFrom_RegisteredTo, strUpgradeFrom_RegisteredCode, App.AddInGlobals.PrintCommand.Upgrade9015) _
             Or CheckCodeVSRegistered(strUpgradeFrom_RegisteredTo, strUpgradeFrom_RegisteredCode, App.AddInGlobals.PrintCommand.Upgrade9016) Then
 
-            ' FileName and FileTitle keep the new licence, while FileExtension and FileFolder keep
+            ' RegisteredTo and LicenseKey keep the new licence, while FileExtension and FileFolder keep
             ' the licence being upgraded from.
             With App.AddInGlobals.ActiveSink.UserData
                 .RegisteredTo = strNewRegisteredTo
