@@ -29,9 +29,14 @@ namespace C1.C1Preview
             yield return t.Style;
         }
 
-        public int Row => RowObject.Table.Rows.IndexOf(RowObject);
+        public int Row => RowObject.Index;
         public int Col => _col;
-        public int SpanRows { get; set; } = 1;
+        public int SpanRows
+        {
+            get => _spanRows;
+            set { _spanRows = value; RowObject.Table.MaxSpanRows = Math.Max(RowObject.Table.MaxSpanRows, value); }
+        }
+        private int _spanRows = 1;
         public int SpanCols { get; set; } = 1;
         /// <summary>Style of the cell's content.</summary>
         public Style Style { get; }
@@ -61,6 +66,7 @@ namespace C1.C1Preview
     {
         internal readonly RenderTable Table;
         internal readonly Dictionary<int, TableCell> Cells = new Dictionary<int, TableCell>();
+        internal int Index;
         internal TableRow(RenderTable table) { Table = table; }
         public Style Style { get; } = new Style();
         public SplitBehaviorEnum SplitBehavior { get; set; } = SplitBehaviorEnum.SplitIfLarge;
@@ -87,18 +93,19 @@ namespace C1.C1Preview
         {
             get
             {
-                while (_rows.Count <= index) _rows.Add(new TableRow(_table));
+                while (_rows.Count <= index) _rows.Add(new TableRow(_table) { Index = _rows.Count });
                 return _rows[index];
             }
         }
 
+        /// <summary>Inserts empty rows; the rows and row groups from index on move down.</summary>
         public void Insert(int index, int count)
         {
             if (index < 0 || index > _rows.Count) throw new ArgumentOutOfRangeException(nameof(index));
             for (int i = 0; i < count; i++) _rows.Insert(index, new TableRow(_table));
+            for (int i = index; i < _rows.Count; i++) _rows[i].Index = i;
+            foreach (TableVectorGroup g in _table.RowGroups.List) if (g.Start >= index) g.Start += count;
         }
-
-        internal int IndexOf(TableRow row) => _rows.IndexOf(row);
         internal List<TableRow> List => _rows;
     }
 
@@ -128,7 +135,7 @@ namespace C1.C1Preview
             get
             {
                 TableRow r = _table.Rows[row];
-                _table.Cols[col].ToString();
+                _ = _table.Cols[col];
                 if (!r.Cells.TryGetValue(col, out TableCell c))
                 {
                     c = new TableCell(r, col);
@@ -138,11 +145,12 @@ namespace C1.C1Preview
             }
         }
 
-        /// <summary>The cell that covers row, col (itself or through its spans), or Nothing.</summary>
+        /// <summary>The cell that covers row, col (a cell spanning over it first), or Nothing.</summary>
         public TableCell FindCell(int row, int col)
         {
             List<TableRow> rows = _table.Rows.List;
-            for (int r = Math.Min(row, rows.Count - 1); r >= 0; r--)
+            if (row < 0 || row >= rows.Count) return null;
+            for (int r = Math.Max(0, row - _table.MaxSpanRows + 1); r <= row; r++)
                 foreach (TableCell c in rows[r].Cells.Values)
                     if (c.Col <= col && c.Col + c.SpanCols > col && r + c.SpanRows > row) return c;
             return null;
@@ -155,7 +163,7 @@ namespace C1.C1Preview
     public class TableVectorGroup
     {
         internal TableVectorGroup(int start, int count) { Start = start; Count = count; }
-        public int Start { get; }
+        public int Start { get; internal set; }
         public int Count { get; }
         public Style Style { get; } = new Style();
         /// <summary>Page: these rows are repeated at the top of every page the table is on.</summary>
@@ -189,8 +197,8 @@ namespace C1.C1Preview
         {
             Rows = new TableRowCollection(this);
             Cells = new TableCellCollection(this);
-            if (rows > 0) Rows[rows - 1].ToString();
-            if (cols > 0) Cols[cols - 1].ToString();
+            if (rows > 0) _ = Rows[rows - 1];
+            if (cols > 0) _ = Cols[cols - 1];
         }
 
         public TableCellCollection Cells { get; }
@@ -198,6 +206,7 @@ namespace C1.C1Preview
         public TableColCollection Cols { get; } = new TableColCollection();
         public TableVectorGroupCollection RowGroups { get; } = new TableVectorGroupCollection();
         public TableSizingModeEnum RowSizingMode { get; set; }
+        internal int MaxSpanRows = 1;
 
         internal double[] ColWidths(double width)
         {

@@ -38,7 +38,6 @@ Public Class S1RenderSourceCode
     Private m_Connections As New List(Of OpenConnection)
     Private m_Line As RenderParagraph
     Private m_HiddenToLine As Integer
-    Private m_FooterGroup As TableVectorGroup
     Private m_LineNumberStyle As C1.C1Preview.Style
     Private m_LabelStyle As C1.C1Preview.Style
     Private m_CodeStyle As C1.C1Preview.Style
@@ -60,12 +59,11 @@ Public Class S1RenderSourceCode
         Me.Cols(COL_MARKER).Width = "8mm"
         Me.Cols(COL_LINE_NUMBER).Style.TextAlignHorz = AlignHorzEnum.Right
 
-        ' Row 0 heads every page, row 1 ends every page; lines go in between.
+        ' Row 0 heads every page, row 1 ends every page; lines are inserted in between.
         LabelRow(0)
         LabelRow(1)
         Me.RowGroups(0, 1).Header = TableHeaderEnum.Page
-        m_FooterGroup = Me.RowGroups(1, 1)
-        m_FooterGroup.Footer = TableFooterEnum.Page
+        Me.RowGroups(1, 1).Footer = TableFooterEnum.Page
     End Sub
 
     Private Sub LabelRow(ByVal Row As Integer)
@@ -186,11 +184,12 @@ Public Class S1RenderSourceCode
 
     Private Sub NewRow(ByVal Label As String)
         InsertRow()
-        m_FooterGroup.Footer = TableFooterEnum.None
-        m_FooterGroup = Me.RowGroups(Me.Rows.Count - 1, 1)
-        m_FooterGroup.Footer = TableFooterEnum.Page
         Me.Cells(CurrentRowIndex, COL_LINE_NUMBER).RenderObject = New RenderText(Label, m_LineNumberStyle)
         Me.Cells(CurrentRowIndex, COL_MARKER).RenderObject = New S1RenderContinuationMarker
+        ' Every line has its connection cells, so the labels' upward search stops at the first.
+        For intX As Integer = 0 To CONNECTION_COLUMNS - 1
+            Me.Cells(CurrentRowIndex, COL_FIRST_CONNECTION + intX).SpanRows = 1
+        Next
         For Each objConnection As OpenConnection In m_Connections
             If objConnection.Column >= 0 Then Me.Cells(objConnection.StartRow, objConnection.Column).SpanRows = CurrentRowIndex - objConnection.StartRow + 1
         Next
