@@ -170,7 +170,8 @@ Friend Class RenderBase
     ''' Prints one parsed line as the settings say: designer-generated code and comments left out
     ''' when they are off, runs of blank lines cut to one, a page break at a page-break tag, line
     ''' numbers at their interval, dividers and index entries at members, the alternative line
-    ''' colour and the connecting line mark.
+    ''' colour and the connecting line mark (the analyser's blocks when the editor gave no outlines;
+    ''' the listing draws the outlines' own).
     ''' </summary>
     Protected Sub OutputLine(ByVal line As AddInGlobals.SourceLine, ByVal connection As BelveNex.PrintPreview.ConnectionKind)
         With AddInGlobals.ActiveSink
@@ -215,7 +216,7 @@ Friend Class RenderBase
                     mRenderSource.CellBackColor(Column, Color.FromArgb(CInt(Math.Min(255, 255 * .AlternativeLine.AlphaBlend / 100)), .AlternativeLine.Color))
                 Next
             End If
-            If .ConnectingLineOptions.DrawConnectingLines AndAlso connection <> BelveNex.PrintPreview.ConnectionKind.None Then
+            If .ConnectingLineOptions.DrawConnectingLines AndAlso connection <> BelveNex.PrintPreview.ConnectionKind.None AndAlso (mOutlines Is Nothing OrElse mOutlines.Count = 0) Then
                 mRenderSource.MarkConnection(connection)
             End If
 
