@@ -295,6 +295,7 @@ Partial Friend Class CodePrintJob
         AllCBElements.Clear()
         indexCache.Clear()
         lstManifestItems = New Collection
+        cbelist = New Collection
         winTextExplorer = New ProgressWindow2
         winTextExplorer.Show()
     End Sub
@@ -319,9 +320,7 @@ Partial Friend Class CodePrintJob
         AddInGlobals.ActiveProjectItem = job.Item
         AddInGlobals.ActiveProject = job.ProjectName
 
-        Dim members As SortedList = Nothing
-        If pi IsNot Nothing AndAlso m_winSolutionExplorer IsNot Nothing AndAlso pi.LoadProjectItem(job.Item, m_winSolutionExplorer) Then members = pi.ElementsByLine
-        OutLineList = ReadOutlines(job)
+        Dim members As SortedList = ReadMembers(job)
 
         Dim lines() As String = File.ReadAllLines(job.FileName)
         Dim last As Integer = If(job.LastLine <= 0, lines.Length, Math.Min(job.LastLine, lines.Length))
@@ -351,20 +350,25 @@ Partial Friend Class CodePrintJob
     End Sub
 
     ''' <summary>
-    ''' The outlines of the item's file (by start line), read while it is open in an editor.
+    ''' The members of the item (a copy of clsProjectItemMembers' list by start line) and its
+    ''' outlines (into OutLineList), read while the file is open in an editor.
     ''' </summary>
-    Private Function ReadOutlines(ByVal job As JobItem) As SortedList
+    Private Function ReadMembers(ByVal job As JobItem) As SortedList
+        Dim members As SortedList = Nothing
         Dim alreadyOpen As Boolean = True
         Dim window As EnvDTE.Window = Nothing
+        OutLineList = New SortedList
         Try
             window = AddInGlobals.OpenProjectItemWindow(job.Item, alreadyOpen)
-            Return New Outlines().GetOutlinedRegions(job.FileName, AddInGlobals.HostDte)
+            If AddInGlobals.HostDte.ActiveDocument Is Nothing AndAlso window IsNot Nothing Then window.Activate()
+            If pi IsNot Nothing AndAlso m_winSolutionExplorer IsNot Nothing AndAlso pi.LoadProjectItem(job.Item, m_winSolutionExplorer) Then members = New SortedList(pi.ElementsByLine)
+            OutLineList = New Outlines().GetOutlinedRegions(job.FileName, AddInGlobals.HostDte)
         Catch ex As Exception
-            AddInGlobals.HandleExceptionSilently(ex, ClassName & ".ReadOutlines")
-            Return New SortedList
+            AddInGlobals.HandleExceptionSilently(ex, ClassName & ".ReadMembers")
         Finally
             If Not alreadyOpen AndAlso window IsNot Nothing Then window.Close(vsSaveChanges.vsSaveChangesNo)
         End Try
+        Return members
     End Function
 
     ''' <summary>
@@ -414,11 +418,13 @@ Partial Friend Class CodePrintJob
     End Function
 
     ''' <summary>
-    ''' Adds a finished document to the run's multi-document, and to its project's own when export
-    ''' makes a file per project.
+    ''' Lays out a finished document and files it under its project (in the order projects come).
     ''' </summary>
     Private Sub AddReport(ByVal doc As S1PrintDocument, ByVal projectName As String)
-        If Not filenameBlocks.ContainsKey(projectName) Then filenameBlocks(projectName) = New List(Of S1PrintDocument)
+        If Not filenameBlocks.ContainsKey(projectName) Then
+            filenameBlocks(projectName) = New List(Of S1PrintDocument)
+            cbelist.Add(projectName)
+        End If
         CType(filenameBlocks(projectName), List(Of S1PrintDocument)).Add(doc)
         doc.Generate()
     End Sub
@@ -501,7 +507,7 @@ Partial Friend Class CodePrintJob
         If mode = AddInGlobals.ScanMode.IS_EXPORTING Then
             Export(front)
         Else
-            m_S1MultiDocument = Combine(front, filenameBlocks.Keys)
+            m_S1MultiDocument = Combine(front, cbelist)
             CloseProgress()
             If mode = AddInGlobals.ScanMode.IS_PREVIEWING Then
                 ShowPreview()
@@ -537,10 +543,10 @@ Partial Friend Class CodePrintJob
         Dim folder As String = AddInGlobals.ActiveSink.ExportOptions.Name
         Dim solutionName As String = Path.GetFileNameWithoutExtension(AddInGlobals.HostDte.Solution.FullName)
         If Not AddInGlobals.ActiveSink.ExportOptions.IsEnabled Then
-            m_S1MultiDocument = Combine(front, filenameBlocks.Keys)
+            m_S1MultiDocument = Combine(front, cbelist)
             OutputControl(m_S1MultiDocument, folder, Rules.ExportFileName(solutionName, "")).Export(False)
         Else
-            For Each key As Object In New ArrayList(filenameBlocks.Keys)
+            For Each key As Object In cbelist
                 m_S1MultiDocument = Combine(New List(Of S1PrintDocument)(front), New Object() {key})
                 OutputControl(m_S1MultiDocument, folder, Rules.ExportFileName(solutionName, CStr(key))).Export(False)
             Next
