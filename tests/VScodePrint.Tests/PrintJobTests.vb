@@ -78,6 +78,7 @@ Public Class PrintJobTests
             Assert.StartsWith(IO.Path.Combine(folder, "Demo_"), files(0))
         End Using
         Assert.Equal("Demo_Core.pdf", CodePrintJob.Rules.ExportFileName("Demo", "Core"))
+        Assert.Equal(StringTable.GetString(1047) & ".pdf", CodePrintJob.Rules.ExportFileName("", ""))
     End Sub
 
     <Fact>

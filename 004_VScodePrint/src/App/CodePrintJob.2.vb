@@ -869,9 +869,11 @@ Partial Friend Class CodePrintJob
         End Function
 
         ''' <summary>
-        ''' The export file: the solution's name, with the project's when each project gets a file.
+        ''' The export file: the solution's name (the product's without a solution), with the
+        ''' project's when each project gets a file.
         ''' </summary>
         Friend Shared Function ExportFileName(ByVal solutionName As String, ByVal projectName As String) As String
+            If solutionName = "" Then solutionName = StringTable.GetString(1047)
             Return If(projectName = "", solutionName, solutionName & "_" & projectName) & ".pdf"
         End Function
     End Class

@@ -771,8 +771,9 @@ Namespace VScodePrint
                 End If
 
                 ' This overrides Mode for every item except MODULE, CUSTOM_SELECTION and NONE.
-                ' Commands without an item keep NONE, so the Mode set earlier survives for them.
-                SetItemKind(aItem)
+                ' Commands without an item keep NONE, so the Mode set earlier survives for them,
+                ' as does the scope of a check-state file given in the argument.
+                If Not (isUsingSelectionInRegedit AndAlso isOkEnabled AndAlso Arguments.ContainsKey(3)) Then SetItemKind(aItem)
 
                 Select Case aAction
 
