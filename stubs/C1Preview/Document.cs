@@ -54,7 +54,7 @@ namespace C1.C1Preview
     public class PageLayout
     {
         private readonly C1PrintDocument _doc;
-        private RenderObject _header, _footer;
+        private RenderObject _header, _footer, _watermark;
         internal PageLayout(C1PrintDocument doc) { _doc = doc; }
 
         public C1PageSettings PageSettings { get; } = new C1PageSettings();
@@ -70,6 +70,13 @@ namespace C1.C1Preview
         {
             get => _footer;
             set { _footer = value; if (value != null) value.OwnerDocument = _doc; }
+        }
+
+        /// <summary>Drawn on every page under everything else, from the top-left of the margins.</summary>
+        public RenderObject Watermark
+        {
+            get => _watermark;
+            set { _watermark = value; if (value != null) value.OwnerDocument = _doc; }
         }
     }
 
@@ -230,6 +237,7 @@ namespace C1.C1Preview
                     p.ColX = l;
                     p.Top = t;
                     p.Bottom = bottom;
+                    if (PageLayout.Watermark != null) PlaceFixed(PageLayout.Watermark, page, l, t, w);
                     if (header != null && (!firstPage || PageLayouts.PrintHeaderOnFirstPage))
                     {
                         PlaceFixed(header, page, l, t, w);

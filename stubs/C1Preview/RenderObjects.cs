@@ -588,6 +588,23 @@ namespace C1.C1Preview
         }
     }
 
+    /// <summary>A picture at its own size, scaled down to the width it gets.</summary>
+    public class RenderImage : RenderObject
+    {
+        public RenderImage(Image image) { Image = image; }
+        public Image Image { get; set; }
+
+        internal override double ContentNaturalWidth() => Image == null ? 0 : Image.Width * 1440.0 / Image.HorizontalResolution;
+        private double Scale(double width) => Image == null ? 0 : Math.Min(1, width / ContentNaturalWidth());
+        internal override double ContentHeight(double width) => Image == null ? 0 : Image.Height * 1440.0 / Image.VerticalResolution * Scale(width);
+
+        internal override void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width)
+        {
+            if (Image == null) return;
+            dc.G.DrawImage(Image, dc.Rect(x, y, ContentNaturalWidth() * Scale(width), ContentHeight(width)));
+        }
+    }
+
     /// <summary>A shape drawn by DrawShape over its whole area (in a table cell: the cell).</summary>
     public class RenderShapeBase : RenderObject
     {

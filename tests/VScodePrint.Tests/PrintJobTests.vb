@@ -82,7 +82,7 @@ Public Class PrintJobTests
     End Sub
 
     <Fact>
-    Public Sub DocumentTakesPaperMarginsHeaderAndFooterFromTheSettings()
+    Public Sub DocumentTakesPaperMarginsWatermarkHeaderAndFooterFromTheSettings()
         UseSettings()
         Dim doc As S1PrintDocument = CodePrintJob.Rules.NewDocument("Main.vb", IO.Path.Combine("src", "Main.vb"), "Core", "Demo", "")
         Assert.True(doc.Landscape)
@@ -95,6 +95,16 @@ Public Class PrintJobTests
         Assert.Equal({"Main.vb", "Core", "(PageNo)"}, {header.Cells(0, 0).Text, header.Cells(0, 1).Text, header.Cells(0, 2).Text})
         Dim footer = CType(doc.PageLayout.PageFooter, C1.C1Preview.RenderTable)
         Assert.Equal({"", "Confidential", "(PageNo) / (PageCount)"}, {footer.Cells(0, 0).Text, footer.Cells(0, 1).Text, footer.Cells(0, 2).Text})
+
+        Assert.Null(doc.PageLayout.Watermark)
+        Dim picture As String = IO.Path.Combine(mFolder, "mark.png")
+        Using image As New Drawing.Bitmap(20, 10)
+            image.Save(picture, Drawing.Imaging.ImageFormat.Png)
+        End Using
+        AddInGlobals.ActiveSink.Watermark.Output = True
+        AddInGlobals.ActiveSink.Watermark.Filename = picture
+        Dim marked = CType(CodePrintJob.Rules.NewDocument("Main.vb", "", "", "", "").PageLayout.Watermark, C1.C1Preview.RenderImage)
+        Assert.Equal(20, marked.Image.Width)
 
         AddInGlobals.ActiveSink.PageSetup.Margins.Label = StringTable.GetString(17472)
         Assert.Equal(1, CodePrintJob.Rules.Margin(1, AddInGlobals.ActiveSink.PageSetup.Margins.Label).ConvertUnit(C1.C1Preview.UnitTypeEnum.Inch), 3)

@@ -684,8 +684,8 @@ Partial Friend Class CodePrintJob
         End Sub
 
         ''' <summary>
-        ''' A document with the settings' fonts, colour, paper, orientation, margins, header and
-        ''' footer, for a project item (file, project and class may be empty).
+        ''' A document with the settings' fonts, colour, paper, orientation, margins, watermark,
+        ''' header and footer, for a project item (file, project and class may be empty).
         ''' </summary>
         Friend Shared Function NewDocument(ByVal caption As String, ByVal fileName As String, ByVal projectName As String, ByVal solutionName As String, ByVal className As String) As S1PrintDocument
             Dim doc As New S1PrintDocument With {.ID = caption}
@@ -700,6 +700,7 @@ Partial Friend Class CodePrintJob
                     doc.MarginLeft = Margin(.Maximum, .Label)
                     doc.MarginRight = Margin(.[Step], .Label)
                 End With
+                If .Watermark.Output AndAlso File.Exists(.Watermark.Filename) Then doc.PageLayout.Watermark = New RenderImage(Drawing.Image.FromFile(.Watermark.Filename))
                 Dim fields() As String = {fileName, projectName, solutionName, className}
                 With .HeaderFooter
                     doc.SetPageHeaderFooter(FieldText(.Header.RangeMiddle, fields) & "|" & FieldText(.Header.RangeStart, fields) & "|" & FieldText(.Header.RangeEnd, fields),
