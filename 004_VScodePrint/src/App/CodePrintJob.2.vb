@@ -62,11 +62,13 @@ Partial Friend Class CodePrintJob
 
                 Case Else
                     Dim lastProject As String = Nothing
+                    Dim tasks As List(Of TaskItem) = Nothing
+                    If AddInGlobals.ActiveSink.TaskList.Output AndAlso AddInGlobals.TaskList IsNot Nothing Then tasks = ReadTaskList(AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION_TASK_LIST)
                     For Each job As JobItem In GatherItems(explorer, itemKey)
                         If winTextExplorer.Cancelled Then Exit For
                         If lastProject IsNot Nothing AndAlso job.ProjectName <> lastProject Then EndProject(lastProject)
                         lastProject = job.ProjectName
-                        RenderItem(job)
+                        RenderItem(job, tasks)
                     Next
                     If lastProject IsNot Nothing Then EndProject(lastProject)
             End Select
@@ -312,9 +314,9 @@ Partial Friend Class CodePrintJob
 
     ''' <summary>
     ''' Renders one project item into its own document: its text, language, outlines and members,
-    ''' then its tasks and index when the settings ask for them.
+    ''' then its tasks (of the solution's, when they are printed) and index when the settings ask.
     ''' </summary>
-    Private Sub RenderItem(ByVal job As JobItem)
+    Private Sub RenderItem(ByVal job As JobItem, ByVal tasks As List(Of TaskItem))
         winTextExplorer.ReportStatus(Path.GetFileName(job.FileName))
         If m_winSolutionExplorer IsNot Nothing Then m_winSolutionExplorer.SetStatusText(job.FileName)
         AddInGlobals.ActiveProjectItem = job.Item
@@ -335,9 +337,9 @@ Partial Friend Class CodePrintJob
         m_SubDoc1.Body.Children.Add(area)
         lstManifestItems.Add(New Object() {Path.GetFileName(job.FileName), area, members})
 
-        If AddInGlobals.ActiveSink.TaskList.Output AndAlso AddInGlobals.TaskList IsNot Nothing Then
+        If tasks IsNot Nothing Then
             Using report As New ProjectPrintState
-                For Each task As TaskItem In ReadTaskList(AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION_TASK_LIST)
+                For Each task As TaskItem In tasks
                     If String.Equals(task.Filename, job.FileName, StringComparison.OrdinalIgnoreCase) Then report.Add(task)
                 Next
                 If report.Count > 0 Then report.Render(m_SubDoc1)
