@@ -18,7 +18,7 @@ Namespace VScodePrint
 <PackageRegistration(UseManagedResourcesOnly:=True, AllowsBackgroundLoading:=True)> _
 <InstalledProductRegistration("#110", "#112", "22.0.2.21115", IconResourceID:=400)> _
 <ProvideMenuResource("Menus.ctmenu", 1)> _
-<Guid(PackageGuidString)> _
+<Guid(CommandsPackage.PackageGuidString)> _
 <ProvideToolWindow(GetType(tbSolutionExplorer))> _
 Public NotInheritable Class CommandsPackage
     Inherits AsyncPackage
