@@ -601,7 +601,9 @@ namespace C1.C1Preview
         internal override void DrawContent(RenderFragment f, DrawContext dc, double x, double y, double width)
         {
             if (Image == null) return;
-            dc.G.DrawImage(Image, dc.Rect(x, y, ContentNaturalWidth() * Scale(width), ContentHeight(width)));
+            double w = ContentNaturalWidth() * Scale(width);
+            double dx = Style.TextAlignHorz == AlignHorzEnum.Center ? (width - w) / 2 : Style.TextAlignHorz == AlignHorzEnum.Right ? width - w : 0;
+            dc.G.DrawImage(Image, dc.Rect(x + dx, y, w, ContentHeight(width)));
         }
     }
 

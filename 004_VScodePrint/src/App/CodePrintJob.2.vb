@@ -500,6 +500,7 @@ Partial Friend Class CodePrintJob
             AddIndex(doc)
             AddReport(doc, "")
         End If
+        If AddInGlobals.ActiveSink.Bitmaps.OutputBitmaps AndAlso Directory.Exists(AddInGlobals.ActiveSink.Bitmaps.FolderName) Then AddBitmaps(AddInGlobals.ActiveSink.Bitmaps.FolderName)
         Dim front As New List(Of S1PrintDocument)
         If AddInGlobals.ActiveSink.PrintOptions.OutputCoversheet AndAlso File.Exists(AddInGlobals.ActiveSink.PrintOptions.CoversheetName) Then front.Add(CoverSheet(AddInGlobals.ActiveSink.PrintOptions.CoversheetName))
         If AddInGlobals.ActiveSink.TableOfContents.Output AndAlso lstManifestItems.Count > 0 Then front.Add(Contents())
@@ -522,10 +523,32 @@ Partial Friend Class CodePrintJob
     End Sub
 
     ''' <summary>
+    ''' The pictures of the bitmaps folder, each under its file name, aligned as the settings say;
+    ''' a file that is no picture is passed over.
+    ''' </summary>
+    Private Sub AddBitmaps(ByVal folder As String)
+        Dim doc As S1PrintDocument = NewDocument(Path.GetFileName(folder), "", "", Nothing)
+        Dim alignments() As AlignHorzEnum = {AlignHorzEnum.Left, AlignHorzEnum.Center, AlignHorzEnum.Right}
+        For Each fileName As String In Directory.GetFiles(folder)
+            Dim picture As RenderImage
+            Try
+                picture = New RenderImage(Drawing.Image.FromFile(fileName))
+            Catch ex As Exception
+                AddInGlobals.HandleExceptionSilently(ex, ClassName & ".AddBitmaps")
+                Continue For
+            End Try
+            picture.Style.TextAlignHorz = alignments(AddInGlobals.ActiveSink.Bitmaps.Alignment)
+            doc.Body.Children.Add(New RenderText(Path.GetFileName(fileName), doc.getStyle(enFonts.TOKEN_Source_Code)))
+            doc.Body.Children.Add(picture)
+        Next
+        AddReport(doc, "")
+    End Sub
+
+    ''' <summary>
     ''' One multi-document of the front documents and the documents of the given projects.
     ''' </summary>
     Private Function Combine(ByVal front As List(Of S1PrintDocument), ByVal projects As ICollection) As S1MultiDocument
-        Dim multi As New S1MultiDocument With {.Landscape = m_S1MultiDocument.Landscape, .isReg = isVerified}
+        Dim multi As New S1MultiDocument With {.Landscape = m_S1MultiDocument.Landscape, .isReg = isVerified, .Printer = AddInGlobals.ActiveSink.PrinterSetup.OutputDevice}
         For Each key As Object In projects
             For Each doc As S1PrintDocument In CType(filenameBlocks(key), List(Of S1PrintDocument))
                 multi.AddDocument(doc, False, False)

@@ -13,6 +13,7 @@ Public Class S1MultiDocument
     Private mtLandscape As Boolean
     Private m_ShowProgress As Boolean
     Private m_ProductVersion As String
+    Private m_Printer As String = ""
 
     Public Sub New()
         Me.DoEvents = True
@@ -127,11 +128,13 @@ Public Class S1MultiDocument
         Get
             Dim printerup As New PrinterSettings
             ' A new PrinterSettings reports the default printer.
+            If Not String.IsNullOrEmpty(m_Printer) Then Return m_Printer
             Return printerup.PrinterName
         End Get
         Set(ByVal value As String)
             Dim printerup As New PrinterSettings
             printerup.PrinterName = value
+            m_Printer = value
         End Set
     End Property
 

@@ -277,6 +277,7 @@ Public Class S1PrintPreviewControl
     Public Sub Print(ByVal ShowDialog As Boolean)
         Dim settings As New PrinterSettings
         If PrintDocument IsNot Nothing AndAlso Not String.IsNullOrEmpty(PrintDocument.Printer) Then settings.PrinterName = PrintDocument.Printer
+        If PrintDocument Is Nothing AndAlso S1MultiDocument IsNot Nothing Then settings.PrinterName = S1MultiDocument.Printer
         settings.DefaultPageSettings.Color = m_ColorMode
         If ShowDialog Then
             Using dlg As New PrintDialog With {.PrinterSettings = settings, .UseEXDialog = True}
