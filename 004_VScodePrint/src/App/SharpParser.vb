@@ -51,7 +51,7 @@ Friend Class SharpParser
     Private mWeight As PrintState.FontWeight
 
     ''' <summary>
-    ''' Takes the lines of a source file and the rules of its language (C#), and starts at the
+    ''' Takes the lines of a source file and the rules of its language (C#, or that of a parser built on this one), and starts at the
     ''' first line, outside any comment, with both flags clear.
     ''' </summary>
     Friend Sub Load(ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage)
