@@ -9,17 +9,8 @@ Partial Friend Class BasicStyleRenderer
     ''' ElementsByLine), or Nothing.
     ''' </summary>
     Friend Sub Render(ByVal document As S1PrintDocument, ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage, ByVal members As SortedList)
-        mParser.Load(lines, language)
-        mParser.Detail = True
-        Owner = mParser.Rules.Settings
-        mAnalyser.Initialize()
         mLineCount = lines.Length
-        BeginRender(document, members, mRenderTransform)
-        Do Until mParser.AtEnd
-            mColorLine = mParser.ParseLine()
-            OutputLine(mColorLine, mAnalyser.Analyse(mColorLine))
-        Loop
-        EndRender()
+        RenderCode(mParser, mAnalyser, document, lines, language, members, mRenderTransform)
     End Sub
 
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)

@@ -302,6 +302,24 @@ Friend Class RenderBase
     End Function
 
     ''' <summary>
+    ''' Renders a project item's lines through a code parser: its language's rules become the
+    ''' settings, and each parsed line goes out with the analyser's connection, between
+    ''' BeginRender and EndRender.
+    ''' </summary>
+    Protected Sub RenderCode(ByVal parser As SharpParser, ByVal analyser As ConnectionAnalyser, ByVal document As BelveNex.PrintPreview.S1PrintDocument, ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage, ByVal members As SortedList, ByVal index As IndexCache)
+        parser.Load(lines, language)
+        parser.Detail = True
+        Owner = parser.Rules.Settings
+        analyser.Initialize()
+        BeginRender(document, members, index)
+        Do Until parser.AtEnd
+            Dim line As AddInGlobals.SourceLine = parser.ParseLine()
+            OutputLine(line, analyser.Analyse(line))
+        Loop
+        EndRender()
+    End Sub
+
+    ''' <summary>
     ''' Ends the project item's rendering and lets go of its document, members and styles.
     ''' </summary>
     Protected Sub EndRender()
