@@ -471,12 +471,10 @@ namespace BelveNex.Outlines
                                     SpanText = outline.CollapsedHintForm.ToString(),
                                     IsExpanded = !outline.IsCollapsed,
                                 };
-                                // SortedList keys must be unique. A second region starting on the
+                                // SortedList keys must be unique: of the regions starting on the
                                 // same line, such as a nested region opening on its parent's first
-                                // line, makes Add throw ArgumentException. Here the catch below
-                                // swallows it, so the caller gets the entries added before that
-                                // point.
-                                sl.Add(o.StartLine, o);
+                                // line, the first is kept.
+                                if (!sl.ContainsKey(o.StartLine)) sl.Add(o.StartLine, o);
                             }
  
                         }
@@ -536,10 +534,8 @@ namespace BelveNex.Outlines
                             StartRow = -1, EndRow = -1,
                             IsExpanded = false
                         };
-                        // The same unique-key rule applies here, but nothing catches the
-                        // exception, so a second region starting on an already used line
-                        // propagates to the caller.
-                        sl.Add(o.StartLine, o);
+                        // The same unique-key rule applies here: the first region of a line is kept.
+                        if (!sl.ContainsKey(o.StartLine)) sl.Add(o.StartLine, o);
                     }
                 }
             }

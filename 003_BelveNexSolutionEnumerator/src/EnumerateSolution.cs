@@ -35,7 +35,7 @@ namespace BelveNex.SolutionEnumerator
         private SortedList _imageList;
         private readonly string _imageListPath;
 
-        private readonly bool _trace = true;
+        private readonly bool _trace;
         private string _logFilename = "BelveNex.SolutionEnumerator";
 
         /// <summary>
@@ -61,6 +61,7 @@ namespace BelveNex.SolutionEnumerator
             this._DTE = dte;
             this._imageListPath = imageListPath;
             _imageList = ImageList;
+            _trace = trace;
         }
 
         private string CreateTmpFile(string ext)

@@ -92,7 +92,7 @@ Module Program
         For i As Integer = 0 To lines.Length - 1
             Dim text As String = lines(i).Trim().ToLowerInvariant()
             If text.StartsWith("#region") Then open.Push(i + 1)
-            If text.StartsWith("#end region") AndAlso open.Count > 0 Then
+            If (text.StartsWith("#end region") OrElse text.StartsWith("#endregion")) AndAlso open.Count > 0 Then
                 Dim start As Integer = open.Pop()
                 outlines.Add(start, New BelveNex.Outlines.Outline(start, 0, i + 1, 0, True, False, ""))
             End If

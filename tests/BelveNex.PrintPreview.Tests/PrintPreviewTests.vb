@@ -52,7 +52,15 @@ Public Class PrintPreviewTests
         Assert.True(code.FontBold)
         Assert.Equal(Color.Green.ToArgb(), comment.TextColor.ToArgb())
         Assert.Equal(Color.Yellow.ToArgb(), comment.BackColor.ToArgb())
-        Assert.True(doc.CharWidth(code) > 0)
+        Dim width As Double = doc.CharWidth(code)
+        Assert.True(width > 0)
+        Dim large As Style = doc.Style.Children.Add()
+        large.FontName = code.FontName
+        large.FontSize = 30
+        Assert.True(doc.CharWidth(large) > width)
+        ' A white background is stored as transparent, and found so.
+        Dim onWhite As New clsFontItem("TOKEN_Keyword", 9, "Keyword", "Arial", 9, Color.Blue, Color.White, False, False, False, True, True, False)
+        Assert.Equal(0, doc.getStyle(onWhite, True).BackColor.A)
         Assert.True(doc.CalcText("Public Sub Main()", code) > doc.CalcText("Sub", code))
         ' The footer takes the footer font item, the header its own.
         doc.SetPageHeaderFooter("File||Date", "||Page (PageNo) of (PageCount)", 1, False, False)
@@ -64,7 +72,7 @@ Public Class PrintPreviewTests
     Public Sub Grid_IsBuiltFromColumnSpecsHeadingsAndCells()
         Dim doc As S1PrintDocument = NewDocument()
         Dim grid As New S1RenderGrid(New S1RenderArea(doc))
-        grid.ColumnFormats("35<~|20^|15>")
+        grid.ColumnFormats("35<~|20^+|15>_")
         grid.ColumnHeadings("Name|^Kind|Size")
         grid.AppendCellText("Main", "Sub", "12")
         grid.InsertRow()
@@ -72,6 +80,7 @@ Public Class PrintPreviewTests
         Assert.Equal(3, grid.Cols.Count)
         Assert.Equal(35.0, grid.Cols(0).Width.Value)
         Assert.Equal(AlignHorzEnum.Center, grid.Cells(1, 1).Style.TextAlignHorz)
+        Assert.Equal({AlignVertEnum.Top, AlignVertEnum.Center, AlignVertEnum.Bottom}, Enumerable.Range(0, 3).Select(Function(c) grid.Cols(c).Style.TextAlignVert).ToArray())
         Assert.False(grid.Cols(0).Style.WordWrap)
         Assert.Equal("Kind", CellText(grid, 0, 1))
         Assert.Equal(90.0F, grid.Cells(0, 1).RenderObject.Style.TextAngle)
@@ -80,6 +89,11 @@ Public Class PrintPreviewTests
         Assert.Equal(3, grid.Rows.Count)
         Assert.Equal("Run", CellText(grid, 1, 0))
         Assert.Equal("12", CellText(grid, 2, 2))
+        ' FillCells adds a row per line, each from the first column.
+        grid.CurrentColumnIndex = 0
+        grid.FillCells("a1|b1|c1" & vbLf & "a2|b2|c2")
+        Assert.Equal(5, grid.Rows.Count)
+        Assert.Equal({"a1", "c1", "a2", "c2"}, {CellText(grid, 3, 0), CellText(grid, 3, 2), CellText(grid, 4, 0), CellText(grid, 4, 2)})
         doc.Body.Children.Add(grid)
         doc.Generate()
         Assert.Equal(1, doc.Pages.Count)
@@ -96,7 +110,12 @@ Public Class PrintPreviewTests
         Next
         doc.Body.Children.Add(area)
         doc.Generate()
-        Assert.Equal(121, area.Children.Count)
+        ' Text is measured at its own size; a rule is drawn in the area.
+        Assert.True(area.TextWidth("Public Sub Main()") > 4 * area.TextWidth("Sub"))
+        Assert.True(area.TextHeight("Sub") < 720)
+        area.RenderLine(Color.Red, "2pt", "1mm", "1mm")
+        Assert.Equal(Color.Red.ToArgb(), area.Children(121).Style.Borders.Top.Color.ToArgb())
+        Assert.Equal(122, area.Children.Count)
         Assert.Equal("Courier New", first.Style.FontName)
         Assert.True(doc.Pages.Count > 1)
         Assert.True(doc.Ready)
@@ -160,6 +179,58 @@ Public Class PrintPreviewTests
         Assert.Equal(2, doc.Pages.Count)
         Assert.Equal(2, listing.Fragments.Count)
         Assert.Equal(1, CType(listing.Fragments(1), RenderTableFragment).TopHeaderRowCount)
+    End Sub
+
+    ''' <summary>
+    ''' A connection-line label that notes, as "top" or "bottom", the listing's page fragment and
+    ''' its column, each time it draws its letter.
+    ''' </summary>
+    Private Class LetterProbe
+        Inherits s1RenderConnectionLineLabel
+        Private ReadOnly m_Drawn As List(Of String)
+
+        Public Sub New(ByVal Drawn As List(Of String))
+            m_Drawn = Drawn
+        End Sub
+
+        Protected Overrides Sub DrawShape(ByVal g As Graphics, ByVal drawBoundsPx As Rectangle, ByVal shapeParams As RenderShapeBase.ShapeParams, ByVal pdp As PageDrawParams)
+            Using bmp As New Bitmap(Math.Max(1, drawBoundsPx.Width), Math.Max(1, drawBoundsPx.Height)), canvas As Graphics = Graphics.FromImage(bmp)
+                MyBase.DrawShape(canvas, New Rectangle(Point.Empty, bmp.Size), shapeParams, pdp)
+                If Enumerable.Range(0, bmp.Width * bmp.Height).Any(Function(i) bmp.GetPixel(i Mod bmp.Width, i \ bmp.Width).A > 0) Then
+                    Dim fragment As RenderFragment = CType(CType(shapeParams.Context, RenderFragment).Parent, RenderFragment)
+                    m_Drawn.Add(String.Format("{0} {1} {2}", If(TableCell.Row = 0, "top", "bottom"), fragment.IndexInRenderObject, TableCell.Col))
+                End If
+            End Using
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub SourceListing_LettersTheLinesThatRunOnOverAPageBreak()
+        Dim doc As S1PrintDocument = NewDocument()
+        Dim area As New S1RenderArea(doc)
+        Dim outlines As New SortedList
+        For Each lines As Integer() In {({1, 5}), ({38, 42}), ({42, 47}), ({43, 47})}
+            outlines.Add(lines(0), New Outline(lines(0), 0, lines(1), 0, True, False, ""))
+        Next
+        Dim listing As New S1RenderSourceCode(area) With {.OutlinesByStartLineNumber = outlines}
+        For n As Integer = 1 To 50
+            listing.AddLine(n)
+            If n = 42 Then listing.AddDivider(New S1RenderDivider With {.Kind = S1RenderDivider.DIVIDER_Kind.DIVIDER_NEW_PAGE})
+        Next
+        Dim drawn As New List(Of String)
+        For col As Integer = 2 To 5
+            listing.Cells(0, col).RenderObject = New LetterProbe(drawn)
+            listing.Cells(listing.Rows.Count - 1, col).RenderObject = New LetterProbe(drawn)
+        Next
+        area.Children.Add(listing)
+        doc.Body.Children.Add(area)
+        Dim files As String() = doc.Export(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".png"))
+        Array.ForEach(files, AddressOf IO.File.Delete)
+
+        ' Page 1 ends at line 41: of the lines 1-5, 38-42 (column 2), 42-47 (column 4) and 43-47
+        ' (column 2), only 38-42 runs on, under page 1 and over page 2.
+        Assert.Equal(2, files.Length)
+        Assert.Equal({"bottom 0 2", "top 1 2"}, drawn.Distinct().OrderBy(Function(d) d).ToArray())
     End Sub
 
     <Fact>

@@ -53,6 +53,11 @@ public class EnumerateSolutionTests : IDisposable
         Assert.Equal(new[] { Path.GetFileName(_folder), " App", "  Program.cs", "  Sub", "   .keep", "   a.cs", " Lib", "  Lib.cs", " readme.txt" },
             Lines(roots[0]));
         Assert.Equal(Path.Combine(_folder, "App", "Program.cs"), roots[0].Nodes[0].Nodes[0].Tag);
+
+        // Without tracing the walk opens no log file.
+        var quiet = new EnumerateSolution(VsHost.FolderSolution.Open(_folder), new SortedList(), Path.GetTempPath(), false);
+        quiet.LoadSolution(false, false);
+        Assert.Equal("BelveNex.SolutionEnumerator", typeof(EnumerateSolution).GetField("_logFilename", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(quiet));
     }
 
     [Fact]

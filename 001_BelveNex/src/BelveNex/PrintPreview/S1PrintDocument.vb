@@ -76,10 +76,7 @@ Namespace BelveNex.PrintPreview
             Dim DoCalc As Boolean = True
             ' size of this string should recalculated?
             If cacheStyle IsNot Nothing Then
-                ' Only FontName is compared with the cached style, so a later call with the same
-                ' font name but another size or weight gets the stored width back without a new
-                ' measurement.
-                If cacheStyle.FontName = TextStyle.FontName Then DoCalc = False
+                If cacheStyle.FontName = TextStyle.FontName AndAlso cacheStyle.FontSize = TextStyle.FontSize AndAlso cacheStyle.FontBold = TextStyle.FontBold AndAlso cacheStyle.FontItalic = TextStyle.FontItalic Then DoCalc = False
             End If
             If (DoCalc = False) Then Return cachedValue
 
@@ -418,11 +415,10 @@ Namespace BelveNex.PrintPreview
                     objFontItem.Foreground = Color.Black
                     objFontItem.Background = Color.Transparent
                 End If
-                Dim key As String = String.Format("{0}|{1}|{2}|{3}|{4}", objFontItem.Name, objFontItem.Size, objFontItem.Foreground.Name, objFontItem.Background.Name, objFontItem.Bold).ToUpper(_defaultCulture).Replace("#", String.Empty)
+                Dim key As String = String.Format("{0}|{1}|{2}|{3}|{4}", objFontItem.Name, objFontItem.Size, objFontItem.Foreground.Name, If(objFontItem.Background = Color.White, Color.Transparent, objFontItem.Background).Name, objFontItem.Bold).ToUpper(_defaultCulture).Replace("#", String.Empty)
                 sKey = String.Format("|{0}|", key)
                 ' When no match exists the style is built through AddStyle and then read back
-                ' under the same key; if AddStyle stores it under a different key, Item raises,
-                ' the catch logs it and Nothing is returned.
+                ' under the same key, which stores a white background as transparent.
                 If (Me.mStylesCollection.Contains(key)) Then
                     oStyle = Me.mStylesCollection.Item(key)
                 Else

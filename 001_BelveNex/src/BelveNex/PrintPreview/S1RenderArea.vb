@@ -42,8 +42,8 @@ Public Class S1RenderArea
 		' The text is attached to the document body only while it is measured, and is removed
 		' again before returning so it does not print.
 		Dim index As Integer = _printDocument.Body.Children.Add(rt)
-		' The measurement is given an area of 1 inch by 1 inch.
-		Dim sz As SizeD = rt.CalcSize(1 * Unit.Inch, 1 * Unit.Inch)
+		' The text is measured at its own size.
+		Dim sz As SizeD = rt.CalcSize(Unit.Auto, Unit.Auto)
 		_printDocument.Body.Children.Remove(rt)
 		Return sz.Height
 	End Function
@@ -59,7 +59,7 @@ Public Class S1RenderArea
 			rtext = New RenderText(Text, TextStyle)
 			' This text is attached to the body only while it is measured.
 			Dim index As Integer = _printDocument.Body.Children.Add(rtext)
-			Dim sz As SizeD = rtext.CalcSize(1 * Unit.Inch, 1 * Unit.Inch)
+			Dim sz As SizeD = rtext.CalcSize(Unit.Auto, Unit.Auto)
 			_printDocument.Body.Children.Remove(rtext)
 			rtext = Nothing
 			Return sz.Width
@@ -243,10 +243,10 @@ Public Class S1RenderArea
 		With rtab
 			.Style.Padding.Top = PaddingTop
 			.Style.Padding.Bottom = PaddingBottom
+			.Style.Borders.Top = New LineDef(Thickness, color)
 		End With
 
-		' The spacer goes to the document body, not to this area's children.
-		Dim index As Integer = _printDocument.Body.Children.Add(rtab)
+		Dim index As Integer = Me.Children.Add(rtab)
 	End Sub
 
 

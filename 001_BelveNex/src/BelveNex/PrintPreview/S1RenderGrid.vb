@@ -140,6 +140,7 @@ Namespace BelveNex.PrintPreview
                 Dim sSpec As String = Columns(i)
                 Dim cellStyle As C1.C1Preview.Style = Me.Cols(i).Style
                 sForm = ""
+                cellStyle.TextAlignVert = C1.C1Preview.AlignVertEnum.Top
                 For Each TestChar In sSpec
                     Select Case CChar(TestChar)
                         Case "<"c : cellStyle.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left
@@ -157,7 +158,6 @@ Namespace BelveNex.PrintPreview
                             sForm &= CStr(TestChar)
                     End Select
                 Next
-                cellStyle.TextAlignVert = C1.C1Preview.AlignVertEnum.Top
                 If Not sForm.EndsWith("mm") Then
                     sForm &= "mm"
                 End If
@@ -232,10 +232,12 @@ Namespace BelveNex.PrintPreview
             Dim cells() As String
             Dim AddRows As String() = Data.Split(RowSeparator)
             Dim td As RenderText
+            Dim firstRow As Integer = Me.Rows.Count
+            Dim firstColumn As Integer = CurrentColumnIndex
             ' New rows go below the existing ones, one per RowSeparator part.
-            For r As Integer = Me.Rows.Count To Me.Rows.Count + AddRows.Length - 1
-                cells = Data.Split("|"c)
-                For c = CurrentColumnIndex To cells.Length - 1
+            For r As Integer = firstRow To firstRow + AddRows.Length - 1
+                cells = AddRows(r - firstRow).Split("|"c)
+                For c = firstColumn To cells.Length - 1
                     td = New RenderText(cells(c), Me.TextStyle)
                     If Me.Cells(r, c).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left Then
                         td.Style.Padding.Left = "1mm"

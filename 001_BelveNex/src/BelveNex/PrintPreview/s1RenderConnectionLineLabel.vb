@@ -72,11 +72,11 @@ Public Class s1RenderConnectionLineLabel
                         theRow = GetTableFragmentEndRow(trf.RenderObject, CType(trf, RenderFragment).IndexInRenderObject)
                     End If
 
-                    'get next table cell - stop count if we hit this row + 2 
+                    'get the table cell at the last row before the break
                     Dim NextTableCell As C1.C1Preview.TableCell = Nothing
-                    ' Searches upward from theRow+2 and stops at the first cell found in this
+                    ' Searches upward from theRow and stops at the first cell found in this
                     ' column.
-                    For j As Integer = theRow + 2 To (0) Step -1
+                    For j As Integer = theRow To (0) Step -1
                         NextTableCell = trf.RenderObject.Cells.FindCell(j, TableCell.Col)
                         If Not (NextTableCell Is Nothing) Then Exit For
 
@@ -92,9 +92,10 @@ Public Class s1RenderConnectionLineLabel
                         Return
                     End If
 
-                    ' Draws only when Row+SpanRows-2 is greater than theRow. Example: with theRow
-                    ' 16, a cell at row 15 spanning 4 gives 17 and draws.
-                    If (NextTableCell.Row + NextTableCell.SpanRows - 2) <= theRow Then
+                    ' Draws only when the cell's last row, Row+SpanRows-1, is past theRow, so its
+                    ' line runs on over the break. Example: with theRow 16, a cell at row 15
+                    ' spanning 3 ends at 17 and draws.
+                    If (NextTableCell.Row + NextTableCell.SpanRows - 1) <= theRow Then
                         BasPrintPreviewMain._isPreviewActive = False
                         Return
                     End If
