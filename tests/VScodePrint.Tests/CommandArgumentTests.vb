@@ -33,6 +33,10 @@ Public Class CommandArgumentTests
     Public Sub QuotedValueKeepsSeparatorsAndSpaces()
         Dim pairs = ReadPairs("-" & StringTable.GetString(201) & " -""C:\My Files\checked-items.txt""")
         Assert.Equal("C:\My Files\checked-items.txt", pairs(StringTable.GetString(201)))
+        ' The space after a closing quote makes no token of its own.
+        pairs = ReadPairs("-" & StringTable.GetString(190) & " -""C:\My Folder"" -" & StringTable.GetString(153) & " -Demo.sln")
+        Assert.Equal("C:\My Folder", pairs(StringTable.GetString(190)))
+        Assert.Equal("Demo.sln", pairs(StringTable.GetString(153)))
     End Sub
 
     <Fact>

@@ -283,7 +283,7 @@ Partial Friend Class CodePrintJob
                 Case AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECTITEM_TASK_LIST
                     If Not String.Equals(document, activeFile, StringComparison.OrdinalIgnoreCase) Then Continue While
             End Select
-            tasks.Add(New TaskItem With {.Description = message, .ProjectName = projectName, .Filename = document, .Line = line})
+            tasks.Add(New TaskItem With {.Description = message, .ProjectName = projectName, .Filename = document, .Line = line + 1})
         End While
         Return tasks
     End Function

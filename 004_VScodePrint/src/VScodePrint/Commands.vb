@@ -329,6 +329,7 @@ Namespace VScodePrint
 
                 Dim inValue As String = ""
                 Dim message As String = ""
+                Arguments.Clear()
 
                 If isUsingSelectionInRegedit Then
                     If ProgressWindow IsNot Nothing Then
@@ -337,10 +338,6 @@ Namespace VScodePrint
                     inValue = commandArgs.InValue.ToString()
                     message = String.Format(StringTable.GetString(69684), Me.GetType().FullName, inValue)
                     AddInGlobals.Logger.WriteMessage(message)
-                    ' This is the only place Arguments is cleared. A later call without an
-                    ' argument still sees the last parsed set, so validation runs again and an
-                    ' export still picks up slot 5.
-                    Arguments.Clear()
                     LoadKvPairs(inValue)
 
                     tmpPath = ""
@@ -349,6 +346,11 @@ Namespace VScodePrint
                     ' well.
                     If Arguments.ContainsKey(4) Then
                         tmpPath = Arguments.Item(4)
+                    ElseIf Arguments.ContainsKey(0) Then
+                        ' Without slot 4, the log goes into the slot 0 folder under a name
+                        ' built from product name, version and Now.Ticks, so each run gets its
+                        ' own file. If that folder does not exist, the lines reach only Logger.
+                        tmpPath = Path.Combine(Arguments.Item(0), String.Format(StringTable.GetString(27726), My.Application.Info.ProductName, My.Application.Info.Version, Now.Ticks))
                     End If
 
                     WriteToTLIFile(StringTable.GetString(69769))
@@ -403,16 +405,6 @@ Namespace VScodePrint
                         WriteToTLIFile(message)
                     End If
 
-                    If Not Arguments.ContainsKey(4) Then
-                        If Arguments.ContainsKey(0) Then
-                            ' Without slot 4, the log goes into the slot 0 folder under a name
-                            ' built from product name, version and Now.Ticks, so each run gets its
-                            ' own file. The header lines written above went only to Logger,
-                            ' because tmpPath was still empty. If that folder does not exist, the
-                            ' final error line cannot open the file and reaches only Logger.
-                            tmpPath = Path.Combine(Arguments.Item(0), String.Format(StringTable.GetString(27726), My.Application.Info.ProductName, My.Application.Info.Version, Now.Ticks))
-                        End If
-                    End If
                 End If
 
                 If isOkEnabled And hasErrors Then

@@ -234,11 +234,6 @@ Partial Class PrintOptionsWindow
             With ActiveSink.PageSetup.Margins
                 Select Case .Label
                     Case StringTable.GetString(17472)
-                        ' 5 and 12.7 describe the same width, since 5 × 2.54 = 12.7.
-                        txtMarginTop.Maximum = 5
-                        txtMarginBottom.Maximum = 5
-                        txtMarginLeft.Maximum = 5
-                        txtMarginRight.Maximum = 5
                         Try
                             ' 0.394 is roughly 1 / 2.54, so this scales centimetres to inches; for
                             ' example, 2.54 × 0.394 ≈ 1.00. A failed conversion falls back to the
@@ -262,6 +257,11 @@ Partial Class PrintOptionsWindow
                         Catch ex As Exception
                             txtMarginRight.Value = txtMarginRight.Minimum
                         End Try
+                        ' 5 and 12.7 describe the same width, since 5 × 2.54 = 12.7.
+                        txtMarginTop.Maximum = 5
+                        txtMarginBottom.Maximum = 5
+                        txtMarginLeft.Maximum = 5
+                        txtMarginRight.Maximum = 5
                     Case StringTable.GetString(17436)
                         ' The maximum is raised before the values are scaled, so a converted value
                         ' up to 5 × 2.54 = 12.7 still fits.
@@ -373,8 +373,8 @@ Partial Class PrintOptionsWindow
             If ActiveSink.PageSetup.Margins.Minimum <> aValue Then
                 ActiveSink.PageSetup.Margins.Minimum = aValue
                 QueueInitialization()
-                IsPreviewing = False
             End If
+            IsPreviewing = False
         End If
 
     End Sub
@@ -389,8 +389,8 @@ Partial Class PrintOptionsWindow
                 If .Maximum <> aValue Then
                     ActiveSink.PageSetup.Margins.Maximum = aValue
                     QueueInitialization()
-                    IsPreviewing = False
                 End If
+                IsPreviewing = False
             End With
         End If
     End Sub
@@ -405,8 +405,8 @@ Partial Class PrintOptionsWindow
                 If .[Step] <> aValue Then
                     ActiveSink.PageSetup.Margins.[Step] = aValue
                     QueueInitialization()
-                    IsPreviewing = False
                 End If
+                IsPreviewing = False
 
             End With
         End If
@@ -423,8 +423,8 @@ Partial Class PrintOptionsWindow
                 If .[Default] <> aValue Then
                     ActiveSink.PageSetup.Margins.[Default] = aValue
                     QueueInitialization()
-                    IsPreviewing = False
                 End If
+                IsPreviewing = False
 
             End With
         End If

@@ -91,30 +91,28 @@ Partial Friend Class PrintOptionsWindow
 
             chkDrawConnectingLines.IsChecked = AddInGlobals.ActiveSink.ConnectingLineOptions.DrawConnectingLines
 
+            ' These handlers are attached before the Select Case below, so checking a button
+            ' there raises Checked and runs ConnectingLineThickness_Changed, which returns
+            ' early only while IsPreviewing is True.
+            AddHandler rbtnConnectingLinesThickness_1.Checked, AddressOf ConnectingLineThickness_Changed
+            AddHandler rbtnConnectingLinesThickness_2.Checked, AddressOf ConnectingLineThickness_Changed
+            AddHandler rbtnConnectingLinesThickness_3.Checked, AddressOf ConnectingLineThickness_Changed
+            AddHandler rbtnConnectingLinesThickness_4.Checked, AddressOf ConnectingLineThickness_Changed
 
             If AddInGlobals.ActiveSink.ConnectingLineOptions.DrawConnectingLines = True Then
                 pnlConnectingLinesDetails.Visibility = Visibility.Visible
 
-                ' These handlers are attached before the Select Case below, so checking a button
-                ' there raises Checked and runs ConnectingLineThickness_Changed, which returns
-                ' early only while IsPreviewing is True. They are attached only when lines are on
-                ' at initialisation.
-                AddHandler rbtnConnectingLinesThickness_1.Checked, AddressOf ConnectingLineThickness_Changed
-                AddHandler rbtnConnectingLinesThickness_2.Checked, AddressOf ConnectingLineThickness_Changed
-                AddHandler rbtnConnectingLinesThickness_3.Checked, AddressOf ConnectingLineThickness_Changed
-                AddHandler rbtnConnectingLinesThickness_4.Checked, AddressOf ConnectingLineThickness_Changed
-
                 Select Case AddInGlobals.ActiveSink.ConnectingLineOptions.ConnectingLineFormat.Amount
-                    Case 1
+                    Case 4
                         rbtnConnectingLinesThickness_1.IsChecked = True
 
-                    Case 2
+                    Case 8
                         rbtnConnectingLinesThickness_2.IsChecked = True
 
-                    Case 3
+                    Case 10
                         rbtnConnectingLinesThickness_3.IsChecked = True
 
-                    Case 4
+                    Case 14
                         rbtnConnectingLinesThickness_4.IsChecked = True
 
 
@@ -394,7 +392,8 @@ Partial Friend Class PrintOptionsWindow
 
                     clrDividerLineColor.SelectedColor = App.ColorConverter.ToMediaColor(.SecondKind.Color)
 
-                    Select Case .SecondKind.Amount
+                    ' The button whose number the stored n × 4/3 stands for.
+                    Select Case Math.Round(.SecondKind.Amount * 3 / 4)
                         Case 1
                             rbtnDividerLineThickness_1.IsChecked = True
                         Case 2

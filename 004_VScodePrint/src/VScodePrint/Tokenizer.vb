@@ -16,8 +16,8 @@ Public Class Tokenizer
     ''' <summary>
     ''' Splits a line into tokens after trimming it; linetext must not be Nothing. Quote characters
     ''' are dropped. Outside quotes, minus and slash end the token and are dropped. Spaces stay in
-    ''' the token. Example: -a "x/y" /b gives "a x/y", " ", "b". An empty or blank line gives an
-    ''' empty list.
+    ''' the token, but spaces alone make no token. Example: -a "x/y" /b gives "a x/y", " b". An
+    ''' empty or blank line gives an empty list.
     ''' </summary>
     Friend Function Tokenize(ByVal linetext As String) As TokenList
         Dim tokens As New TokenList
@@ -65,9 +65,9 @@ Public Class Tokenizer
                             token.Append(chr)
                             Continue For
                         Else
-                            ' A separator with no pending text is dropped, so runs like "--" add
-                            ' no empty tokens.
-                            If token.Length > 0 Then
+                            ' A separator with no pending text, or only spaces, is dropped, so runs
+                            ' like "--" add no empty tokens.
+                            If token.ToString().Trim().Length > 0 Then
                                 tokens.Add(token.ToString())
                                 token = New System.Text.StringBuilder
                                 Continue For

@@ -108,7 +108,7 @@ Namespace VScodePrint
                                         ' of a namespace are ignored.
                                         For Each lc In li
                                             Select Case lc.Kind
-                                                Case vsCMElement.vsCMElementClass, vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementProperty, vsCMElement.vsCMElementNamespace
+                                                Case vsCMElement.vsCMElementClass, vsCMElement.vsCMElementFunction, vsCMElement.vsCMElementProperty, vsCMElement.vsCMElementNamespace, vsCMElement.vsCMElementModule
                                                     CollectCodeElement(lc, p)
                                             End Select
                                         Next

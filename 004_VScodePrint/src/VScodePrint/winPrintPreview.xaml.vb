@@ -176,7 +176,7 @@ Namespace VScodePrint
     Private Sub m_PrintPreviewPane_PropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs) Handles m_PrintPreviewPane.PropertyChanged
         m_PreviewScrollBarChanging = True
         Select Case e.PropertyName
-            Case "Pages"
+            Case "Pages", "StartPageIdx"
                 ' StartPageIdx is zero-based. With StartPageIdx 0 and 3 pages the box reads "Page
                 ' 1 of 3", First/Previous are disabled and Next/Last are enabled. With 0 pages all
                 ' four are disabled.
@@ -213,10 +213,11 @@ Namespace VScodePrint
         ' and whose PropertyChanged events are handled only after that assignment.
         Call Initialize_Objects()
 
-        ' Repeats the "Pages" logic of the PropertyChanged handler so the navigation buttons are
-        ' set even without a later Pages change.
+        ' Repeats the "Pages" logic of the PropertyChanged handler so the page box and the
+        ' navigation buttons are set even without a later Pages change.
         Dim iPage As Integer = m_PrintPreviewPane.StartPageIdx + 1
         Dim iTotalPages As Integer = m_PrintPreviewPane.Pages.Count
+        txtPage.Text = String.Format("Page {0} of {1}", iPage, iTotalPages)
         tbFirstPage.IsEnabled = iPage > 1
         tbPreviousPage.IsEnabled = iPage > 1
         tbNextPage.IsEnabled = iPage < iTotalPages

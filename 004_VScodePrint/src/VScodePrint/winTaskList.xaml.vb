@@ -197,7 +197,7 @@ Partial Friend Class TaskListWindow
             '
             While ((enumTasks.Next(1, taskItems, fetched) = Microsoft.VisualStudio.VSConstants.S_OK) AndAlso (fetched(0) = 1))
 
-                ' Nothing converts to 0 for an Integer, so a task without a line keeps 0.
+                ' The task list's line is zero-based; it is shown one-based.
                 Dim line As Integer = Nothing
                 Dim document As String = Nothing
                 Dim message As String = Nothing
@@ -216,7 +216,7 @@ Partial Friend Class TaskListWindow
                 ' Only the file name is shown, but the project lookup below still needs the full
                 ' document path as its key.
                 item.Filename = System.IO.Path.GetFileName(document)
-                item.Line = line
+                item.Line = line + 1
                 ' A task whose document is not in the project collection keeps an empty project
                 ' name.
                 If lstProjects.Contains(document) Then
