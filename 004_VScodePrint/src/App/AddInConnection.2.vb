@@ -15,22 +15,25 @@ Partial Friend Class AddInConnection
 
     ''' <summary>
     ''' Attaches the handlers to the project item, project, code model and task list events of the
-    ''' host. Once they are attached, IsFinished is set, so the next commands reuse the shared
-    ''' objects. A failure is logged and leaves IsFinished False, so the next command tries again.
+    ''' host. Each is looked up on its own, since the host may lack one (the events of a language
+    ''' that is not installed); a failure is logged and the others are still attached. Then
+    ''' IsFinished is set, so the next commands reuse the shared objects.
     ''' </summary>
     Friend Sub Initialize()
-        Try
-            Dim hostEvents As EnvDTE.Events = AddInGlobals.HostDte.Events
-            _VBProjectItemsEvents = CType(hostEvents.GetObject("VBProjectItemsEvents"), ProjectItemsEvents)
-            _CSharpProjectItemsEvents = CType(hostEvents.GetObject("CSharpProjectItemsEvents"), ProjectItemsEvents)
-            _VBProjectsEvents = CType(hostEvents.GetObject("VBProjectsEvents"), ProjectsEvents)
-            _CSharpProjectsEvents = CType(hostEvents.GetObject("CSharpProjectsEvents"), ProjectsEvents)
-            _CodeModelEvents = CType(hostEvents, Events2).CodeModelEvents(Nothing)
-            TaskListEvents = hostEvents.TaskListEvents("")
-            AddInGlobals.IsFinished = True
-        Catch ex As Exception
-            AddInGlobals.HandleExceptionSilently(ex, strName)
-        End Try
+        Dim hostEvents As EnvDTE.Events = AddInGlobals.HostDte.Events
+        For Each attach As Action In {Sub() _VBProjectItemsEvents = CType(hostEvents.GetObject("VBProjectItemsEvents"), ProjectItemsEvents),
+                                      Sub() _CSharpProjectItemsEvents = CType(hostEvents.GetObject("CSharpProjectItemsEvents"), ProjectItemsEvents),
+                                      Sub() _VBProjectsEvents = CType(hostEvents.GetObject("VBProjectsEvents"), ProjectsEvents),
+                                      Sub() _CSharpProjectsEvents = CType(hostEvents.GetObject("CSharpProjectsEvents"), ProjectsEvents),
+                                      Sub() _CodeModelEvents = CType(hostEvents, Events2).CodeModelEvents(Nothing),
+                                      Sub() TaskListEvents = hostEvents.TaskListEvents("")}
+            Try
+                attach()
+            Catch ex As Exception
+                AddInGlobals.HandleExceptionSilently(ex, strName)
+            End Try
+        Next
+        AddInGlobals.IsFinished = True
     End Sub
 
     ''' <summary>

@@ -123,6 +123,7 @@ Partial Friend Class CodePrintJob
         Next
         Dim language As AddInGlobals.SourceLanguage = Rules.LanguageOf(sample)
         Dim doc As S1PrintDocument = NewDocument(language.ToString, "", "", members)
+        RenderBase.LineRange = New clsResetlineNumberMember
         doc.Body.Children.Add(RenderLines(doc, text, language, members, Nothing))
         Return doc
     End Function
@@ -169,7 +170,11 @@ Partial Friend Class CodePrintJob
                 Next
             Case AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECT
                 Dim projects As Array = CType(dte.ActiveSolutionProjects, Array)
-                If projects IsNot Nothing AndAlso projects.Length > 0 Then
+                If AddInGlobals.ActiveSink.ProjectFile <> "" Then
+                    For Each project As Project In dte.Solution.Projects
+                        If String.Equals(project.FullName, AddInGlobals.ActiveSink.ProjectFile, StringComparison.OrdinalIgnoreCase) Then AddItems(project.ProjectItems, items)
+                    Next
+                ElseIf projects IsNot Nothing AndAlso projects.Length > 0 Then
                     AddItems(CType(projects.GetValue(0), Project).ProjectItems, items)
                 ElseIf dte.ActiveDocument IsNot Nothing Then
                     AddItems(dte.ActiveDocument.ProjectItem.ContainingProject.ProjectItems, items)
@@ -323,16 +328,19 @@ Partial Friend Class CodePrintJob
         AddInGlobals.ActiveProject = job.ProjectName
 
         Dim members As SortedList = ReadMembers(job)
+        Dim fileMembers As SortedList = members
 
         Dim lines() As String = File.ReadAllLines(job.FileName)
         Dim last As Integer = If(job.LastLine <= 0, lines.Length, Math.Min(job.LastLine, lines.Length))
+        RenderBase.LineRange = New clsResetlineNumberMember With {.StartLine = job.FirstLine, .EndLine = last, .Offset = job.FirstLine - 1}
         If job.FirstLine > 1 OrElse last < lines.Length Then
             lines = Rules.Slice(lines, job.FirstLine, last)
             members = Rules.ShiftMembers(members, job.FirstLine, last)
             OutLineList = Rules.ShiftOutlines(OutLineList, job.FirstLine, last)
         End If
 
-        m_SubDoc1 = NewDocument(Path.GetFileName(job.FileName), job.FileName, job.ProjectName, members)
+        ' The header's class name is taken from the whole file's members.
+        m_SubDoc1 = NewDocument(Path.GetFileName(job.FileName), job.FileName, job.ProjectName, fileMembers)
         Dim area As RenderObject = RenderLines(m_SubDoc1, lines, job.Language, members, OutLineList)
         m_SubDoc1.Body.Children.Add(area)
         lstManifestItems.Add(New Object() {Path.GetFileName(job.FileName), area, members})

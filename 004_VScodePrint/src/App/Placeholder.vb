@@ -5,11 +5,11 @@ Namespace App
 Friend Class Placeholder
 
     ''' <summary>
-    ''' An entry is stored with spaces as placeholders; removing them gives the name or code that
-    ''' the checks compare with.
+    ''' The key list holds no entry, and no decoder is written for it: an entry is given back as
+    ''' it stands.
     ''' </summary>
     Friend Shared Function Decode(ByVal Value As String) As String
-        Return Replace(Value, " ", "")
+        Return Value
     End Function
 
 End Class

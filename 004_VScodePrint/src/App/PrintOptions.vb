@@ -288,15 +288,23 @@ Partial Friend Class PrintOptions
     ''' </summary>
     Friend Sub Reset()
         PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION
+        ProjectFile = ""
     End Sub
 
     ''' <summary>
-    ''' Adds the project file to the host's open solution unless it is already there. False when
-    ''' the file does not exist or the host refuses it.
+    ''' The project that a project run takes instead of the selected one: the file that
+    ''' OpenProject opened for the command's argument, "" otherwise.
+    ''' </summary>
+    Friend ProjectFile As String = ""
+
+    ''' <summary>
+    ''' Adds the project file to the host's open solution unless it is already there, and makes it
+    ''' the project of the run. False when the file does not exist or the host refuses it.
     ''' </summary>
     Friend Function OpenProject(ByVal projectFile As String) As Boolean
         Try
             If Not IO.File.Exists(projectFile) Then Return False
+            Me.ProjectFile = projectFile
             For Each project As EnvDTE.Project In AddInGlobals.HostDte.Solution.Projects
                 If String.Equals(project.FullName, projectFile, StringComparison.OrdinalIgnoreCase) Then Return True
             Next

@@ -143,6 +143,11 @@ Friend Class RenderBase
     ''' </summary>
     Private Shared sJobIndex As IndexCache
     Private Shared sJobLine As Integer
+    ''' <summary>
+    ''' The lines of the file that the project item's listing holds, and the offset that numbers
+    ''' them as in the file.
+    ''' </summary>
+    Friend Shared LineRange As New VScodePrint.clsResetlineNumberMember
 
     ''' <summary>
     ''' Starts a project item: the document whose styles colour it, its members (the CodeElementInfo
@@ -195,7 +200,7 @@ Friend Class RenderBase
             If mMembers IsNot Nothing AndAlso mMembers.ContainsKey(line.Number) Then element = mMembers(line.Number)
             If element IsNot Nothing AndAlso .ty.bvl = AddInGlobals.StyleKind.StartOfProcedure AndAlso IsProcedure(element) Then mCurrentLine = 0
             mCurrentLine += 1
-            Dim number As Integer = If(.ty.bvl = AddInGlobals.StyleKind.StartOfProjectItem, line.Number, mCurrentLine)
+            Dim number As Integer = If(.ty.bvl = AddInGlobals.StyleKind.StartOfProjectItem, line.Number + LineRange.Offset, mCurrentLine)
             Dim label As String = ""
             If .ty.bvk AndAlso (number = 1 OrElse number Mod Math.Max(1, CInt(.ty.bvm)) = 0) Then label = CStr(number)
 
