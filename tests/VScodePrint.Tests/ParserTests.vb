@@ -96,7 +96,7 @@ Public Class ParserTests
 
     <Fact>
     Public Sub SqlKeywordsIgnoreCaseAndQuotesDouble()
-        Dim parser As New SqlParser
+        Dim parser As New SharpParser
         parser.Load(New String() {"SeLeCt x FROM t WHERE n = 'it''s' -- c"}, Lang.SQL)
         Dim line = parser.ParseLine()
         Assert.Equal("SeLeCt", RunOf(line, PrintState.CODE_KEYWORD))

@@ -51,8 +51,9 @@ Friend Class SharpParser
     Private mWeight As PrintState.FontWeight
 
     ''' <summary>
-    ''' Takes the lines of a source file and the rules of its language (C#, or that of a parser built on this one), and starts at the
-    ''' first line, outside any comment, with both flags clear.
+    ''' Takes the lines of a source file and the rules of its language (C#, SQL, or that of a
+    ''' parser built on this one), and starts at the first line, outside any comment, with both
+    ''' flags clear.
     ''' </summary>
     Friend Sub Load(ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage)
         mLines = lines

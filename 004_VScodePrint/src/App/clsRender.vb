@@ -43,7 +43,7 @@ Partial Friend Class SqlRenderer
 
     Private pExportSheet As IndexCache
 
-    Private pJoinProject As SqlParser
+    Private pJoinProject As SharpParser
 
     ''' <summary>
     ''' To keep track of the different groupifs that are called in a report.
@@ -82,7 +82,7 @@ Partial Friend Class SqlRenderer
         ' part.
         pResetted = False
 
-        pJoinProject = New SqlParser
+        pJoinProject = New SharpParser
     End Sub
 
     Friend Sub Dispose() Implements IDisposable.Dispose
