@@ -285,14 +285,15 @@ namespace BelveNex.Outlines
             if (RunningDocumentTable != null)
             {
                 // RDT_NoLock looks the document up without taking an edit lock, so no unlock call
-                // is needed afterwards. A file that is not open fails here and yields null.
+                // is needed afterwards. A file that is not open is reported with a success code
+                // and no document data, and yields null.
                 if (ErrorHandler.Succeeded(RunningDocumentTable.FindAndLockDocument(
                     (uint)_VSRDTFLAGS.RDT_NoLock,
                     filePath,
                     out IVsHierarchy _,
                     out uint _,
                     out IntPtr docData,
-                    out uint _)))
+                    out uint _)) && docData != IntPtr.Zero)
                 {
                     try
                     {
@@ -412,8 +413,7 @@ namespace BelveNex.Outlines
 
             if (dte != null)
             {
-                // Any exception ends the scan silently, and the list returned holds whatever was
-                // added before it.
+                // Any exception ends the scan and goes to the caller, which gets no part of a list.
                 try
                 {
                     EnvDTE.TextDocument doc = dte.ActiveDocument as EnvDTE.TextDocument;
@@ -437,7 +437,7 @@ namespace BelveNex.Outlines
                             
 
 
-                            foreach (ICollapsible outline in GetAllRegions(Filename))
+                            foreach (ICollapsible outline in GetAllRegions(Filename) ?? new ICollapsible[0])
                             {
                                 // Extent is a tracking span. It is mapped onto this one snapshot
                                 // so that positions and line lookups all refer to the same text
@@ -481,7 +481,9 @@ namespace BelveNex.Outlines
                     }
                 }
                 catch
-                { }
+                {
+                    throw;
+                }
             }
             return sl;
         }
@@ -505,9 +507,9 @@ namespace BelveNex.Outlines
                 if (textView != null)
                 {
                     ITextSnapshot textSnapshot = textView.TextBuffer.CurrentSnapshot;
-                    // This overload returns null when no view or outlining manager is found. The
-                    // loop expects a sequence.
-                    foreach (ICollapsed outline in GetCollapsedRegions(Filename))
+                    // This overload returns null when no view or outlining manager is found, which
+                    // gives no regions.
+                    foreach (ICollapsed outline in GetCollapsedRegions(Filename) ?? new ICollapsed[0])
                     {
                         SnapshotSpan extent = outline.Extent.GetSpan(textSnapshot);
 

@@ -69,9 +69,10 @@ namespace BelveNex.SolutionEnumerator
             string filename = string.Empty;
             try
             {
-                // GetTempFileName creates an empty file. Changing the extension gives a different
-                // path, which StreamWriter then creates when it first appends to it.
+                // GetTempFileName creates an empty file, which is deleted: changing the extension
+                // gives a different path, which StreamWriter then creates when it first appends to it.
                 filename = Path.GetTempFileName();
+                File.Delete(filename);
                 filename = Path.ChangeExtension(filename, ".log");
             }
             catch (Exception ex)
@@ -177,6 +178,8 @@ namespace BelveNex.SolutionEnumerator
                 }
                 else
                 {
+                    // A nested hierarchy entered at another item is not used; its reference is released.
+                    if (nestedHierarchyObj != System.IntPtr.Zero) Marshal.Release(nestedHierarchyObj);
                     _traceIndent = _traceIndent + 2;
                     recursionLevel++;
 
@@ -310,7 +313,7 @@ namespace BelveNex.SolutionEnumerator
                 // Add to TreeView
                 Changed(hierarchy, ParentNode, out thisNode, objItem, itemId, Name);
 
-                if (thisNode.ImageFilename == "")
+                if (thisNode == null || thisNode.ImageFilename == "")
                 {
                     if (thisNode == null)
                     {
@@ -585,9 +588,9 @@ namespace BelveNex.SolutionEnumerator
                 }
 
                 // Key by inages extension and folder state
-                string extn = "";
-                // A path with no dot gets an empty extension, which gives keys such as "_Closed".
-                // This differs from the "_blank_" that GetExtension returns.
+                string extn = "_blank_";
+                // A path with no dot gets "_blank_", as GetExtension gives it, so the key is the
+                // one that AddNodeToTreeView looks up.
                 if (Path.LastIndexOf(".") >= 0)
                 {
                     extn = GetExtension(Path).Replace("'", "");
@@ -632,6 +635,10 @@ namespace BelveNex.SolutionEnumerator
             {
                 LogTrace("Stage=" + stage + " " + ex.ToString());
 
+            }
+            finally
+            {
+                if (bitmap != null) bitmap.Dispose();
             }
             return imageFilename;
         }

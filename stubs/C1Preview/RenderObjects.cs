@@ -176,6 +176,8 @@ namespace C1.C1Preview
         public RenderObject Parent { get; internal set; }
         public TableCell TableCell { get; internal set; }
         public List<RenderFragment> Fragments { get; } = new List<RenderFragment>();
+        /// <summary>Page: the object starts a new page (honoured by the objects that this base places).</summary>
+        public BreakEnum BreakBefore { get; set; }
 
         public C1PrintDocument Document
         {
@@ -260,7 +262,7 @@ namespace C1.C1Preview
         internal virtual void Place(Paginator p, double dx, double width, Action<RenderFragment> attach)
         {
             double h = OuterHeight(width);
-            if (h > p.Remaining && !p.AtTop) p.Break();
+            if ((h > p.Remaining || BreakBefore == BreakEnum.Page) && !p.AtTop) p.Break();
             attach(NewFragment(p, dx, width, h));
             p.Y += h;
         }
@@ -587,6 +589,9 @@ namespace C1.C1Preview
             p.Y += i.B + s.B;
         }
     }
+
+    /// <summary>An object with no content, such as a page break.</summary>
+    public class RenderEmpty : RenderObject { }
 
     /// <summary>A picture at its own size, scaled down to the width it gets.</summary>
     public class RenderImage : RenderObject

@@ -6,6 +6,7 @@
 //   each sub-folder of it   -> a project (its own hierarchy, nested under a placeholder item)
 //   folders and files below -> folders and files of the project; loose files of the solution
 // Names that start with "." are hidden: the visible-child properties pass them over.
+// Every item shows one blank icon, handed out as an icon handle that the hierarchy keeps.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -76,6 +77,7 @@ namespace VsHost
         private readonly Dictionary<uint, uint[]> _children = new Dictionary<uint, uint[]>();
         private readonly Dictionary<uint, FolderHierarchy> _nested = new Dictionary<uint, FolderHierarchy>();
         private readonly FileSystemInfo _root;
+        private static readonly IntPtr s_iconHandle = new System.Drawing.Bitmap(16, 16).GetHicon();
 
         public FolderHierarchy(DirectoryInfo folder, bool isSolution)
         {
@@ -141,6 +143,10 @@ namespace VsHost
                     return VSConstants.S_OK;
                 case __VSHPROPID.VSHPROPID_ExtObject:
                     pvar = item.FullName;
+                    return VSConstants.S_OK;
+                case __VSHPROPID.VSHPROPID_IconHandle:
+                case __VSHPROPID.VSHPROPID_OpenFolderIconHandle:
+                    pvar = s_iconHandle.ToInt64();
                     return VSConstants.S_OK;
                 case __VSHPROPID.VSHPROPID_FirstChild:
                 case __VSHPROPID.VSHPROPID_FirstVisibleChild:

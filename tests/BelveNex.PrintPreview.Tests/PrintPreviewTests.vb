@@ -94,6 +94,11 @@ Public Class PrintPreviewTests
         grid.FillCells("a1|b1|c1" & vbLf & "a2|b2|c2")
         Assert.Equal(5, grid.Rows.Count)
         Assert.Equal({"a1", "c1", "a2", "c2"}, {CellText(grid, 3, 0), CellText(grid, 3, 2), CellText(grid, 4, 0), CellText(grid, 4, 2)})
+        ' Texts are split on the grid's own column separator.
+        grid.ColumnSeparator = ";"c
+        grid.InsertRow()
+        grid.AppendCellText("x", "y|z")
+        Assert.Equal({"x", "y|z"}, {CellText(grid, 4, 0), CellText(grid, 4, 1)})
         doc.Body.Children.Add(grid)
         doc.Generate()
         Assert.Equal(1, doc.Pages.Count)
@@ -131,13 +136,14 @@ Public Class PrintPreviewTests
         Dim second As S1PrintDocument = NewDocument()
         second.Body.Children.Add(New RenderText("two"))
         Dim skipped As S1PrintDocument = NewDocument()
-        multi.AddDocument(first, False, False)
+        ' The first document is made even: its one page and an empty one.
+        multi.AddDocument(first, True, False)
         multi.AddDocument(second, False, False)
         multi.AddDocument(skipped, False, True)
         Assert.Null(first)
         Assert.Null(skipped)
         Assert.Equal(2, multi.Items.Count)
-        Assert.Equal(2, multi.Pages.Count)
+        Assert.Equal(3, multi.Pages.Count)
         Assert.Same(marker, multi.roLineNumber)
         Assert.True(multi.Ready)
     End Sub

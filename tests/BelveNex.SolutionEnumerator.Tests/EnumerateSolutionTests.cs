@@ -24,13 +24,15 @@ public class EnumerateSolutionTests : IDisposable
 
     public void Dispose() => Directory.Delete(_folder, true);
 
-    private List<TreeNode> Walk(bool loadIcons, bool visibleNodesOnly, SortedList imageList = null)
+    /// <summary>Walks the solution; the item named noNode gets no node from the handler.</summary>
+    private List<TreeNode> Walk(bool loadIcons, bool visibleNodesOnly, SortedList imageList = null, string imageListPath = null, string noNode = null)
     {
         var roots = new List<TreeNode>();
-        var walk = new EnumerateSolution(VsHost.FolderSolution.Open(_folder), imageList ?? new SortedList(), Path.GetTempPath(), false);
+        var walk = new EnumerateSolution(VsHost.FolderSolution.Open(_folder), imageList ?? new SortedList(), imageListPath ?? Path.GetTempPath(), false);
         walk.Changed += (IVsHierarchy hierarchy, TreeNode parent, out TreeNode node, object item, object itemId, string name) =>
         {
-            node = new TreeNode(name) { Tag = item };
+            node = name == noNode ? null : new TreeNode(name) { Tag = item };
+            if (node == null) return;
             if (parent == null) roots.Add(node); else parent.Add(node);
         };
         walk.LoadSolution(loadIcons, visibleNodesOnly);
@@ -61,6 +63,14 @@ public class EnumerateSolutionTests : IDisposable
     }
 
     [Fact]
+    public void Walk_ItemWithoutANode_LeavesItsChildrenToItsParent()
+    {
+        var app = Walk(false, false, noNode: "Sub").Single().Nodes[0];
+
+        Assert.Equal(new[] { "App", " Program.cs", " .keep", " a.cs" }, Lines(app));
+    }
+
+    [Fact]
     public void Walk_VisibleNodesOnly_PassesOverHiddenItemsAtEveryLevel()
     {
         var lines = Lines(Walk(false, true).Single()).ToList();
@@ -80,6 +90,20 @@ public class EnumerateSolutionTests : IDisposable
         Assert.Equal("cs.gif", app.Nodes[0].ImageFilename);
         Assert.Equal("blank.gif", app.Nodes[1].ImageFilename);
         Assert.Equal("", app.Nodes[1].Nodes[0].ImageFilename);
+    }
+
+    [Fact]
+    public void Walk_WithHarvest_SavesIconsUnderTheKeysThatWalksLookUp()
+    {
+        var images = new SortedList();
+        var folder = Path.Combine(_folder, ".vs");
+
+        Walk(true, false, images, folder);
+        var app = Walk(false, false, images).Single().Nodes[0];
+
+        // Items without an extension (the solution, projects and folders) share the "_blank_" icon.
+        Assert.Equal(Path.Combine(folder, "_blank__Closed.gif"), app.Nodes[1].ImageFilename);
+        Assert.Equal(Path.Combine(folder, "cs_Closed.gif"), app.Nodes[0].ImageFilename);
     }
 
     [Theory]

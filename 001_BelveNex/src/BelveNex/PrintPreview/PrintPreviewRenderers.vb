@@ -49,6 +49,7 @@ Public Class S1RenderContinuationMarker
             Using brush As New Drawing.SolidBrush(fore)
                 g.DrawString(CStr(drawBoundsPx.Height), font, brush, drawBoundsPx, drawStringFormat)
             End Using
+            font.Dispose()
         End If
 
         If drawBoundsPx.Height > m_rowHeight Then
@@ -91,13 +92,14 @@ Public Class S1RenderContinuationMarker
 
                 Dim arrowFill As New SolidBrush(lt)
                 g.FillPath(arrowFill, borderpath)
+                arrowFill.Dispose()
 
                 g.DrawLines(myPen, arrowHead)
-                myPen.Dispose()
                 borderpath.Dispose()
             End If
 
         End If
+        myPen.Dispose()
     End Sub
 End Class
 
@@ -157,6 +159,8 @@ Public Class S1RenderConnectionLine
         g.DrawArc(pen, rect.Left, rect.Top, rect.Width * 2, rect.Width * 2, -90, -90)
         g.DrawLine(pen, rect.Left, CType(rect.Top + rect.Width, Integer), rect.Left, CType(rect.Bottom - rect.Width, Integer))
         g.DrawArc(pen, rect.Left, CType(rect.Bottom - (rect.Width * 2), Integer), (rect.Width * 2), rect.Width * 2, -180, -90)
+        pen.Dispose()
+        f.Dispose()
     End Sub
 End Class
 End Namespace

@@ -40,6 +40,7 @@ Public Class S1MultiDocument
                 ' without one leaves the earlier value in place.
                 roLineNumber = doc.roLineNumber
             End If
+            If EnsureEvenPages Then AddEvenPage(doc)
             Dim item As C1MultiDocumentItem = Items.Add(doc)
         End If
         ' doc is disposed and the caller's variable is set to Nothing whether or not it was added.
@@ -53,11 +54,24 @@ Public Class S1MultiDocument
     Public Overloads Sub AddDocument(ByRef doc As S1PrintDocument, ByVal Index As Integer, ByVal EnsureEvenPages As Boolean)
         ' Only this overload copies the document's orientation into Landscape.
         mtLandscape = doc.Landscape
+        If EnsureEvenPages Then AddEvenPage(doc)
         Dim item As C1MultiDocumentItem = Items.Insert(Index, doc)
         ' Only the caller's reference is cleared here; the inserted document is not disposed.
         doc = Nothing
         GC.Collect()
         GC.WaitForPendingFinalizers()
+    End Sub
+
+    ''' <summary>
+    ''' Gives a document with an odd page count an empty last page, so the document after it
+    ''' starts on a front page.
+    ''' </summary>
+    Private Sub AddEvenPage(ByVal doc As S1PrintDocument)
+        doc.Generate()
+        If doc.Pages.Count Mod 2 = 1 Then
+            doc.Body.Children.Add(New RenderEmpty With {.BreakBefore = BreakEnum.Page})
+            doc.Generate()
+        End If
     End Sub
 
     Public ReadOnly Property Ready() As Boolean

@@ -146,6 +146,7 @@ Namespace BelveNex.PrintPreview
                 rpt.ResolvedUnit = UnitTypeEnum.TWIPS
                 Dim idx As Integer = rpt.Body.Children.Add(rt)
                 xResult = rt.CalcSize(Unit.Auto, Unit.Auto).Width
+                rpt.Dispose()
             Catch ex As Exception
             End Try
             Return xResult

@@ -60,7 +60,7 @@ Namespace BelveNex.PrintPreview
                 End If
             Next
 
-            Dim lst() As String = AllText.Split("|"c)
+            Dim lst() As String = AllText.Split(ColumnSeparator)
             Dim td As RenderText = Nothing
             For i As Integer = 0 To lst.Length - 1
                 td = New RenderText(lst(i), Me.TextStyle)
@@ -236,7 +236,7 @@ Namespace BelveNex.PrintPreview
             Dim firstColumn As Integer = CurrentColumnIndex
             ' New rows go below the existing ones, one per RowSeparator part.
             For r As Integer = firstRow To firstRow + AddRows.Length - 1
-                cells = AddRows(r - firstRow).Split("|"c)
+                cells = AddRows(r - firstRow).Split(ColumnSeparator)
                 For c = firstColumn To cells.Length - 1
                     td = New RenderText(cells(c), Me.TextStyle)
                     If Me.Cells(r, c).Style.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left Then

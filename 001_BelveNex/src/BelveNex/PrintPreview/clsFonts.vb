@@ -86,7 +86,8 @@ Public Class clsFonts
     End Property
 
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
-        If disposing Then
+        ' A second call finds the sets already dropped and does nothing.
+        If disposing AndAlso m_CustomFontItems IsNot Nothing Then
             ' The sets are cleared before the references are dropped, so anything else holding the
             ' same clsFontItems instance also sees it empty.
             m_CustomFontItems.RemoveAll()

@@ -14,6 +14,7 @@ Public Class frmDPI
         Get
             graph = CreateGraphics()
             DPI = CInt(graph.DpiX)
+            graph.Dispose()
             Return DPI
         End Get
     End Property
@@ -22,6 +23,7 @@ Public Class frmDPI
         Get
             graph = CreateGraphics()
             m_DPIY = CInt(graph.DpiY)
+            graph.Dispose()
             Return m_DPIY
         End Get
     End Property
