@@ -36,6 +36,16 @@ Public Class ResourceDocumentsTests
         Assert.True(handler.Loaded)
         Assert.Equal("En", handler.Culture)
         Assert.Equal("En", handler.CultureDocument.DocumentElement.GetAttribute("Code"))
+
+        ' A German user interface selects German.
+        Dim uiCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentUICulture
+        Try
+            Threading.Thread.CurrentThread.CurrentUICulture = New Globalization.CultureInfo("de-DE")
+            culture.SelectLanguage()
+        Finally
+            Threading.Thread.CurrentThread.CurrentUICulture = uiCulture
+        End Try
+        Assert.Equal("De", culture.UiLanguage)
     End Sub
 
     <Fact>

@@ -41,11 +41,11 @@ Namespace App
         End Property
 
         ''' <summary>
-        ''' The value goes straight to Enabled, so True turns the switch on despite the name.
+        ''' True turns the general switch off.
         ''' </summary>
         Friend WriteOnly Property GeneralSwitchOff As Boolean
             Set
-                mGeneralSwitch.Enabled = value
+                mGeneralSwitch.Enabled = Not value
             End Set
         End Property
         Private Shared msLogFolder As String

@@ -63,19 +63,16 @@ Public Class clsCulture
             Dim searchText As String = currentCultureUI.Name
             strLanguageChar = "En"
 
-            ' StartsWith here is case-sensitive, so only names beginning exactly with "Nl" or "De"
-            ' match.
-            If searchText.StartsWith("Nl") Then
+            ' Culture names start in lower case ("nl-NL", "de-DE"), so the test ignores case.
+            If searchText.StartsWith("Nl", StringComparison.OrdinalIgnoreCase) Then
                 strLanguageChar = "Nl"
             End If
 
-            If searchText.StartsWith("De") Then
+            If searchText.StartsWith("De", StringComparison.OrdinalIgnoreCase) Then
                 strLanguageChar = "De"
             End If
 
             Call AddInGlobals.Logger.WriteMessage(String.Format("LanguageChar:" & vbTab & "{0}", strLanguageChar))
-
-            strLanguageChar = "En"
 
             ' ActiveCulture reflects the UI culture at the last SelectLanguage call, not at
             ' construction.

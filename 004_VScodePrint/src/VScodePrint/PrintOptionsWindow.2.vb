@@ -7,8 +7,8 @@ Partial Friend Class PrintOptionsWindow
     ''' <summary>
     ''' Fills the six header/footer combo boxes, loads their text from the saved page layout and
     ''' only then attaches the change handlers, so loading does not write back into the settings.
-    ''' Run once per window: the item lists are cleared on each call, but the sort descriptions and
-    ''' handlers are added again each time.
+    ''' Run once per window: the item lists are cleared on each call, but the sort descriptions are
+    ''' added again each time. The handlers are detached before they are attached, so each runs once.
     ''' </summary>
     Private Sub InitializeHeaderFooter()
         Dim strProcedureName As String = ""
@@ -92,22 +92,34 @@ Partial Friend Class PrintOptionsWindow
             cboFooterLeft.Text = FooterReportPage.Middle.Text
             cboFooterCenter.Text = FooterReportPage.Start.Text
             cboFooterRight.Text = FooterReportPage.End.Text
+            RemoveHandler cboFooterCenter.SelectionChanged, AddressOf FooterTextChanged
             AddHandler cboFooterCenter.SelectionChanged, AddressOf FooterTextChanged
+            RemoveHandler cboFooterLeft.SelectionChanged, AddressOf FooterTextChanged
             AddHandler cboFooterLeft.SelectionChanged, AddressOf FooterTextChanged
+            RemoveHandler cboFooterRight.SelectionChanged, AddressOf FooterTextChanged
             AddHandler cboFooterRight.SelectionChanged, AddressOf FooterTextChanged
 
+            RemoveHandler cboHeaderCenter.SelectionChanged, AddressOf HeaderTextChanged
             AddHandler cboHeaderCenter.SelectionChanged, AddressOf HeaderTextChanged
+            RemoveHandler cboHeaderLeft.SelectionChanged, AddressOf HeaderTextChanged
             AddHandler cboHeaderLeft.SelectionChanged, AddressOf HeaderTextChanged
+            RemoveHandler cboHeaderRight.SelectionChanged, AddressOf HeaderTextChanged
             AddHandler cboHeaderRight.SelectionChanged, AddressOf HeaderTextChanged
 
             ' TextChanged bubbles up from the editable combo box's inner text box, so typed text
             ' reaches the handler too, not only list picks. One pick from the list can raise both
             ' SelectionChanged and TextChanged, so the handler can run twice.
+            cboHeaderLeft.RemoveHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf HeaderTextChanged))
             cboHeaderLeft.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf HeaderTextChanged))
+            cboHeaderCenter.RemoveHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf HeaderTextChanged))
             cboHeaderCenter.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf HeaderTextChanged))
+            cboHeaderRight.RemoveHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf HeaderTextChanged))
             cboHeaderRight.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf HeaderTextChanged))
+            cboFooterLeft.RemoveHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf FooterTextChanged))
             cboFooterLeft.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf FooterTextChanged))
+            cboFooterCenter.RemoveHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf FooterTextChanged))
             cboFooterCenter.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf FooterTextChanged))
+            cboFooterRight.RemoveHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf FooterTextChanged))
             cboFooterRight.AddHandler(System.Windows.Controls.Primitives.TextBoxBase.TextChangedEvent, New System.Windows.Controls.TextChangedEventHandler(AddressOf FooterTextChanged))
 
             cboHeaderLeft.Focus()
@@ -121,7 +133,9 @@ Partial Friend Class PrintOptionsWindow
         ' The saved value is applied before the Checked and Unchecked handlers are attached, so
         ' this load does not write back.
         chkOutputTaskList.IsChecked = App.AddInGlobals.ActiveSink.TaskList.Output
+        RemoveHandler chkOutputTaskList.Checked, AddressOf chkOutputTaskList_Changed
         AddHandler chkOutputTaskList.Checked, AddressOf chkOutputTaskList_Changed
+        RemoveHandler chkOutputTaskList.Unchecked, AddressOf chkOutputTaskList_Changed
         AddHandler chkOutputTaskList.Unchecked, AddressOf chkOutputTaskList_Changed
         chkOutputTaskList.Focus()
     End Sub
@@ -200,14 +214,22 @@ Partial Friend Class PrintOptionsWindow
         Me.chkTocIncludeProperties.IsEnabled = App.AddInGlobals.ActiveSink.TableOfContents.Output
         Me.chkTOCSortMethodsAndProperties.IsEnabled = App.AddInGlobals.ActiveSink.TableOfContents.Output
 
+        RemoveHandler chkOutputTOC.Checked, AddressOf chkOutputTOC_Changed
         AddHandler chkOutputTOC.Checked, AddressOf chkOutputTOC_Changed
+        RemoveHandler chkOutputTOC.Unchecked, AddressOf chkOutputTOC_Changed
         AddHandler chkOutputTOC.Unchecked, AddressOf chkOutputTOC_Changed
 
+        RemoveHandler chkTocIncludeMethods.Checked, AddressOf chkTOCIncludeMethods_Changed
         AddHandler chkTocIncludeMethods.Checked, AddressOf chkTOCIncludeMethods_Changed
+        RemoveHandler chkTocIncludeMethods.Unchecked, AddressOf chkTOCIncludeMethods_Changed
         AddHandler chkTocIncludeMethods.Unchecked, AddressOf chkTOCIncludeMethods_Changed
+        RemoveHandler chkTocIncludeProperties.Checked, AddressOf chkTOCIncludeProperties_Changed
         AddHandler chkTocIncludeProperties.Checked, AddressOf chkTOCIncludeProperties_Changed
+        RemoveHandler chkTocIncludeProperties.Unchecked, AddressOf chkTOCIncludeProperties_Changed
         AddHandler chkTocIncludeProperties.Unchecked, AddressOf chkTOCIncludeProperties_Changed
+        RemoveHandler chkTOCSortMethodsAndProperties.Checked, AddressOf chkTOCSortMethodsAndProperties_Changed
         AddHandler chkTOCSortMethodsAndProperties.Checked, AddressOf chkTOCSortMethodsAndProperties_Changed
+        RemoveHandler chkTOCSortMethodsAndProperties.Unchecked, AddressOf chkTOCSortMethodsAndProperties_Changed
         AddHandler chkTOCSortMethodsAndProperties.Unchecked, AddressOf chkTOCSortMethodsAndProperties_Changed
         chkOutputTOC.Focus()
     End Sub
@@ -325,8 +347,11 @@ Partial Friend Class PrintOptionsWindow
         chkOutputWatermark.IsChecked = App.AddInGlobals.ActiveSink.Watermark.Output
         txtWatermarkFilename.IsEnabled = App.AddInGlobals.ActiveSink.Watermark.Output
         btnBrowseWatermarkFilename.IsEnabled = App.AddInGlobals.ActiveSink.Watermark.Output
+        RemoveHandler chkOutputWatermark.Checked, AddressOf chkOutputWatermark_Changed
         AddHandler chkOutputWatermark.Checked, AddressOf chkOutputWatermark_Changed
+        RemoveHandler chkOutputWatermark.Unchecked, AddressOf chkOutputWatermark_Changed
         AddHandler chkOutputWatermark.Unchecked, AddressOf chkOutputWatermark_Changed
+        RemoveHandler btnBrowseWatermarkFilename.Click, AddressOf btnBrowseWatermark_Click
         AddHandler btnBrowseWatermarkFilename.Click, AddressOf btnBrowseWatermark_Click
         ' Each Initialize method ends by moving focus to its own first control, so whichever of
         ' them runs last decides where focus starts.

@@ -112,13 +112,21 @@ Partial Class PrintOptionsWindow
             ' Checks the stored margins against the ranges just set and resets any outlier to a
             ' unit-dependent default.
             ValidateMargins()
+            RemoveHandler cboPaperSizes.SelectionChanged, AddressOf cboPaperSizes_SelectionChanged
             AddHandler cboPaperSizes.SelectionChanged, AddressOf cboPaperSizes_SelectionChanged
+            RemoveHandler txtMarginLeft.ValueChanged, AddressOf OnMarginLeftChanged
             AddHandler txtMarginLeft.ValueChanged, AddressOf OnMarginLeftChanged
+            RemoveHandler txtMarginRight.ValueChanged, AddressOf OnMarginRightChanged
             AddHandler txtMarginRight.ValueChanged, AddressOf OnMarginRightChanged
+            RemoveHandler txtMarginTop.ValueChanged, AddressOf OnMarginTopChanged
             AddHandler txtMarginTop.ValueChanged, AddressOf OnMarginTopChanged
+            RemoveHandler txtMarginBottom.ValueChanged, AddressOf OnMarginBottomChanged
             AddHandler txtMarginBottom.ValueChanged, AddressOf OnMarginBottomChanged
+            RemoveHandler cboMarginUnits.SelectionChanged, AddressOf cboMarginUnits_ValuesChanged
             AddHandler cboMarginUnits.SelectionChanged, AddressOf cboMarginUnits_ValuesChanged
+            RemoveHandler rbtnPageOrientationLandscape.Checked, AddressOf OrientationChanged
             AddHandler rbtnPageOrientationLandscape.Checked, AddressOf OrientationChanged
+            RemoveHandler rbtnPageOrientationPortrait.Checked, AddressOf OrientationChanged
             AddHandler rbtnPageOrientationPortrait.Checked, AddressOf OrientationChanged
             cboPaperSizes.Focus()
 

@@ -94,9 +94,13 @@ Partial Friend Class PrintOptionsWindow
             ' These handlers are attached before the Select Case below, so checking a button
             ' there raises Checked and runs ConnectingLineThickness_Changed, which returns
             ' early only while IsPreviewing is True.
+            RemoveHandler rbtnConnectingLinesThickness_1.Checked, AddressOf ConnectingLineThickness_Changed
             AddHandler rbtnConnectingLinesThickness_1.Checked, AddressOf ConnectingLineThickness_Changed
+            RemoveHandler rbtnConnectingLinesThickness_2.Checked, AddressOf ConnectingLineThickness_Changed
             AddHandler rbtnConnectingLinesThickness_2.Checked, AddressOf ConnectingLineThickness_Changed
+            RemoveHandler rbtnConnectingLinesThickness_3.Checked, AddressOf ConnectingLineThickness_Changed
             AddHandler rbtnConnectingLinesThickness_3.Checked, AddressOf ConnectingLineThickness_Changed
+            RemoveHandler rbtnConnectingLinesThickness_4.Checked, AddressOf ConnectingLineThickness_Changed
             AddHandler rbtnConnectingLinesThickness_4.Checked, AddressOf ConnectingLineThickness_Changed
 
             If AddInGlobals.ActiveSink.ConnectingLineOptions.DrawConnectingLines = True Then
@@ -127,8 +131,10 @@ Partial Friend Class PrintOptionsWindow
             clrConnectingLines.SelectedColor = App.ColorConverter.ToMediaColor(AddInGlobals.ActiveSink.ConnectingLineOptions.ConnectingLineFormat.Color)
 
             ' Attached after IsChecked is loaded so that loading the stored value does not run the
-            ' handler. Each call of this method adds another subscription.
+            ' handler. Each is detached first, so a second call of this method does not attach it twice.
+            RemoveHandler chkDrawConnectingLines.Checked, AddressOf chkDrawConnectingLines_Changed
             AddHandler chkDrawConnectingLines.Checked, AddressOf chkDrawConnectingLines_Changed
+            RemoveHandler chkDrawConnectingLines.Unchecked, AddressOf chkDrawConnectingLines_Changed
             AddHandler chkDrawConnectingLines.Unchecked, AddressOf chkDrawConnectingLines_Changed
             chkDrawConnectingLines.Focus()
 
@@ -148,10 +154,13 @@ Partial Friend Class PrintOptionsWindow
         btnBrowseCoversheetFilename.IsEnabled = AddInGlobals.ActiveSink.PrintOptions.OutputCoversheet
 
         ' Attached after IsChecked is loaded, so initialisation does not fire them.
+        RemoveHandler ChkOutputCoversheet.Checked, AddressOf chkOutputCoversheet_Changed
         AddHandler ChkOutputCoversheet.Checked, AddressOf chkOutputCoversheet_Changed
         ' Both Checked and Unchecked are wired, so the enabled state of the filename controls
         ' follows the box in both directions.
+        RemoveHandler ChkOutputCoversheet.Unchecked, AddressOf chkOutputCoversheet_Changed
         AddHandler ChkOutputCoversheet.Unchecked, AddressOf chkOutputCoversheet_Changed
+        RemoveHandler btnBrowseCoversheetFilename.Click, AddressOf btnBrowseCoversheet_Click
         AddHandler btnBrowseCoversheetFilename.Click, AddressOf btnBrowseCoversheet_Click
 
         ChkOutputCoversheet.Focus()
@@ -236,7 +245,8 @@ Partial Friend Class PrintOptionsWindow
         Dim liListItem As LanguageItem
         liListItem = lstDividerItem.SelectedItem
 
-        ShowDividerDetails(liListItem.Code)
+        ' A cleared selection shows nothing.
+        If liListItem IsNot Nothing Then ShowDividerDetails(liListItem.Code)
 
     End Sub
 
@@ -309,19 +319,28 @@ Partial Friend Class PrintOptionsWindow
                 ShowDividerDetails(liListItem.Code)
             End With
 
+            RemoveHandler rbtnDividerKindNone.Checked, AddressOf rbtnDividerKind_Changed
             AddHandler rbtnDividerKindNone.Checked, AddressOf rbtnDividerKind_Changed
+            RemoveHandler rbtnDividerKindPageBreak.Checked, AddressOf rbtnDividerKind_Changed
             AddHandler rbtnDividerKindPageBreak.Checked, AddressOf rbtnDividerKind_Changed
+            RemoveHandler rbtnDividerKindDrawLine.Checked, AddressOf rbtnDividerKind_Changed
             AddHandler rbtnDividerKindDrawLine.Checked, AddressOf rbtnDividerKind_Changed
 
             ' Attached after SelectedIndex is set, so the initial selection does not run the
             ' handler; ShowDividerDetails is called directly above instead. The kind handlers are
             ' likewise attached after ShowDividerDetails has set the radio buttons.
+            RemoveHandler lstDividerItem.SelectionChanged, AddressOf lstDividerItem_SelectionChanged
             AddHandler lstDividerItem.SelectionChanged, AddressOf lstDividerItem_SelectionChanged
 
+            RemoveHandler rbtnDividerLineThickness_1.Checked, AddressOf rbtnDividerLineThickness_Changed
             AddHandler rbtnDividerLineThickness_1.Checked, AddressOf rbtnDividerLineThickness_Changed
+            RemoveHandler rbtnDividerLineThickness_2.Checked, AddressOf rbtnDividerLineThickness_Changed
             AddHandler rbtnDividerLineThickness_2.Checked, AddressOf rbtnDividerLineThickness_Changed
+            RemoveHandler rbtnDividerLineThickness_3.Checked, AddressOf rbtnDividerLineThickness_Changed
             AddHandler rbtnDividerLineThickness_3.Checked, AddressOf rbtnDividerLineThickness_Changed
+            RemoveHandler rbtnDividerLineThickness_4.Checked, AddressOf rbtnDividerLineThickness_Changed
             AddHandler rbtnDividerLineThickness_4.Checked, AddressOf rbtnDividerLineThickness_Changed
+            RemoveHandler rbtnDividerLineThickness_5.Checked, AddressOf rbtnDividerLineThickness_Changed
             AddHandler rbtnDividerLineThickness_5.Checked, AddressOf rbtnDividerLineThickness_Changed
 
             lstDisplayItems.Focus()
@@ -441,6 +460,7 @@ Partial Friend Class PrintOptionsWindow
 
             ' Attached after Text is loaded, so the stored value is not trimmed and written back
             ' during initialisation.
+            RemoveHandler txtExcludeFilesAndFolders.TextChanged, AddressOf txtExcludeFilesAndFolders_TextChanged
             AddHandler txtExcludeFilesAndFolders.TextChanged, AddressOf txtExcludeFilesAndFolders_TextChanged
 
             txtExcludeFilesAndFolders.Focus()
@@ -456,8 +476,11 @@ Partial Friend Class PrintOptionsWindow
         chkExportCreateNewFileForEachProject.IsChecked = AddInGlobals.ActiveSink.ExportOptions.IsEnabled
 
         ' Attached after the stored values are loaded, so loading does not fire them.
+        RemoveHandler chkExportCreateNewFileForEachProject.Checked, AddressOf chkExportCreateNewFileForEachProject_Changed
         AddHandler chkExportCreateNewFileForEachProject.Checked, AddressOf chkExportCreateNewFileForEachProject_Changed
+        RemoveHandler chkExportCreateNewFileForEachProject.Unchecked, AddressOf chkExportCreateNewFileForEachProject_Changed
         AddHandler chkExportCreateNewFileForEachProject.Unchecked, AddressOf chkExportCreateNewFileForEachProject_Changed
+        RemoveHandler btnBrowseExportPath.Click, AddressOf btnBrowseExportPath_Click
         AddHandler btnBrowseExportPath.Click, AddressOf btnBrowseExportPath_Click
         chkExportCreateNewFileForEachProject.Focus()
     End Sub
@@ -533,7 +556,7 @@ Partial Friend Class PrintOptionsWindow
         ' the custom font sets get the name. In custom mode every selected row changes, but only
         ' in the custom set.
         If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
-            liFontItemAtRow = CType(CType(lstDisplayItems.SelectedItem, System.Windows.Controls.ListBoxItem).Content, LanguageItem)
+            liFontItemAtRow = CType(CType(lstDisplayItems.SelectedItem, System.Windows.Controls.ListBoxItem)?.Content, LanguageItem)
 
             If liFontItemAtRow IsNot Nothing Then
                 lFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code)
@@ -548,9 +571,10 @@ Partial Friend Class PrintOptionsWindow
                 lFontItem = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(liFontItemAtRow.Code)
             Next
 
-            ' lFontItem is the last selected row. If it is a code font, the name spreads to every
-            ' code font in _displayItems, unless its FontFor equals the StringTable entry.
-            If lFontItem.isCodeFont Then
+            ' lFontItem is the last selected row (none when no row is selected). If it is a code
+            ' font, the name spreads to every code font in _displayItems, unless its FontFor equals
+            ' the StringTable entry.
+            If lFontItem IsNot Nothing AndAlso lFontItem.isCodeFont Then
                 If lFontItem.FontFor <> StringTable.GetString(20499) Then
                     For i As Integer = 1 To _displayItems.Count
                         ' Property names come from StringTable and are resolved at run time

@@ -101,12 +101,19 @@ Partial Friend Class PrintOptionsWindow
             End If
             ' Handlers are attached only after every control holds its stored value, so loading
             ' neither writes settings back nor queues a refresh.
+            RemoveHandler cboFontNames.SelectionChanged, AddressOf cboFontNames_SelectionChanged
             AddHandler cboFontNames.SelectionChanged, AddressOf cboFontNames_SelectionChanged
+            RemoveHandler cboFontSizes.SelectionChanged, AddressOf cboFontSizes_SelectionChanged
             AddHandler cboFontSizes.SelectionChanged, AddressOf cboFontSizes_SelectionChanged
+            RemoveHandler chkFontBold.Checked, AddressOf chkFontBold_CheckedChanged
             AddHandler chkFontBold.Checked, AddressOf chkFontBold_CheckedChanged
+            RemoveHandler chkFontBold.Unchecked, AddressOf chkFontBold_CheckedChanged
             AddHandler chkFontBold.Unchecked, AddressOf chkFontBold_CheckedChanged
+            RemoveHandler lstDisplayItems.SelectionChanged, AddressOf lstDisplayItems_SelectionChanged
             AddHandler lstDisplayItems.SelectionChanged, AddressOf lstDisplayItems_SelectionChanged
+            RemoveHandler chkOutputInColor.Checked, AddressOf chkOutputInColor_Changed
             AddHandler chkOutputInColor.Checked, AddressOf chkOutputInColor_Changed
+            RemoveHandler chkOutputInColor.Unchecked, AddressOf chkOutputInColor_Changed
             AddHandler chkOutputInColor.Unchecked, AddressOf chkOutputInColor_Changed
         Catch ex As Exception
             AddInGlobals.ShowMessage(ex, msg)
@@ -198,11 +205,14 @@ Partial Friend Class PrintOptionsWindow
             chkOutputInColor.IsEnabled = Not font.ShowDisabled
             lblFontForeground.IsEnabled = Not font.ShowDisabled
             lblFontBackground.IsEnabled = Not font.ShowDisabled
-            chkOutputInColor.IsEnabled = Not font.ShowDisabled
+            clrFontForeground.IsEnabled = Not font.ShowDisabled
+            clrFontBackground.IsEnabled = Not font.ShowDisabled
             AddInGlobals.RefreshUi()
             If refresh = True Then QueueInitialization()
             AddInGlobals.IsPrinting = False
         Catch ex As Exception
+            ' The controls are released again, so later selections still fill them.
+            AddInGlobals.IsPrinting = False
             AddInGlobals.ShowMessage(ex, msg)
         End Try
 
@@ -276,15 +286,25 @@ Partial Friend Class PrintOptionsWindow
         chkOutputDesignerGeneratedSourceCode.IsChecked = AddInGlobals.ActiveSink.Options.bui
         chkAllowPageBreakTagsInComments.IsChecked = AddInGlobals.ActiveSink.Options.bus
         chkManageBlankLines.IsChecked = AddInGlobals.ActiveSink.Options.buq
+        RemoveHandler chkManageBlankLines.Checked, AddressOf chkManageBlankLines_Changed
         AddHandler chkManageBlankLines.Checked, AddressOf chkManageBlankLines_Changed
+        RemoveHandler chkManageBlankLines.Unchecked, AddressOf chkManageBlankLines_Changed
         AddHandler chkManageBlankLines.Unchecked, AddressOf chkManageBlankLines_Changed
+        RemoveHandler chkOutputComments.Checked, AddressOf chkOutputComments_Changed
         AddHandler chkOutputComments.Checked, AddressOf chkOutputComments_Changed
+        RemoveHandler chkOutputComments.Unchecked, AddressOf chkOutputComments_Changed
         AddHandler chkOutputComments.Unchecked, AddressOf chkOutputComments_Changed
+        RemoveHandler chkOutputDesignerGeneratedSourceCode.Checked, AddressOf chkOutputDesignerGeneratedSourceCode_Changed
         AddHandler chkOutputDesignerGeneratedSourceCode.Checked, AddressOf chkOutputDesignerGeneratedSourceCode_Changed
+        RemoveHandler chkOutputDesignerGeneratedSourceCode.Unchecked, AddressOf chkOutputDesignerGeneratedSourceCode_Changed
         AddHandler chkOutputDesignerGeneratedSourceCode.Unchecked, AddressOf chkOutputDesignerGeneratedSourceCode_Changed
+        RemoveHandler chkOutputCollapsedOutlines.Checked, AddressOf chkOutputCollapsedOutlines_Changed
         AddHandler chkOutputCollapsedOutlines.Checked, AddressOf chkOutputCollapsedOutlines_Changed
+        RemoveHandler chkOutputCollapsedOutlines.Unchecked, AddressOf chkOutputCollapsedOutlines_Changed
         AddHandler chkOutputCollapsedOutlines.Unchecked, AddressOf chkOutputCollapsedOutlines_Changed
+        RemoveHandler chkAllowPageBreakTagsInComments.Checked, AddressOf chkAllowPageBreakTagsInComments_Changed
         AddHandler chkAllowPageBreakTagsInComments.Checked, AddressOf chkAllowPageBreakTagsInComments_Changed
+        RemoveHandler chkAllowPageBreakTagsInComments.Unchecked, AddressOf chkAllowPageBreakTagsInComments_Changed
         AddHandler chkAllowPageBreakTagsInComments.Unchecked, AddressOf chkAllowPageBreakTagsInComments_Changed
         chkOutputDesignerGeneratedSourceCode.Focus()
     End Sub
@@ -309,18 +329,28 @@ Partial Friend Class PrintOptionsWindow
         rbtnIndexEndofProject.IsEnabled = AddInGlobals.ActiveSink.ts.btx
         rbtnIndexEndofSolution.IsEnabled = AddInGlobals.ActiveSink.ts.btx
         rbtnIndexEndofOutput.IsEnabled = AddInGlobals.ActiveSink.ts.btx
+        RemoveHandler chkOutputIndex.Checked, AddressOf chkOutputIndex_Changed
         AddHandler chkOutputIndex.Checked, AddressOf chkOutputIndex_Changed
+        RemoveHandler chkOutputIndex.Unchecked, AddressOf chkOutputIndex_Changed
         AddHandler chkOutputIndex.Unchecked, AddressOf chkOutputIndex_Changed
         ' Unchecked also runs these handlers, so switching buttons runs both the cleared button's
         ' handler and the new one's, each writing its own value. The stored value is right only if
         ' the newly checked button's handler runs last.
+        RemoveHandler rbtnIndexEndofProjectItem.Checked, AddressOf rbtnIndexEndofProjectItem_Changed
         AddHandler rbtnIndexEndofProjectItem.Checked, AddressOf rbtnIndexEndofProjectItem_Changed
+        RemoveHandler rbtnIndexEndofProjectItem.Unchecked, AddressOf rbtnIndexEndofProjectItem_Changed
         AddHandler rbtnIndexEndofProjectItem.Unchecked, AddressOf rbtnIndexEndofProjectItem_Changed
+        RemoveHandler rbtnIndexEndofProject.Checked, AddressOf rbtnIndexEndofProject_Changed
         AddHandler rbtnIndexEndofProject.Checked, AddressOf rbtnIndexEndofProject_Changed
+        RemoveHandler rbtnIndexEndofProject.Unchecked, AddressOf rbtnIndexEndofProject_Changed
         AddHandler rbtnIndexEndofProject.Unchecked, AddressOf rbtnIndexEndofProject_Changed
+        RemoveHandler rbtnIndexEndofSolution.Checked, AddressOf rbtnIndexEndofSolution_Changed
         AddHandler rbtnIndexEndofSolution.Checked, AddressOf rbtnIndexEndofSolution_Changed
+        RemoveHandler rbtnIndexEndofSolution.Unchecked, AddressOf rbtnIndexEndofSolution_Changed
         AddHandler rbtnIndexEndofSolution.Unchecked, AddressOf rbtnIndexEndofSolution_Changed
+        RemoveHandler rbtnIndexEndofOutput.Checked, AddressOf rbtnIndexEndofOutput_Changed
         AddHandler rbtnIndexEndofOutput.Checked, AddressOf rbtnIndexEndofOutput_Changed
+        RemoveHandler rbtnIndexEndofOutput.Unchecked, AddressOf rbtnIndexEndofOutput_Changed
         AddHandler rbtnIndexEndofOutput.Unchecked, AddressOf rbtnIndexEndofOutput_Changed
         chkOutputIndex.Focus()
     End Sub
@@ -441,6 +471,12 @@ Partial Friend Class PrintOptionsWindow
     Private Sub BindLineNumberOptions()
         AddInGlobals.ActiveHandler.Translate(Me, chkOutputlineNumbers, lbllineNumberInterval, grpResetlineNumber, rbtnlineNumbersResetNever, rbtnlineNumbersResetStartOfProcedure, rbtnlineNumbersResetStartOfProjectItem)
         chkOutputlineNumbers.IsChecked = AddInGlobals.ActiveSink.ty.bvk
+        ' The interval and reset options are shown only while line numbers are output.
+        If AddInGlobals.ActiveSink.ty.bvk = True Then
+            pnlOutputlineNumbers.Visibility = System.Windows.Visibility.Visible
+        Else
+            pnlOutputlineNumbers.Visibility = System.Windows.Visibility.Collapsed
+        End If
         If AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.StartOfProcedure Then
             rbtnlineNumbersResetStartOfProcedure.IsChecked = True
         ElseIf AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.StartOfProjectItem Then
@@ -459,17 +495,26 @@ Partial Friend Class PrintOptionsWindow
         ' Set after the limits above and before the ValueChanged handler is attached, so loading
         ' neither writes bvm back nor queues a refresh.
         txtlineNumberInterval.Value = AddInGlobals.ActiveSink.ty.bvm
+        RemoveHandler chkOutputlineNumbers.Checked, AddressOf chkOutputlineNumbers_Changed
         AddHandler chkOutputlineNumbers.Checked, AddressOf chkOutputlineNumbers_Changed
+        RemoveHandler chkOutputlineNumbers.Unchecked, AddressOf chkOutputlineNumbers_Changed
         AddHandler chkOutputlineNumbers.Unchecked, AddressOf chkOutputlineNumbers_Changed
         ' Checked and Unchecked both run these handlers, so switching buttons writes bvl twice and
         ' queues two refreshes. The newly checked button's handler must run last for bvl to end up
         ' right.
+        RemoveHandler rbtnlineNumbersResetNever.Checked, AddressOf rbtnlineNumbersResetNever_Changed
         AddHandler rbtnlineNumbersResetNever.Checked, AddressOf rbtnlineNumbersResetNever_Changed
+        RemoveHandler rbtnlineNumbersResetNever.Unchecked, AddressOf rbtnlineNumbersResetNever_Changed
         AddHandler rbtnlineNumbersResetNever.Unchecked, AddressOf rbtnlineNumbersResetNever_Changed
+        RemoveHandler rbtnlineNumbersResetStartOfProcedure.Checked, AddressOf rbtnlineNumbersResetStartOfProcedure_Changed
         AddHandler rbtnlineNumbersResetStartOfProcedure.Checked, AddressOf rbtnlineNumbersResetStartOfProcedure_Changed
+        RemoveHandler rbtnlineNumbersResetStartOfProcedure.Unchecked, AddressOf rbtnlineNumbersResetStartOfProcedure_Changed
         AddHandler rbtnlineNumbersResetStartOfProcedure.Unchecked, AddressOf rbtnlineNumbersResetStartOfProcedure_Changed
+        RemoveHandler rbtnlineNumbersResetStartOfProjectItem.Checked, AddressOf rbtnlineNumbersResetStartOfProjectItem_Changed
         AddHandler rbtnlineNumbersResetStartOfProjectItem.Checked, AddressOf rbtnlineNumbersResetStartOfProjectItem_Changed
+        RemoveHandler rbtnlineNumbersResetStartOfProjectItem.Unchecked, AddressOf rbtnlineNumbersResetStartOfProjectItem_Changed
         AddHandler rbtnlineNumbersResetStartOfProjectItem.Unchecked, AddressOf rbtnlineNumbersResetStartOfProjectItem_Changed
+        RemoveHandler txtlineNumberInterval.ValueChanged, AddressOf OnLineNumberIntervalChanged
         AddHandler txtlineNumberInterval.ValueChanged, AddressOf OnLineNumberIntervalChanged
         chkOutputlineNumbers.Focus()
     End Sub

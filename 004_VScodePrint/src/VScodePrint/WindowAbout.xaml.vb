@@ -187,7 +187,7 @@ Class AboutWindow
         Dim nTop As Integer = CInt(((Me.ActualHeight - margin * 2 - wHeight) / 2 + margin))
 
         Canvas.SetLeft(ucWindowTitle, nLeft)
-        Canvas.SetTop(ucWindowTitle, wHeight)
+        Canvas.SetTop(ucWindowTitle, nTop)
 
         ucWindowTitle.Version = AddInGlobals.TempPath
     End Sub

@@ -378,11 +378,11 @@ Namespace VScodePrint
                         ' model is rebuilt on every call.
                         lsProjectItemFileName = App.AddInGlobals.GetFullPath(lpi)
                         lvWindow.SetStatusText("")
+                    End If
 
-                        If Not lbAlreadyOpen Then
-                            ' vsSaveChangesNo closes the window without a save prompt.
-                            If Not lWin Is Nothing Then lWin.Close(vsSaveChanges.vsSaveChangesNo)
-                        End If
+                    If Not lbAlreadyOpen Then
+                        ' vsSaveChangesNo closes the window without a save prompt.
+                        If Not lWin Is Nothing Then lWin.Close(vsSaveChanges.vsSaveChangesNo)
                     End If
                 End If
 

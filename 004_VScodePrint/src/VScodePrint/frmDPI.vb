@@ -24,6 +24,7 @@ Public Class frmDPI
         Get
             newGraphics = Me.CreateGraphics
             iDpiX = newGraphics.DpiX
+            newGraphics.Dispose()
             Return iDpiX
         End Get
     End Property
@@ -37,6 +38,7 @@ Public Class frmDPI
         Get
             newGraphics = Me.CreateGraphics
             iDpiY = newGraphics.DpiY
+            newGraphics.Dispose()
             Return iDpiY
         End Get
     End Property

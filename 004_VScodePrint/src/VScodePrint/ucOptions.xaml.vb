@@ -287,7 +287,8 @@ Partial Friend Class PrintOptionsWindow
 
         If sender Is Me.expAdditionalFileTypessToProcess Then
             ' The flag is set only after a successful load, so each section loads once per window,
-            ' until RestoreDefaultOptions clears the flags.
+            ' until RestoreDefaultOptions clears the flags. A loader detaches its handlers before it
+            ' attaches them, so a reload leaves each attached once.
             If Not _suppressEvents Then  '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 ' IsPreviewing stays True while a section loads, so its change handlers return
                 ' early. Loading values into controls then neither writes back to ActiveSink nor
@@ -478,7 +479,8 @@ Partial Friend Class PrintOptionsWindow
     End Sub
 
     Private Sub winOptions_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        DialogResult = True
+        ' A close without Done or Cancel counts as Done; Cancel keeps its False.
+        If Not DialogResult.HasValue Then DialogResult = True
     End Sub
 
 
@@ -714,6 +716,7 @@ Partial Friend Class PrintOptionsWindow
 
             ' The handler is attached after the text is loaded, so the initial assignment does not
             ' write back to ActiveSink.
+            RemoveHandler txtAdditionalFileTypesToProcess.TextChanged, AddressOf txtAdditionalFileTypesToProcess_TextChanged
             AddHandler txtAdditionalFileTypesToProcess.TextChanged, AddressOf txtAdditionalFileTypesToProcess_TextChanged
 
             txtAdditionalFileTypesToProcess.Focus()
@@ -895,9 +898,13 @@ Partial Friend Class PrintOptionsWindow
 
             ' Checked and Unchecked both route to the same handler, so either change updates
             ' UseColors.
+            RemoveHandler txtAlternativeLineColorAlphaBlend.ValueChanged, AddressOf SetAlternativeLineBlend
             AddHandler txtAlternativeLineColorAlphaBlend.ValueChanged, AddressOf SetAlternativeLineBlend
+            RemoveHandler btnAlternativeLineColorDefault.Click, AddressOf btnAlternativeLineColorDefault_Click
             AddHandler btnAlternativeLineColorDefault.Click, AddressOf btnAlternativeLineColorDefault_Click
+            RemoveHandler chkUseAlternativeLineColors.Checked, AddressOf chkUseAlternativeLineColors_Changed
             AddHandler chkUseAlternativeLineColors.Checked, AddressOf chkUseAlternativeLineColors_Changed
+            RemoveHandler chkUseAlternativeLineColors.Unchecked, AddressOf chkUseAlternativeLineColors_Changed
             AddHandler chkUseAlternativeLineColors.Unchecked, AddressOf chkUseAlternativeLineColors_Changed
 
             chkUseAlternativeLineColors.Focus()
@@ -1048,18 +1055,27 @@ Partial Friend Class PrintOptionsWindow
 
         ' The handlers are attached after the radio buttons are set, so the initial check does not
         ' write the alignment back.
+        RemoveHandler rbtnBitmapsAlignmentLeft.Checked, AddressOf rbtnBitmapAlignmentLeft_Changed
         AddHandler rbtnBitmapsAlignmentLeft.Checked, AddressOf rbtnBitmapAlignmentLeft_Changed
+        RemoveHandler rbtnBitmapsAlignmentLeft.Unchecked, AddressOf rbtnBitmapAlignmentLeft_Changed
         AddHandler rbtnBitmapsAlignmentLeft.Unchecked, AddressOf rbtnBitmapAlignmentLeft_Changed
 
+        RemoveHandler rbtnBitmapsAlignmentCenter.Checked, AddressOf rbtnBitmapAlignmentCenter_Changed
         AddHandler rbtnBitmapsAlignmentCenter.Checked, AddressOf rbtnBitmapAlignmentCenter_Changed
+        RemoveHandler rbtnBitmapsAlignmentCenter.Unchecked, AddressOf rbtnBitmapAlignmentCenter_Changed
         AddHandler rbtnBitmapsAlignmentCenter.Unchecked, AddressOf rbtnBitmapAlignmentCenter_Changed
 
+        RemoveHandler rbtnBitmapsAlignmentRight.Checked, AddressOf rbtnBitmapAlignmentright_Changed
         AddHandler rbtnBitmapsAlignmentRight.Checked, AddressOf rbtnBitmapAlignmentright_Changed
+        RemoveHandler rbtnBitmapsAlignmentRight.Unchecked, AddressOf rbtnBitmapAlignmentright_Changed
         AddHandler rbtnBitmapsAlignmentRight.Unchecked, AddressOf rbtnBitmapAlignmentright_Changed
 
+        RemoveHandler chkOutputBitmaps.Checked, AddressOf chkOutputBitmaps_Changed
         AddHandler chkOutputBitmaps.Checked, AddressOf chkOutputBitmaps_Changed
+        RemoveHandler chkOutputBitmaps.Unchecked, AddressOf chkOutputBitmaps_Changed
         AddHandler chkOutputBitmaps.Unchecked, AddressOf chkOutputBitmaps_Changed
 
+        RemoveHandler btnBrowseBitmaps.Click, AddressOf btnBrowseBitmaps_Click
         AddHandler btnBrowseBitmaps.Click, AddressOf btnBrowseBitmaps_Click
 
         ' Focus moves into the section that has just loaded.

@@ -119,10 +119,10 @@ Namespace VScodePrint
 
 
             ' Setting SelectedItem raises cboZoom_SelectionChanged, which reapplies that item's
-            ' zoom and writes it back to settings unless m_ZoomFactorChanging is set. If no tag
-            ' equals the saved factor, nothing is selected.
+            ' zoom and writes it back to settings unless m_ZoomFactorChanging is set. If no factor
+            ' tag equals the saved factor, nothing is selected; fit-mode tags are not factors.
             For Each cbo As Controls.ComboBoxItem In cboZoom.Items
-                If cbo.Tag = AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomFactor Then
+                If Not TypeOf cbo.Tag Is C1.Win.C1Preview.ZoomModeEnum AndAlso cbo.Tag = AddInGlobals.ActiveSink.WindowSpecificSettings.PreviewZoomFactor Then
                     cboZoom.SelectedItem = cbo
                 End If
             Next
