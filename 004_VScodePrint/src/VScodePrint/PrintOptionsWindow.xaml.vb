@@ -472,11 +472,7 @@ Partial Friend Class PrintOptionsWindow
         AddInGlobals.ActiveHandler.Translate(Me, chkOutputlineNumbers, lbllineNumberInterval, grpResetlineNumber, rbtnlineNumbersResetNever, rbtnlineNumbersResetStartOfProcedure, rbtnlineNumbersResetStartOfProjectItem)
         chkOutputlineNumbers.IsChecked = AddInGlobals.ActiveSink.ty.bvk
         ' The interval and reset options are shown only while line numbers are output.
-        If AddInGlobals.ActiveSink.ty.bvk = True Then
-            pnlOutputlineNumbers.Visibility = System.Windows.Visibility.Visible
-        Else
-            pnlOutputlineNumbers.Visibility = System.Windows.Visibility.Collapsed
-        End If
+        pnlOutputlineNumbers.Visibility = If(AddInGlobals.ActiveSink.ty.bvk, System.Windows.Visibility.Visible, System.Windows.Visibility.Collapsed)
         If AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.StartOfProcedure Then
             rbtnlineNumbersResetStartOfProcedure.IsChecked = True
         ElseIf AddInGlobals.ActiveSink.ty.bvl = AddInGlobals.StyleKind.StartOfProjectItem Then
