@@ -1,6 +1,6 @@
-// Example: 003's EnumerateSolution walks a solution, with the VsHost stand-in doing the Visual
-// Studio host's part over a folder, a Changed handler building TreeNodes, and the tree printed as
-// indented lines.   Usage: SolutionWalk <folder> [visible]
+// Example: BelveNex.SolutionEnumerator's EnumerateSolution walks a solution, with the VsHost
+// stand-in doing the Visual Studio host's part over a folder, a Changed handler building
+// TreeNodes, and the tree printed as indented lines.   Usage: SolutionWalk <folder> [visible]
 using System;
 using System.Collections;
 using System.Collections.Generic;

@@ -22,13 +22,13 @@ Public Class CommandTableTests
     <Fact>
     Public Sub EveryCommandIdHasAnEntryUnderTheCommandSet()
         Dim table As New XmlDocument()
-        table.Load(SourceFile(Path.Combine("004_VScodePrint", "src", "VScodePrint", "VScodePrint.vsct")))
+        table.Load(SourceFile(Path.Combine("VScodePrint", "VScodePrint", "VScodePrint.vsct")))
         Dim ns As New XmlNamespaceManager(table.NameTable)
         ns.AddNamespace("v", "http://schemas.microsoft.com/VisualStudio/2005-10-18/CommandTable")
         Dim commandSet As XmlElement = table.SelectSingleNode("//v:GuidSymbol[@name='guidVScodePrintCmdSet']", ns)
         Assert.Equal(New Guid(StringTable.GetString(2724)), New Guid(commandSet.GetAttribute("value")))
 
-        Dim source As String = File.ReadAllText(SourceFile(Path.Combine("004_VScodePrint", "src", "VScodePrint", "Commands.vb")))
+        Dim source As String = File.ReadAllText(SourceFile(Path.Combine("VScodePrint", "VScodePrint", "Commands.vb")))
         Dim ids = Regex.Matches(source, "Const cmdArgument_\w+ As UInteger = (\d+)UI").Cast(Of Match)().Select(Function(m) m.Groups(1).Value).ToList()
         Assert.Equal(50, ids.Count)
         For Each id As String In ids

@@ -84,7 +84,7 @@ Public Class S1RenderSourceCode
     End Function
 
     ''' <summary>
-    ''' Outlines by their 1-based start line (002's Outline); Nothing when the file has none.
+    ''' Outlines by their 1-based start line (BelveNex.Outlines' Outline); Nothing when the file has none.
     ''' </summary>
     Public Property OutlinesByStartLineNumber() As SortedList
         Get

@@ -412,7 +412,7 @@ Namespace App
         End Enum
 
         ''' <summary>
-        ''' Block divider kinds, as 001's S1RenderDivider NONE, NEW_PAGE and LINE.
+        ''' Block divider kinds, as BelveNex.PrintPreview's S1RenderDivider NONE, NEW_PAGE and LINE.
         ''' </summary>
         Friend Enum SortOrder As Integer
             dlsNone = 0
