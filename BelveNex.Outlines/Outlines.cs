@@ -218,8 +218,7 @@ namespace BelveNex.Outlines
                     try
                     {
                         // Convert to requested type
-                        object unknownPtr = Marshal.GetObjectForIUnknown(servicePtr);
-                        objectToReturn = unknownPtr as InterfaceType;
+                        objectToReturn = Marshal.GetObjectForIUnknown(servicePtr) as InterfaceType;
                     }
                     finally
                     {
@@ -413,76 +412,67 @@ namespace BelveNex.Outlines
 
             if (dte != null)
             {
-                // Any exception ends the scan and goes to the caller, which gets no part of a list.
-                try
+                // An active document is required, but the regions are read from Filename,
+                // which need not be that active document.
+                if (dte.ActiveDocument != null && dte.ActiveDocument.FullName != null)
                 {
-                    EnvDTE.TextDocument doc = dte.ActiveDocument as EnvDTE.TextDocument;
-                    // An active document is required, but the regions are read from Filename,
-                    // which need not be that active document.
-                    if (dte.ActiveDocument != null && dte.ActiveDocument.FullName != null)
+                    Outline o;
+                    // GetService reads this field to reach the service provider, so it has to
+                    // be set before GetTextView runs. Otherwise every lookup yields null.
+                    this.dte = dte;
+                  
+                   
+                    ITextView textView = GetTextView(Filename);
+
+                    if (textView != null)
                     {
-                        Outline o;
-                        // GetService reads this field to reach the service provider, so it has to
-                        // be set before GetTextView runs. Otherwise every lookup yields null.
-                        this.dte = dte;
-                      
-                       
-                        ITextView textView = GetTextView(Filename);
 
-                        if (textView != null)
+
+                        ITextSnapshot textSnapshot = textView.TextBuffer.CurrentSnapshot;
+                        
+
+
+                        foreach (ICollapsible outline in GetAllRegions(Filename) ?? new ICollapsible[0])
                         {
+                            // Extent is a tracking span. It is mapped onto this one snapshot
+                            // so that positions and line lookups all refer to the same text
+                            // version.
+                            SnapshotSpan extent = outline.Extent.GetSpan(textSnapshot);
 
+                            SnapshotPoint startPoint = extent.Start;
+                            int startPosition       = startPoint.Position;
+                            ITextSnapshotLine line  = textSnapshot.GetLineFromPosition(startPosition);
+                            int start                 = line.LineNumber;
+                            // The column is the absolute buffer position minus the position
+                            // where its line starts. If the line starts at 120 and the region
+                            // at 124, the offset is 4.
+                            int startLineOffset     = startPosition - (int)line.Start;
 
-                            ITextSnapshot textSnapshot = textView.TextBuffer.CurrentSnapshot;
-                            
+                            SnapshotPoint endPoint = extent.End;
+                            // Span End is exclusive, so the end column is one past the last
+                            // character in the region.
+                            int end                 = endPoint.Position;
+                            ITextSnapshotLine endLine = textSnapshot.GetLineFromPosition(end);
+                            int lineEnd             = endLine.LineNumber;
+                            int endLineOffset       = end - (int)endLine.Start;
 
-
-                            foreach (ICollapsible outline in GetAllRegions(Filename) ?? new ICollapsible[0])
+                            o = new Outline()
                             {
-                                // Extent is a tracking span. It is mapped onto this one snapshot
-                                // so that positions and line lookups all refer to the same text
-                                // version.
-                                SnapshotSpan extent = outline.Extent.GetSpan(textSnapshot);
-
-                                SnapshotPoint startPoint = extent.Start;
-                                int lineNumber          = startPoint.Position;
-                                ITextSnapshotLine line  = textSnapshot.GetLineFromPosition(lineNumber);
-                                int start                 = line.LineNumber;
-                                // The column is the absolute buffer position minus the position
-                                // where its line starts. If the line starts at 120 and the region
-                                // at 124, the offset is 4.
-                                int startLineOffset     = lineNumber - (int)line.Start;
-
-                                SnapshotPoint endPoint = extent.End;
-                                // Span End is exclusive, so the end column is one past the last
-                                // character in the region.
-                                int end                 = endPoint.Position;
-                                ITextSnapshotLine endLine = textSnapshot.GetLineFromPosition(end);
-                                int lineEnd             = endLine.LineNumber;
-                                int endLineOffset       = end - (int)endLine.Start;
-
-                                o = new Outline()
-                                {
-                                    StartLine = start + 1,
-                                    EndLine = lineEnd + 1,
-                                    StartLineOffset = startLineOffset,
-                                    EndLineOffset = endLineOffset,
-                                    BannerText = outline.CollapsedForm.ToString(),
-                                    SpanText = outline.CollapsedHintForm.ToString(),
-                                    IsExpanded = !outline.IsCollapsed,
-                                };
-                                // SortedList keys must be unique: of the regions starting on the
-                                // same line, such as a nested region opening on its parent's first
-                                // line, the first is kept.
-                                if (!sl.ContainsKey(o.StartLine)) sl.Add(o.StartLine, o);
-                            }
- 
+                                StartLine = start + 1,
+                                EndLine = lineEnd + 1,
+                                StartLineOffset = startLineOffset,
+                                EndLineOffset = endLineOffset,
+                                BannerText = outline.CollapsedForm.ToString(),
+                                SpanText = outline.CollapsedHintForm.ToString(),
+                                IsExpanded = !outline.IsCollapsed,
+                            };
+                            // SortedList keys must be unique: of the regions starting on the
+                            // same line, such as a nested region opening on its parent's first
+                            // line, the first is kept.
+                            if (!sl.ContainsKey(o.StartLine)) sl.Add(o.StartLine, o);
                         }
+ 
                     }
-                }
-                catch
-                {
-                    throw;
                 }
             }
             return sl;
@@ -514,10 +504,10 @@ namespace BelveNex.Outlines
                         SnapshotSpan extent = outline.Extent.GetSpan(textSnapshot);
 
                         SnapshotPoint startPoint = extent.Start;
-                        int lineNumber = startPoint.Position;
-                        ITextSnapshotLine line = textSnapshot.GetLineFromPosition(lineNumber);
+                        int startPosition = startPoint.Position;
+                        ITextSnapshotLine line = textSnapshot.GetLineFromPosition(startPosition);
                         int start = line.LineNumber;
-                        int startLineOffset = lineNumber - (int)line.Start;
+                        int startLineOffset = startPosition - (int)line.Start;
 
                         SnapshotPoint endPoint = extent.End;
                         int end = endPoint.Position;
