@@ -110,8 +110,8 @@ namespace BelveNex.SolutionEnumerator
                 Microsoft.VisualStudio.OLE.Interop.IServiceProvider serviceProvider = (Microsoft.VisualStudio.OLE.Interop.IServiceProvider)this._DTE;
                 // The solution service object is itself the root IVsHierarchy, with the solution
                 // as its root item.
-                IVsHierarchy InfoGeneral = (IVsHierarchy)GetService(serviceProvider, typeof(SVsSolution), typeof(IVsSolution));
-                ProcessHierarchy(InfoGeneral, null, LoadIcons, visibleNodesOnly);
+                IVsHierarchy solutionHierarchy = (IVsHierarchy)GetService(serviceProvider, typeof(SVsSolution), typeof(IVsSolution));
+                ProcessHierarchy(solutionHierarchy, null, LoadIcons, visibleNodesOnly);
             }
             catch (Exception ex)
             {
@@ -190,8 +190,8 @@ namespace BelveNex.SolutionEnumerator
                     // visibleNodesOnly is false. Below that level, the full child list is walked
                     // unless visibleNodesOnly is set. The sibling step must use the same choice so
                     // that first-child and next-sibling stay in one list.
-                    bool flag = visibleNodesOnly || hierIsSolution && recursionLevel == 1;
-                    hr = hierarchy.GetProperty(itemId, flag ? (int)__VSHPROPID.VSHPROPID_FirstVisibleChild : (int)__VSHPROPID.VSHPROPID_FirstChild, out pVar);
+                    bool visibleChildrenOnly = visibleNodesOnly || hierIsSolution && recursionLevel == 1;
+                    hr = hierarchy.GetProperty(itemId, visibleChildrenOnly ? (int)__VSHPROPID.VSHPROPID_FirstVisibleChild : (int)__VSHPROPID.VSHPROPID_FirstChild, out pVar);
 
                     while (hr == Microsoft.VisualStudio.VSConstants.S_OK && pVar != null)
                     {
@@ -219,10 +219,10 @@ namespace BelveNex.SolutionEnumerator
 
                         pVar = null;
 
-                        flag = visibleNodesOnly || hierIsSolution && recursionLevel == 1;
+                        visibleChildrenOnly = visibleNodesOnly || hierIsSolution && recursionLevel == 1;
 
                         // Got to next item at this level.
-                        hr = hierarchy.GetProperty(pItemId, flag ? (int)__VSHPROPID.VSHPROPID_NextVisibleSibling : (int)__VSHPROPID.VSHPROPID_NextSibling, out pVar);
+                        hr = hierarchy.GetProperty(pItemId, visibleChildrenOnly ? (int)__VSHPROPID.VSHPROPID_NextVisibleSibling : (int)__VSHPROPID.VSHPROPID_NextSibling, out pVar);
 
                         if (hr == Microsoft.VisualStudio.VSConstants.S_OK)
                         {
@@ -278,7 +278,7 @@ namespace BelveNex.SolutionEnumerator
             object objName = null;
             string Name = "";
             string CannonicalName = "";
-            string ImageIndex = "";
+            string imageFilename = "";
             
             try
             {
@@ -339,11 +339,11 @@ namespace BelveNex.SolutionEnumerator
 
                             if (_imageList.ContainsKey(Key))
                             {
-                                ImageIndex = _imageList.GetByIndex(_imageList.IndexOfKey(Key)).ToString();
+                                imageFilename = _imageList.GetByIndex(_imageList.IndexOfKey(Key)).ToString();
                             }
                             else
                             {
-                                ImageIndex = GetTreeNodeImageIndex(hierarchy, itemId, NodeStates.Closed, CannonicalName);
+                                imageFilename = GetTreeNodeImageFilename(hierarchy, itemId, NodeStates.Closed, CannonicalName);
 
                             }
 
@@ -355,7 +355,7 @@ namespace BelveNex.SolutionEnumerator
                             }
                             else
                             {
-                                GetTreeNodeImageIndex(hierarchy, itemId, NodeStates.Open, CannonicalName);
+                                GetTreeNodeImageFilename(hierarchy, itemId, NodeStates.Open, CannonicalName);
                             }
 
 
@@ -364,13 +364,13 @@ namespace BelveNex.SolutionEnumerator
                         {
                             // Without harvesting, only icons already cached by an earlier load are
                             // used.
-                            if (ImageIndex == "")
+                            if (imageFilename == "")
                             {
                                 Key = string.Format("{0}_{1}", extn, NodeStates.Closed);
 
                                 if (_imageList.ContainsKey(Key))
                                 {
-                                    ImageIndex = _imageList.GetByIndex(_imageList.IndexOfKey(Key)).ToString();
+                                    imageFilename = _imageList.GetByIndex(_imageList.IndexOfKey(Key)).ToString();
                                 }
 
 
@@ -384,7 +384,7 @@ namespace BelveNex.SolutionEnumerator
                             }
                         }
 
-                        thisNode.ImageFilename = ImageIndex;
+                        thisNode.ImageFilename = imageFilename;
 
                     }
 
@@ -427,33 +427,33 @@ namespace BelveNex.SolutionEnumerator
         /// the shell's icon for the file path. The first non-empty file name wins. Item id 0 and
         /// the nil id are skipped.
         /// </summary>
-        private string GetTreeNodeImageIndex(IVsHierarchy hierarchy, uint itemId, NodeStates folderState, string canonicalName)
+        private string GetTreeNodeImageFilename(IVsHierarchy hierarchy, uint itemId, NodeStates folderState, string canonicalName)
         {
-            string ImageIndex = "";
+            string imageFilename = "";
             // Get the item's image handle. The value returned can represent either 
             // a GDI handle to an icon or an index into an image list 
             if (hierarchy != null && itemId > 0 && itemId != VSITEMID_NIL)
             {
-                ImageIndex = GetIconWithImageList(hierarchy, itemId, folderState, canonicalName);
+                imageFilename = GetIconWithImageList(hierarchy, itemId, folderState, canonicalName);
 
-                if (ImageIndex == "")
+                if (imageFilename == "")
                 {
-                    ImageIndex = GetIconWithoutImageList(hierarchy, itemId, folderState, canonicalName);
+                    imageFilename = GetIconWithoutImageList(hierarchy, itemId, folderState, canonicalName);
                 }
 
-                if (ImageIndex == "")
+                if (imageFilename == "")
                 {
-                    ImageIndex = GetIconFromShell(canonicalName, folderState);
+                    imageFilename = GetIconFromShell(canonicalName, folderState);
                 }
             }
 
 
-            return ImageIndex;
+            return imageFilename;
         }
 
         private string GetIconWithImageList(IVsHierarchy hierarchy, uint itemId, NodeStates NodeState, string canonicalName)
         {
-            string ImageIndex = "";
+            string imageFilename = "";
             // Get the image list for the current hierarchy. 
             int hr = hierarchy.GetProperty(VSITEMID_ROOT, (int)__VSHPROPID.VSHPROPID_IconImgList, out object pvar); 
             if ((hr == Microsoft.VisualStudio.VSConstants.S_OK) && (pvar != null))
@@ -485,16 +485,16 @@ namespace BelveNex.SolutionEnumerator
 
                     if (iconHandle != IntPtr.Zero)
                     {
-                        ImageIndex = AddImage(iconHandle, ShouldDestroyIcon.Yes, canonicalName, NodeState);
+                        imageFilename = AddImage(iconHandle, ShouldDestroyIcon.Yes, canonicalName, NodeState);
                     }
                 }
             }
-            return ImageIndex;
+            return imageFilename;
         }
 
         private string GetIconWithoutImageList(IVsHierarchy hierarchy, uint itemId, NodeStates folderState, string canonicalName)
         {
-            string ImageIndex = "";
+            string imageFilename = "";
 
             int hr =  1;
             IntPtr iconHandle = IntPtr.Zero;
@@ -515,16 +515,16 @@ namespace BelveNex.SolutionEnumerator
                 if (iconHandle != IntPtr.Zero)
                 {
                     // The icon handle belongs to the hierarchy, so it must not be destroyed here.
-                    ImageIndex = AddImage(iconHandle, ShouldDestroyIcon.No, canonicalName, folderState);
+                    imageFilename = AddImage(iconHandle, ShouldDestroyIcon.No, canonicalName, folderState);
 
                 }
             }
-            return ImageIndex;
+            return imageFilename;
         }
 
         private string GetIconFromShell(string canonicalName, NodeStates folderState)
         {
-            string ImageIndex = "";
+            string imageFilename = "";
             IntPtr iconHandle = IntPtr.Zero;
             if (!String.IsNullOrEmpty(canonicalName))
             {
@@ -533,10 +533,10 @@ namespace BelveNex.SolutionEnumerator
                 if (iconHandle != IntPtr.Zero)
                 {
                     // SHGetFileInfo with SHGFI_ICON returns an icon the caller must destroy.
-                    ImageIndex = AddImage(iconHandle, ShouldDestroyIcon.Yes, canonicalName, folderState);
+                    imageFilename = AddImage(iconHandle, ShouldDestroyIcon.Yes, canonicalName, folderState);
                 }
             }
-            return ImageIndex;
+            return imageFilename;
         }
 
         string GetExtension(string Name)
