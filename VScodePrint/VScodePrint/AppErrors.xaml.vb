@@ -38,13 +38,13 @@ Partial Class ErrorReportWindow
         End If
     End Sub
     Private Sub winError_Loaded(sender As Object, e As RoutedEventArgs) Handles Me.Loaded
-        sp()
+        TranslateControls()
     End Sub
 
     Private Sub btnClose_Click(sender As Object, e As RoutedEventArgs)
         Me.Close()
     End Sub
-    Private Sub sp()
+    Private Sub TranslateControls()
         ActiveHandler.Translate(Me, grpEmailDetails, txtNotice, txtNoticeBottom, btnSend, btnClose)
     End Sub
     Private Function LaunchEMail(mailToURL As String) As Boolean

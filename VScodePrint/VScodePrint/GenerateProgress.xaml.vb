@@ -27,7 +27,7 @@ Partial Class ProgressWindow2
     Public Sub New()
         InitializeComponent()
         Me.ucWindowTitle.Version = TempPath
-        sp()
+        TranslateControls()
     End Sub
 
     ''' <summary>
@@ -51,7 +51,7 @@ Partial Class ProgressWindow2
         RefreshUi()
     End Sub
 
-    Private Sub sp()
+    Private Sub TranslateControls()
         ActiveHandler.Translate(Me, lblNotice, btnAbort)
     End Sub
 

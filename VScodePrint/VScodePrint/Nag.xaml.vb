@@ -25,7 +25,7 @@ Partial Class NagWindow
 
     Public Sub New()
         InitializeComponent()
-        sp()
+        TranslateControls()
         Me.ucWindowTitle.Version = TempPath
     End Sub
 
@@ -68,7 +68,7 @@ Partial Class NagWindow
         e.Handled = True
     End Sub
 
-    Private Sub sp()
+    Private Sub TranslateControls()
         ActiveHandler.Translate(Me, lblNotice, btnClose, btnBuyNow)
     End Sub
 
