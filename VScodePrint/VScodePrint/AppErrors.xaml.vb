@@ -9,7 +9,7 @@ Namespace VScodePrint
 Partial Class ErrorReportWindow
     Const WM_NCLBUTTONDOWN As Integer = &HA1
     Const HT_CAPTION As Integer = &H2
-    Private gemm As String = ""
+    Private reportBody As String = ""
     <DllImport("user32.dll", EntryPoint:="SendMessage")>
     Public Shared Function SendMessage(
     ByVal hWnd As IntPtr,
@@ -130,15 +130,15 @@ Partial Class ErrorReportWindow
         TempPath = $"V{ai.Version.Major}.{ai.Version.Minor}.{ai.Version.Build}.{ai.Version.Revision}"
         TempPath = "Version " + TempPath
         txtSubject.Text = "Auto Error Report: " + OutputPath + " " + TempPath
-        gemm = txtSubject.Text + vbCrLf
-        If ex IsNot Nothing Then gemm += "Error: " + ex.Message + vbCrLf
-        gemm += "Notes: " + msg + vbCrLf
-        If ex IsNot Nothing Then gemm += "Stack trace: " + ex.StackTrace
+        reportBody = txtSubject.Text + vbCrLf
+        If ex IsNot Nothing Then reportBody += "Error: " + ex.Message + vbCrLf
+        reportBody += "Notes: " + msg + vbCrLf
+        If ex IsNot Nothing Then reportBody += "Stack trace: " + ex.StackTrace
 
-        txtBody.Text = gemm
+        txtBody.Text = reportBody
         ' A logging failure must not stop the dialog from showing.
         Try
-            Logger.WriteMessage(gemm)
+            Logger.WriteMessage(reportBody)
         Catch
         End Try
         Me.ShowDialog()
