@@ -84,7 +84,7 @@ Partial Friend Class TaskListWindow
 
             Dim eProcessType As App.AddInGlobals.ScanMode = App.AddInGlobals.ScanMode.IS_EXPORTING
             App.AddInGlobals.ActiveSink.PrintConfiguration.Mode = App.AddInGlobals.ItemKind.TestPrinter
-            ' eProcessType is fixed to ProcessNone just above, so this branch depends only on
+            ' eProcessType is fixed just above, so this branch depends only on
             ' IsExpanded.
             If eProcessType = App.AddInGlobals.ScanMode.IS_EXPORTING And (Not App.AddInGlobals.IsExpanded) Then
                 Dim r As MsgBoxResult = App.AddInGlobals.ShowMessage(String.Format(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.ThisAllowed, App.StringTable.GetString(38257)), App.StringTable.GetString(1488)), "", vbInformation Or vbMsgBoxSetForeground)
@@ -253,8 +253,8 @@ Partial Friend Class TaskListWindow
         ' The shared Tasks resource is cleared and refilled in place, so the grid binding stays on
         ' the same object.
         codinglistView.Clear()
-        For File As Integer = 0 To FilesList.Count - 1
-            codinglistView.Add(FilesList(File))
+        For i As Integer = 0 To FilesList.Count - 1
+            codinglistView.Add(FilesList(i))
         Next
 
         'file list is used only temporarily
@@ -263,10 +263,10 @@ Partial Friend Class TaskListWindow
         txtStatus.Text = ""
     End Sub
 
-    Private Sub AddListView(Q As EnvDTE.Window)
+    Private Sub AddListView(designerWindow As EnvDTE.Window)
         Const c_sFromFunction As String = ""
 
-        Dim designerHost As IDesignerHost = CType(Q.Object, IDesignerHost)
+        Dim designerHost As IDesignerHost = CType(designerWindow.Object, IDesignerHost)
         Dim comp As IComponent = Nothing
 
         Try
