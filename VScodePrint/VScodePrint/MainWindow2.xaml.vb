@@ -71,11 +71,11 @@ Partial Friend Class MainWindow2
         Dim BorderWidth As Integer = 1
         ' Example: a 500-wide window, a 300-wide title and a border of 1 give (500 - 2 - 300) / 2
         ' + 1 = 100.
-        Dim CanvasActualWidth As Double = (Me.ActualWidth - (BorderWidth * 2) - Width) / 2 + BorderWidth
-        Dim CanvasActualHeight As Integer = CInt((Me.ActualHeight - (BorderWidth * 2) - Height) / 2 + BorderWidth)
+        Dim CanvasLeft As Double = (Me.ActualWidth - (BorderWidth * 2) - Width) / 2 + BorderWidth
+        Dim CanvasTop As Integer = CInt((Me.ActualHeight - (BorderWidth * 2) - Height) / 2 + BorderWidth)
 
-        Canvas.SetLeft(ucWindowTitle, CanvasActualWidth)
-        Canvas.SetTop(ucWindowTitle, CanvasActualHeight)
+        Canvas.SetLeft(ucWindowTitle, CanvasLeft)
+        Canvas.SetTop(ucWindowTitle, CanvasTop)
 
         ucWindowTitle.Version = AddInGlobals.TempPath
     End Sub
