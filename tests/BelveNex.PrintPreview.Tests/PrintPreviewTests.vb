@@ -279,7 +279,7 @@ Public Class PrintPreviewTests
         logger.Initialize("Tests", "Off", message & "off")
         logger.LoggingEnabled = True
         logger.Initialize("Tests", "On", message & "on")
-        logger.C4CVB(message & "error")
+        logger.WriteErrorEntry(message & "error")
         Dim text As String = String.Concat(IO.Directory.GetFiles(IO.Path.GetTempPath(), "*.log").
             Where(Function(f) IO.File.GetLastWriteTime(f) > Now.AddMinutes(-1)).Select(Function(f) IO.File.ReadAllText(f)))
         Assert.DoesNotContain(message & "off", text)

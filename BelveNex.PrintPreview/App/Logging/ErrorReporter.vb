@@ -9,7 +9,7 @@ Friend Class ErrorReporter
     Private m_Logger As FileLogger
 
     Friend Sub New()
-        m_Logger = BelveNex.PrintPreview.BasPrintPreviewMain._myForms
+        m_Logger = BelveNex.PrintPreview.BasPrintPreviewMain._logger
     End Sub
 
     Friend Sub LogError(ByVal ex As Exception, ByVal Methode As String)

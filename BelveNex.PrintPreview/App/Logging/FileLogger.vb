@@ -159,13 +159,13 @@ Friend Class FileLogger
 	''' <summary>
 	''' Records an error line as an entry, whatever the logging switch says.
 	''' </summary>
-	Friend Sub C4CVB(ByVal message As String)
+	Friend Sub WriteErrorEntry(ByVal message As String)
 		WriteEntry(moduleName, procedureName, message)
 	End Sub
 	''' <summary>
 	''' Writes a debugging line to the raw file when the verbose switch is on.
 	''' </summary>
-	Friend Sub C4CWL(ByVal message As String)
+	Friend Sub WriteVerboseLine(ByVal message As String)
 		If verboseSwitch.Enabled = True Then AppendRawLine(message)
 	End Sub
 	Friend Property LastMessage() As String

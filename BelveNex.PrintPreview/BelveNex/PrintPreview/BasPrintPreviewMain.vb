@@ -28,7 +28,7 @@ Public Module BasPrintPreviewMain
         (ByVal hMenu As IntPtr, ByVal uIDEnableItem As Int32, _
         ByVal uEnable As Int32) As Boolean
 
-    Friend _myForms As New FileLogger
+    Friend _logger As New FileLogger
 
     Friend _defaultCulture As New System.Globalization.CultureInfo("")
 

@@ -38,7 +38,7 @@ Public Class S1RenderContinuationMarker
         If m_rowHeight = -1 Then m_rowHeight = CInt(drawBoundsPx.Height + drawBoundsPx.Height / 2)
 
         'draw text for debugging
-        If BasPrintPreviewMain._myForms.DebugMode = True Then
+        If BasPrintPreviewMain._logger.DebugMode = True Then
 
             Dim drawStringFormat As New Drawing.StringFormat(Drawing.StringFormat.GenericTypographic)
             drawStringFormat.Alignment = Drawing.StringAlignment.Far
@@ -83,7 +83,7 @@ Public Class S1RenderContinuationMarker
 
             ' In debug mode only the line and the height text are drawn; the arrowhead is left
             ' out.
-            If BasPrintPreviewMain._myForms.DebugMode = False Then
+            If BasPrintPreviewMain._logger.DebugMode = False Then
                 Dim borderpath As New Drawing.Drawing2D.GraphicsPath(FillMode.Alternate)
 
                 g.DrawPolygon(myPen, arrowHead)

@@ -92,7 +92,7 @@ Namespace BelveNex.PrintPreview
                 ' return the result
                 Result = n.Width
             Catch ex As Exception
-                _myForms.C4CVB(ModuleName + "::CalcText()" + ex.ToString)
+                _logger.WriteErrorEntry(ModuleName + "::CalcText()" + ex.ToString)
             End Try
             ' The cache is written even after a failed measurement, so a 0 from the catch is
             ' returned for that font name until another font is measured.
@@ -112,7 +112,7 @@ Namespace BelveNex.PrintPreview
                 Body.Children.Remove(rt) : rt = Nothing
                 Result = n.Width
             Catch ex As Exception
-                _myForms.C4CVB(ModuleName + "::CalcText()" + ex.ToString)
+                _logger.WriteErrorEntry(ModuleName + "::CalcText()" + ex.ToString)
             End Try
             Return Result
         End Function
@@ -128,7 +128,7 @@ Namespace BelveNex.PrintPreview
                 Body.Children.Remove(rt) : rt = Nothing
                 Result = n.Width
             Catch ex As Exception
-                _myForms.C4CVB(ModuleName + "::CalcText()" + ex.ToString)
+                _logger.WriteErrorEntry(ModuleName + "::CalcText()" + ex.ToString)
             End Try
             Return Result
         End Function
@@ -637,7 +637,7 @@ Namespace BelveNex.PrintPreview
         Public Overloads Sub Dispose() Implements System.IDisposable.Dispose
             ' The document ID is logged before the base disposal runs; GC.SuppressFinalize follows
             ' so no finalizer runs afterwards.
-            _myForms.C4CWL(String.Format("S1:Debug:S1PrintDocument.Disposing:GUID:{0}:", _docID))
+            _logger.WriteVerboseLine(String.Format("S1:Debug:S1PrintDocument.Disposing:GUID:{0}:", _docID))
             Dispose(True) : GC.SuppressFinalize(Me)
         End Sub
 
