@@ -128,18 +128,18 @@ Public Class S1RenderConnectionLine
         ' read as R,G,B. With any other count, parts 1 to 3 are used and part 0 is skipped, for
         ' example "255,0,128,0". CByte throws for values outside 0 to 255.
         Dim rc As Color
-        Dim s2 As String = args(1)
-        Dim s1 As Object = args(0)
+        Dim sColor As String = args(1)
+        Dim sWidth As Object = args(0)
 
-        If (s2.IndexOf(","c) >= 0) Then
-            Dim pieces() As String = Split(s2, ",")
+        If (sColor.IndexOf(","c) >= 0) Then
+            Dim pieces() As String = Split(sColor, ",")
             If UBound(pieces) = 2 Then
                 rc = Color.FromArgb(CByte(pieces(0)), CByte(pieces(1)), CByte(pieces(2)))
             Else
                 rc = Color.FromArgb(CByte(pieces(1)), CByte(pieces(2)), CByte(pieces(3)))
             End If
         Else
-            rc = Color.FromName(s2)
+            rc = Color.FromName(sColor)
         End If
 
         Dim f As New Drawing.Font("Arial", 8)
@@ -152,7 +152,7 @@ Public Class S1RenderConnectionLine
         Dim rect As New Drawing.Rectangle(CType(drawBoundsPx.Right - fh, Integer), drawBoundsPx.Top, CType(fh, Integer), drawBoundsPx.Height)
 
         Dim pen As New Drawing.Pen(rc)
-        pen.Width = CType(s1, Single)
+        pen.Width = CType(sWidth, Single)
 
         ' The arcs sit in 2*fh squares and round off the top-left and bottom-left corners. The
         ' vertical line on rect.Left joins them.

@@ -32,9 +32,9 @@ Public Class S1MultiDocument
         End Set
     End Property
 
-    Public Overloads Sub AddDocument(ByRef doc As S1PrintDocument, ByVal EnsureEvenPages As Boolean, ByVal chorChabi As Boolean)
-        ' When chorChabi is True the document is not added, but it is still disposed below.
-        If chorChabi = False Then
+    Public Overloads Sub AddDocument(ByRef doc As S1PrintDocument, ByVal EnsureEvenPages As Boolean, ByVal SkipDocument As Boolean)
+        ' When SkipDocument is True the document is not added, but it is still disposed below.
+        If SkipDocument = False Then
             If doc.roLineNumber IsNot Nothing Then
                 ' The last added document with a non-null roLineNumber sets the value; a document
                 ' without one leaves the earlier value in place.
@@ -113,7 +113,7 @@ Public Class S1MultiDocument
 
     <Description("Get the list of papersizes supported by the installed current printer.")>
     Public Function PaperSizes(ByVal PrinterName As String) As Collection
-        Dim xpap As New PrintDocument
+        Dim doc As New PrintDocument
         Dim paperup As New PrinterSettings
         paperup.PrinterName = PrinterName
         Dim PaperSizeList As New Collection
@@ -131,7 +131,7 @@ Public Class S1MultiDocument
                 End If
             Next
         End If
-        xpap.Dispose()
+        doc.Dispose()
         paperup = Nothing
         Return PaperSizeList
     End Function

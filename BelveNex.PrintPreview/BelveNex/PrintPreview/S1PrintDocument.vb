@@ -156,8 +156,8 @@ Namespace BelveNex.PrintPreview
             Get
                 Return _EmptyDocument
             End Get
-            Set(ByVal m_v As Boolean)
-                _EmptyDocument = m_v
+            Set(ByVal Value As Boolean)
+                _EmptyDocument = Value
             End Set
         End Property
 
