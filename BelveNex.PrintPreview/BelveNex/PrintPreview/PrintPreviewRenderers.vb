@@ -147,7 +147,7 @@ Public Class S1RenderConnectionLine
 
         ' fh is half the line height of Arial 8 in device pixels. It sets both the bracket's width
         ' and the radius of its arcs.
-        Dim fh As Single = CType(f.GetHeight(g) / 2.0!, Single)
+        Dim fh As Single = f.GetHeight(g) / 2.0!
 
         Dim rect As New Drawing.Rectangle(CType(drawBoundsPx.Right - fh, Integer), drawBoundsPx.Top, CType(fh, Integer), drawBoundsPx.Height)
 
@@ -157,8 +157,8 @@ Public Class S1RenderConnectionLine
         ' The arcs sit in 2*fh squares and round off the top-left and bottom-left corners. The
         ' vertical line on rect.Left joins them.
         g.DrawArc(pen, rect.Left, rect.Top, rect.Width * 2, rect.Width * 2, -90, -90)
-        g.DrawLine(pen, rect.Left, CType(rect.Top + rect.Width, Integer), rect.Left, CType(rect.Bottom - rect.Width, Integer))
-        g.DrawArc(pen, rect.Left, CType(rect.Bottom - (rect.Width * 2), Integer), (rect.Width * 2), rect.Width * 2, -180, -90)
+        g.DrawLine(pen, rect.Left, rect.Top + rect.Width, rect.Left, rect.Bottom - rect.Width)
+        g.DrawArc(pen, rect.Left, rect.Bottom - (rect.Width * 2), (rect.Width * 2), rect.Width * 2, -180, -90)
         pen.Dispose()
         f.Dispose()
     End Sub

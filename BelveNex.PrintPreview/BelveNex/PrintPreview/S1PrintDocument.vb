@@ -63,7 +63,7 @@ Namespace BelveNex.PrintPreview
         <Description("Returns or sets the color mode on color printers.")> _
         Property ColorMode() As Boolean
             Get
-                Return CType(Me.PageLayout.PageSettings.Color, Boolean)
+                Return Me.PageLayout.PageSettings.Color
             End Get
             Set(ByVal Value As Boolean)
                 Me.PageLayout.PageSettings.Color = Value

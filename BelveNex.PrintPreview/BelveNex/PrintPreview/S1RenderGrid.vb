@@ -142,7 +142,7 @@ Namespace BelveNex.PrintPreview
                 sForm = ""
                 cellStyle.TextAlignVert = C1.C1Preview.AlignVertEnum.Top
                 For Each TestChar In sSpec
-                    Select Case CChar(TestChar)
+                    Select Case TestChar
                         Case "<"c : cellStyle.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Left
                         Case "^"c : cellStyle.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Center
                         Case ">"c : cellStyle.TextAlignHorz = C1.C1Preview.AlignHorzEnum.Right
