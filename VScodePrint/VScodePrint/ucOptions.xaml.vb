@@ -15,27 +15,26 @@ Partial Friend Class PrintOptionsWindow
     ''' <summary>
     ''' Each of these flags records that one options section has already been loaded.
     ''' Expander_Expanded tests and sets them, and RestoreDefaultOptions clears them so sections
-    ''' reload from the restored settings. Which flag belongs to which section is fixed in
-    ''' Expander_Expanded, not by the flag's name.
+    ''' reload from the restored settings.
     ''' </summary>
-    Private _suppressEvents As Boolean = False
-    Private _isInitialized As Boolean = False
-    Private _isDirty As Boolean = False
-    Private _isValidating As Boolean = False
+    Private _additionalFileTypesLoaded As Boolean = False
+    Private _alternativeLineColorLoaded As Boolean = False
+    Private _bitmapsLoaded As Boolean = False
+    Private _connectingLinesLoaded As Boolean = False
     Private _isRestoring As Boolean = False
-    Private _isCapturing As Boolean = False
-    Private _isExpanding As Boolean = False
-    Private _isLoadingSettings As Boolean = False
-    Private _isSaving As Boolean = False
-    Private _isPreviewing As Boolean = False
-    Private _isUpdatingUi As Boolean = False
-    Private _isResizing As Boolean = False
-    Private _isSelectingColor As Boolean = False
-    Private _isAlternativeColorChanged As Boolean = False
-    Private _isFontChanging As Boolean = False
-    Private _isPageLayoutChanging As Boolean = False
-    Private _isTocChanging As Boolean = False
-    Private _isHeaderFooterChanging As Boolean = False
+    Private _coversheetLoaded As Boolean = False
+    Private _dividersLoaded As Boolean = False
+    Private _excludeFilesAndFoldersLoaded As Boolean = False
+    Private _exportLoaded As Boolean = False
+    Private _fontsAndColorsLoaded As Boolean = False
+    Private _generalLoaded As Boolean = False
+    Private _indexLoaded As Boolean = False
+    Private _lineNumbersLoaded As Boolean = False
+    Private _pageHeaderFooterLoaded As Boolean = False
+    Private _pageLayoutLoaded As Boolean = False
+    Private _taskListLoaded As Boolean = False
+    Private _tocLoaded As Boolean = False
+    Private _watermarkLoaded As Boolean = False
 
     ''' <summary>
     ''' Kept so RestoreDefaultOptions can reach the panel that holds all the expanders. It is
@@ -289,127 +288,127 @@ Partial Friend Class PrintOptionsWindow
             ' The flag is set only after a successful load, so each section loads once per window,
             ' until RestoreDefaultOptions clears the flags. A loader detaches its handlers before it
             ' attaches them, so a reload leaves each attached once.
-            If Not _suppressEvents Then  '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _additionalFileTypesLoaded Then  '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 ' IsPreviewing stays True while a section loads, so its change handlers return
                 ' early. Loading values into controls then neither writes back to ActiveSink nor
                 ' queues a preview. Every branch below follows the same pattern.
                 AddInGlobals.IsPreviewing = True
                 InitAdditionalFileTypes()
-                _suppressEvents = True
+                _additionalFileTypesLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expAlternativeLineColor Then
-            If Not _isInitialized Then '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _alternativeLineColorLoaded Then '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitAlternativeLineControls()
-                _isInitialized = True
+                _alternativeLineColorLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expBitmaps Then
-            If Not _isDirty Then
+            If Not _bitmapsLoaded Then
                 AddInGlobals.IsPreviewing = True
                 InitBitmapOptions()
-                _isDirty = True
+                _bitmapsLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expConnectingLines Then
-            If Not _isValidating Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _connectingLinesLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitConnectingLinesOptions()
-                _isValidating = True
+                _connectingLinesLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
 
         ElseIf sender Is Me.expCoversheet Then
-            If Not _isCapturing Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _coversheetLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitCoversheetOptions()
-                _isCapturing = True
+                _coversheetLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expDividers Then
-            If Not _isExpanding Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _dividersLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitDividerOptions()
-                _isExpanding = True
+                _dividersLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expExcludeFilesAndFolders Then
-            If Not _isLoadingSettings Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _excludeFilesAndFoldersLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitExcludeFilesOptions()
-                _isLoadingSettings = True
+                _excludeFilesAndFoldersLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expExport Then
-            If Not _isSaving Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _exportLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitExportOptions()
-                _isSaving = True
+                _exportLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expFontsAndColors Then
-            If Not _isPreviewing Then
+            If Not _fontsAndColorsLoaded Then
                 AddInGlobals.IsPreviewing = True
                 LoadFontSection()
-                _isPreviewing = True
+                _fontsAndColorsLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expGeneral Then
-            If Not _isUpdatingUi Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _generalLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 BindOutputOptions()
-                _isUpdatingUi = True
+                _generalLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expIndex Then
-            If Not _isResizing Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _indexLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 BindIndexOptions()
-                _isResizing = True
+                _indexLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.explineNumbers Then
-            If Not _isSelectingColor Then
+            If Not _lineNumbersLoaded Then
                 AddInGlobals.IsPreviewing = True
                 BindLineNumberOptions()
-                _isSelectingColor = True
+                _lineNumbersLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expPageHeaderFooter Then
-            If Not _isAlternativeColorChanged Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _pageHeaderFooterLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitializeHeaderFooter()
-                _isAlternativeColorChanged = True
+                _pageHeaderFooterLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expPageLayout Then
-            If Not _isFontChanging Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _pageLayoutLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitializeWindow()
-                _isFontChanging = True
+                _pageLayoutLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expTaskList Then
-            If Not _isPageLayoutChanging Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _taskListLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitializeTaskListOption()
-                _isPageLayoutChanging = True
+                _taskListLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
 
         ElseIf sender Is Me.expTOC Then
-            If Not _isTocChanging Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
+            If Not _tocLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
                 InitializeTocOptions()
-                _isTocChanging = True
+                _tocLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         ElseIf sender Is Me.expWatermark Then
-            If Not _isHeaderFooterChanging Then
+            If Not _watermarkLoaded Then
                 AddInGlobals.IsPreviewing = True
                 InitializeWatermarkOptions()
-                _isHeaderFooterChanging = True
+                _watermarkLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
         End If
@@ -622,24 +621,24 @@ Partial Friend Class PrintOptionsWindow
             AddInGlobals.IsPreviewing = True
 
             ' These are cleared so that each section reloads the next time it is expanded.
-            _isInitialized = False
-            _suppressEvents = False
-            _isDirty = False
-            _isValidating = False
+            _alternativeLineColorLoaded = False
+            _additionalFileTypesLoaded = False
+            _bitmapsLoaded = False
+            _connectingLinesLoaded = False
             _isRestoring = False
-            _isCapturing = False
-            _isExpanding = False
-            _isLoadingSettings = False
-            _isSaving = False
-            _isPreviewing = False
-            _isUpdatingUi = False
-            _isResizing = False
-            _isSelectingColor = False
-            _isAlternativeColorChanged = False
-            _isFontChanging = False
-            _isPageLayoutChanging = False
-            _isTocChanging = False
-            _isHeaderFooterChanging = False
+            _coversheetLoaded = False
+            _dividersLoaded = False
+            _excludeFilesAndFoldersLoaded = False
+            _exportLoaded = False
+            _fontsAndColorsLoaded = False
+            _generalLoaded = False
+            _indexLoaded = False
+            _lineNumbersLoaded = False
+            _pageHeaderFooterLoaded = False
+            _pageLayoutLoaded = False
+            _taskListLoaded = False
+            _tocLoaded = False
+            _watermarkLoaded = False
 
 
             If OptionsExpander IsNot Nothing Then
