@@ -11,7 +11,7 @@ Namespace VScodePrint
 Class BrowseOptionsWindow
     Inherits System.Windows.Window
 
-    Private sLoadOptionsFile As String = StringTable.GetString(12870)
+    Private sComponentName As String = StringTable.GetString(12870)
     ' IF using borderless form,
     ' MUST have MouseDown event to move it
     Private Const WM_NCLBUTTONDOWN As Integer = &HA1
@@ -90,7 +90,7 @@ Class BrowseOptionsWindow
     Private Sub btnBrowse_Click(sender As Object, e As RoutedEventArgs)
         Dim sTmp As String = ""
         Try
-            AddInGlobals.Logger.WriteEntry(sLoadOptionsFile, StringTable.GetString(66666), "")
+            AddInGlobals.Logger.WriteEntry(sComponentName, StringTable.GetString(66666), "")
             Dim dlg As New Microsoft.Win32.OpenFileDialog()
             dlg.Filter = AddInGlobals.ActiveHandler.Translate(AddInGlobals.CommandCode.eMessage, StringTable.GetString(66697))
             ' FilterIndex is 1-based, so 2 preselects the second filter pair.

@@ -146,7 +146,7 @@ Partial Friend Class PrintOptionsWindow
         If Not App.AddInGlobals.IsPreviewing Then
             Try
                 ' A selected item that is not a LanguageItem throws here and goes to
-                ' HandleException. With no selection the result is Nothing and the setting is left
+                ' ShowMessage. With no selection the result is Nothing and the setting is left
                 ' as it is.
                 Dim selectedItem As LanguageItem =
                 CType(DirectCast(sender, System.Windows.Controls.ComboBox).SelectedItem, LanguageItem)
@@ -176,7 +176,7 @@ Partial Friend Class PrintOptionsWindow
     End Sub
     ''' <summary>
     ''' IsChecked is a nullable Boolean, and .Value throws if the box is ever in the indeterminate
-    ''' state. The exception is passed to HandleException.
+    ''' state. The exception is passed to ShowMessage.
     ''' </summary>
     Private Sub chkOutputTaskList_Changed(sender As Object, e As System.Windows.RoutedEventArgs)
         Dim strProcedureName = ""

@@ -11,7 +11,7 @@ Partial Class PrintOptionsWindow
     ''' its range before its value. Unit items are added before SelectMarginUnit looks them up.
     ''' Handlers are attached last, so setting values here never queues a refresh.
     ''' </summary>
-    Private Sub InitializeWindow()
+    Private Sub InitializePageLayout()
         Dim sSource As String = ""
         Try
             ActiveHandler.Translate(Me, lblPaperSize, lblOrientation, rbtnPageOrientationPortrait,
@@ -166,13 +166,13 @@ Partial Class PrintOptionsWindow
         GetPaperSizes(ActiveSink.PrinterSetup.OutputDevice)
         cboPaperSizes.Items.Clear()
         ActiveSink.PaperSizeCache.Clear()
-        Dim strPaperName As PaperSize
-        For Each strPaperName In GetPaperSizes(ActiveSink.PrinterSetup.OutputDevice)
+        Dim paper As PaperSize
+        For Each paper In GetPaperSizes(ActiveSink.PrinterSetup.OutputDevice)
             ' An item that fails to add is skipped, and the remaining sizes still load.
             Try
                 ' The item ID is the size's RawKind, which SelectPaperKind later compares with a
                 ' PaperKind value.
-                Dim itemIndex As Integer = cboPaperSizes.Items.Add(New LanguageItem(strPaperName.PaperName, strPaperName.RawKind))
+                Dim itemIndex As Integer = cboPaperSizes.Items.Add(New LanguageItem(paper.PaperName, paper.RawKind))
             Catch ex As Exception
 
             End Try
@@ -185,7 +185,7 @@ Partial Class PrintOptionsWindow
     ''' printer name gives an empty collection.
     ''' </summary>
     Private Function GetPaperSizes(ByVal aPrinterName As String) As Collection
-        Dim ListNames As New Collection
+        Dim sizes As New Collection
 
         Dim pr As New PrintDocument
         Dim settings As New PrinterSettings
@@ -198,15 +198,15 @@ Partial Class PrintOptionsWindow
                 If [Enum].IsDefined(size.Kind.GetType(), size.Kind) Then
                     ' A printer can report the same RawKind more than once. Only the first is
                     ' kept, because Collection.Add fails on a duplicate key.
-                    If Not ListNames.Contains(size.RawKind) Then
-                        ListNames.Add(size, CStr(size.RawKind), Nothing, Nothing)
+                    If Not sizes.Contains(size.RawKind) Then
+                        sizes.Add(size, CStr(size.RawKind), Nothing, Nothing)
                     End If
                 End If
             Next
         End If
         pr.Dispose()
         settings = Nothing
-        Return ListNames
+        Return sizes
     End Function
 
     ''' <summary>
@@ -299,7 +299,7 @@ Partial Class PrintOptionsWindow
                             txtMarginRight.Value = txtMarginRight.Minimum
                         End Try
                 End Select
-                ' Stores the converted box values using the same pairing as InitializeWindow.
+                ' Stores the converted box values using the same pairing as InitializePageLayout.
                 .[Default] = txtMarginTop.Value
                 .Minimum = txtMarginBottom.Value
                 .Maximum = txtMarginLeft.Value

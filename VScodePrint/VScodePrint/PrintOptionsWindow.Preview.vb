@@ -19,9 +19,9 @@ Partial Friend Class PrintOptionsWindow
         _elementInfos = New SortedList
         ' The guard flag is set for the whole rebuild and reset in Finally, so a call that arrives
         ' while a rebuild is running returns without doing anything.
-        If Not _isClosing Then
+        If Not _isRefreshing Then
 
-            _isClosing = True
+            _isRefreshing = True
 
             'Figure out which language we plan to show...
             Try
@@ -30,7 +30,7 @@ Partial Friend Class PrintOptionsWindow
             End Try
 
             If oCodeToPreview IsNot Nothing Then
-                ' The crh value of the selected item chooses both the sample line list below and
+                ' The Code value of the selected item chooses both the sample line list below and
                 ' the element set passed to AddElementInfos.
                 eCodePreview = CType(CInt(oCodeToPreview.Code), App.PrintState.FontWeight)
             End If
@@ -52,12 +52,12 @@ Partial Friend Class PrintOptionsWindow
                     ' The list is cleared before refilling. Without this, the previous language's
                     ' sample lines would be appended to the new ones. A value with no branch below
                     ' leaves the list empty.
-                    _dividerItems.Clear()
+                    _sampleLines.Clear()
                     ' Each branch adds the sample source lines in print order, and "" entries are
                     ' blank lines. Collection.Add takes no key here, so repeated lines such as
-                    ' ob(3140) are kept as separate entries.
+                    ' GetString(3140) are kept as separate entries.
                     If eCodePreview = 0 Then
-                        With _dividerItems
+                        With _sampleLines
                             .Add(App.StringTable.GetString(52623))
                             .Add(App.StringTable.GetString(52656))
                             .Add(App.StringTable.GetString(52703))
@@ -82,7 +82,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(53544))
                         End With
                     ElseIf eCodePreview = 8 Then
-                        With _dividerItems
+                        With _sampleLines
                             .Add(App.StringTable.GetString(53571))
                             .Add(App.StringTable.GetString(3137))
                             .Add(App.StringTable.GetString(53636))
@@ -103,7 +103,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(3140))
                         End With
                     ElseIf eCodePreview = 1 Then
-                        With _dividerItems
+                        With _sampleLines
                             .Add(App.StringTable.GetString(54548))
                             .Add(App.StringTable.GetString(54575))
                             .Add("")
@@ -125,7 +125,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(3140))
                         End With
                     ElseIf eCodePreview = 5 Then
-                        With _dividerItems
+                        With _sampleLines
                             .Add(App.StringTable.GetString(54548))
                             .Add(App.StringTable.GetString(54575))
                             .Add(App.StringTable.GetString(55171))
@@ -147,7 +147,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(3140))
                         End With
                     ElseIf eCodePreview = 3 Then
-                        With _dividerItems
+                        With _sampleLines
                             .Add(App.StringTable.GetString(55272))
                             .Add(App.StringTable.GetString(55468))
                             .Add(App.StringTable.GetString(55481))
@@ -189,7 +189,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(56443))
                         End With
                     ElseIf eCodePreview = 2 Then
-                        With _dividerItems
+                        With _sampleLines
                             .Add(App.StringTable.GetString(24414))
                             .Add(App.StringTable.GetString(56458))
                             .Add(App.StringTable.GetString(56507))
@@ -238,7 +238,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(3140))
                         End With
                     ElseIf eCodePreview = 7 Then
-                        With _dividerItems
+                        With _sampleLines
                             .Add(App.StringTable.GetString(57732))
                             .Add(App.StringTable.GetString(57751))
                             .Add(App.StringTable.GetString(57786))
@@ -278,7 +278,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(59689))
                         End With
                     ElseIf eCodePreview = 6 Then
-                        With _dividerItems
+                        With _sampleLines
                             .Add(App.StringTable.GetString(59704))
                             .Add(App.StringTable.GetString(59721))
                             .Add(App.StringTable.GetString(59774))
@@ -329,16 +329,16 @@ Partial Friend Class PrintOptionsWindow
 
                     ' The document is built from the language value, the element infos and the
                     ' sample lines. All three must be filled in before this call.
-                    m_S1PrintPreviewControl.PrintDocument = oPreviewDoc.aap(eCodePreview, _elementInfos, _dividerItems)
+                    m_S1PrintPreviewControl.PrintDocument = oPreviewDoc.aap(eCodePreview, _elementInfos, _sampleLines)
                     CType(m_S1PrintPreviewControl, Forms.Control).Visible = True
                 End With
             Catch ex As Exception
                 ' sOptionName is always "" at this point, so the report carries no option name.
                 App.AddInGlobals.ShowMessage(ex, sOptionName)
             Finally
-                _isClosing = False
+                _isRefreshing = False
             End Try
-            _isClosing = False
+            _isRefreshing = False
         End If
 
     End Sub
@@ -347,19 +347,19 @@ Partial Friend Class PrintOptionsWindow
     ''' Each number becomes both the sort key and the depth of one entry. For example,
     ''' AddElementInfos(9, 15) gives keys 9 and 15 with ColumnIndex 19 and 25.
     ''' </summary>
-    Friend Sub AddElementInfos(ParamArray nOptionsToInsert As Integer())
+    Friend Sub AddElementInfos(ParamArray nDepths As Integer())
 
         ' _elementInfos must already exist, and RefreshPreview creates it. The list is cleared so
         ' that only the numbers from this call remain.
         _elementInfos.Clear()
         ' With no arguments, LBound is 0 and UBound is -1, so the loop does not run and the list
         ' stays empty.
-        For nNext As Integer = LBound(nOptionsToInsert) To UBound(nOptionsToInsert)
-            Dim oOptionItem As New App.AddInGlobals.CodeElementInfo
-            With oOptionItem
+        For nNext As Integer = LBound(nDepths) To UBound(nDepths)
+            Dim oElementInfo As New App.AddInGlobals.CodeElementInfo
+            With oElementInfo
                 .ElementText = ""
-                .ElementDepth = nOptionsToInsert(nNext)
-                .ColumnIndex = nOptionsToInsert(nNext) + 10
+                .ElementDepth = nDepths(nNext)
+                .ColumnIndex = nDepths(nNext) + 10
                 ' Every entry is marked as a function and has no CodeElement attached. Only the
                 ' depth and the column carry information.
                 .ElementKind = EnvDTE.vsCMElement.vsCMElementFunction
@@ -367,7 +367,7 @@ Partial Friend Class PrintOptionsWindow
             End With
             ' SortedList.Add throws ArgumentException on a duplicate key, so the same number must
             ' not be passed twice in one call.
-            _elementInfos.Add(nOptionsToInsert(nNext), oOptionItem)
+            _elementInfos.Add(nDepths(nNext), oElementInfo)
         Next
 
     End Sub

@@ -184,14 +184,14 @@ Partial Friend Class PrintOptionsWindow
     Private Sub btnBrowseCoversheet_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
 
         Dim sProcName As String = ""
-        Dim sUNCDataDir As String
+        Dim sMethodName As String
 
-        sUNCDataDir = StringTable.GetString(51608)
+        sMethodName = StringTable.GetString(51608)
 
         Try
 
             ' Logged before the dialog opens, so a cancelled browse is recorded too.
-            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), sUNCDataDir, "")
+            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), sMethodName, "")
 
             Dim dlg As New System.Windows.Forms.OpenFileDialog
 
@@ -507,12 +507,12 @@ Partial Friend Class PrintOptionsWindow
     Private Sub btnBrowseExportPath_Click(ByVal sender As Object, ByVal e As RoutedEventArgs)
 
         Dim sProcName As String = ""
-        Dim sUNCDataDir As String = StringTable.GetString(51846)
+        Dim sMethodName As String = StringTable.GetString(51846)
         Dim sPath As String = ""
 
         Try
 
-            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), sUNCDataDir, "")
+            AddInGlobals.Logger.WriteEntry(StringTable.GetString(12689), sMethodName, "")
 
 
             Dim dlg As New System.Windows.Forms.FolderBrowserDialog

@@ -43,10 +43,10 @@ Partial Friend Class PrintOptionsWindow
     Private OptionsExpander As Expander = Nothing ' Expander in the process of expanding
     Private _isExpanderBusy As Boolean = False
 
-    Private _dividerItems As New Collection
+    Private _sampleLines As New Collection
     Private _displayItems As New Collection
 
-    Private _isClosing As Boolean
+    Private _isRefreshing As Boolean
 
 
     Public Sub New()
@@ -385,7 +385,7 @@ Partial Friend Class PrintOptionsWindow
         ElseIf sender Is Me.expPageLayout Then
             If Not _pageLayoutLoaded Then   '  This prevents spurious property change events occurring whilst the control hierarchy is being set up
                 AddInGlobals.IsPreviewing = True
-                InitializeWindow()
+                InitializePageLayout()
                 _pageLayoutLoaded = True
                 AddInGlobals.IsPreviewing = False
             End If
@@ -442,7 +442,7 @@ Partial Friend Class PrintOptionsWindow
 
         Try
 
-            _isClosing = False
+            _isRefreshing = False
 
             ' Filling the lists clears and sets the combo selections. With IsPreviewing set, those
             ' selection changes don't reach ActiveSink.
@@ -850,11 +850,11 @@ Partial Friend Class PrintOptionsWindow
 
             ' The value is read from the control rather than the parameter, so the stored blend
             ' always matches what is shown.
-            Dim Q2 As Decimal = txtAlternativeLineColorAlphaBlend.Value
+            Dim alphaBlend As Decimal = txtAlternativeLineColorAlphaBlend.Value
 
 
-            If AddInGlobals.ActiveSink.AlternativeLine.AlphaBlend <> Q2 Then    ' The test is required because setting of values of the control during dialog initialisation triggers this event, despite the value not changing.
-                AddInGlobals.ActiveSink.AlternativeLine.AlphaBlend = Q2
+            If AddInGlobals.ActiveSink.AlternativeLine.AlphaBlend <> alphaBlend Then    ' The test is required because setting of values of the control during dialog initialisation triggers this event, despite the value not changing.
+                AddInGlobals.ActiveSink.AlternativeLine.AlphaBlend = alphaBlend
 
                 AddInGlobals.IsPreviewing = True
 
