@@ -151,7 +151,7 @@ Partial Friend Class PrintOptionsWindow
                 Dim selectedItem As LanguageItem =
                 CType(DirectCast(sender, System.Windows.Controls.ComboBox).SelectedItem, LanguageItem)
                 If selectedItem IsNot Nothing Then
-                    App.AddInGlobals.ActiveSink.TaskList.OutputAfter = CType(CType(selectedItem.Code, App.AddInGlobals.BorderStyle2), App.AddInGlobals.BorderStyle2)
+                    App.AddInGlobals.ActiveSink.TaskList.OutputAfter = CType(selectedItem.Code, App.AddInGlobals.BorderStyle2)
                 End If
             Catch ex As Exception
                 App.AddInGlobals.ShowMessage(ex, strProcedureName)
@@ -167,7 +167,7 @@ Partial Friend Class PrintOptionsWindow
                 Dim selectedItem As LanguageItem =
                 CType(DirectCast(sender, System.Windows.Controls.ComboBox).SelectedItem, LanguageItem)
                 If selectedItem IsNot Nothing Then
-                    App.AddInGlobals.ActiveSink.TaskList.SortOrder = CType(CType(selectedItem.Code, App.AddInGlobals.AnchorMode), App.AddInGlobals.AnchorMode)
+                    App.AddInGlobals.ActiveSink.TaskList.SortOrder = CType(selectedItem.Code, App.AddInGlobals.AnchorMode)
                 End If
             Catch ex As Exception
                 App.AddInGlobals.ShowMessage(ex, strProcedureName)
@@ -379,16 +379,14 @@ Partial Friend Class PrintOptionsWindow
         ' Printing and saving are turned off, so this preview is for viewing only.
         m_S1PrintPreviewControl.AllowPrint = False
         m_S1PrintPreviewControl.AllowSave = False
-        ' BorderStyle is set through a cast to the Windows Forms UserControl type, so the base
-        ' class member is the one assigned.
-        CType(m_S1PrintPreviewControl, System.Windows.Forms.UserControl).BorderStyle = System.Windows.Forms.BorderStyle.None
+        m_S1PrintPreviewControl.BorderStyle = System.Windows.Forms.BorderStyle.None
         m_S1PrintPreviewControl.ColorMode = False
         ' The control starts with no document, print document or multi-document attached.
         m_S1PrintPreviewControl.Document = Nothing
         m_S1PrintPreviewControl.ExportDirectory = Nothing
         m_S1PrintPreviewControl.ExportFileName = Nothing
         m_S1PrintPreviewControl.Landscape = False
-        CType(m_S1PrintPreviewControl, System.Windows.Forms.Control).Name = App.StringTable.GetString(12034)
+        m_S1PrintPreviewControl.Name = App.StringTable.GetString(12034)
         m_S1PrintPreviewControl.NavigationPanel = True
         ' PaperKind.Custom means the page size is not taken from a standard paper size.
         m_S1PrintPreviewControl.PaperKind = System.Drawing.Printing.PaperKind.Custom
@@ -400,7 +398,7 @@ Partial Friend Class PrintOptionsWindow
         m_S1PrintPreviewControl.AvailablePreviewActions = CType(40894496L, C1.Win.C1Preview.C1PreviewActionFlags)
         m_S1PrintPreviewControl.ShowNavigationPanel = False
         m_S1PrintPreviewControl.ShowPrintableArea = False
-        CType(m_S1PrintPreviewControl, System.Windows.Forms.Control).Padding = New System.Windows.Forms.Padding(0, 0, 0, 0)
+        m_S1PrintPreviewControl.Padding = New System.Windows.Forms.Padding(0, 0, 0, 0)
         ' The control becomes the host's child before the host is added to grdPrintPreview. The
         ' child index returned by Add is not used.
         WindowsFormHost.Child = m_S1PrintPreviewControl

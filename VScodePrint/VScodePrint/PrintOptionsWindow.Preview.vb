@@ -1,7 +1,6 @@
 Imports EnvDTE
 Imports App
 Imports System.Windows
-Imports Forms = System.Windows.Forms
 
 Namespace VScodePrint
 Partial Friend Class PrintOptionsWindow
@@ -38,7 +37,7 @@ Partial Friend Class PrintOptionsWindow
             Try
                 ' The control is hidden while it is being reconfigured. It is shown again only
                 ' after PrintDocument is assigned, so after an exception it stays hidden.
-                CType(m_S1PrintPreviewControl, Forms.Control).Visible = False
+                m_S1PrintPreviewControl.Visible = False
                 With m_S1PrintPreviewControl
                     ' This is a bit mask of C1PreviewActionFlags that sets which preview actions
                     ' stay available.
@@ -47,7 +46,7 @@ Partial Friend Class PrintOptionsWindow
                     .ShowPrintableArea = False
                     ' The control is not re-enabled in this method, so the preview stays
                     ' non-interactive.
-                    CType(m_S1PrintPreviewControl, Forms.Control).Enabled = False
+                    m_S1PrintPreviewControl.Enabled = False
                     .ZoomMode = C1.Win.C1Preview.ZoomModeEnum.Custom
                     ' The list is cleared before refilling. Without this, the previous language's
                     ' sample lines would be appended to the new ones. A value with no branch below
@@ -330,7 +329,7 @@ Partial Friend Class PrintOptionsWindow
                     ' The document is built from the language value, the element infos and the
                     ' sample lines. All three must be filled in before this call.
                     m_S1PrintPreviewControl.PrintDocument = oPreviewDoc.aap(eCodePreview, _elementInfos, _sampleLines)
-                    CType(m_S1PrintPreviewControl, Forms.Control).Visible = True
+                    m_S1PrintPreviewControl.Visible = True
                 End With
             Catch ex As Exception
                 ' sOptionName is always "" at this point, so the report carries no option name.

@@ -125,7 +125,7 @@ Partial Friend Class PrintOptionsWindow
         With lstDisplayItems
             .Items.Clear()
             Dim f As clsFontItem
-            Dim fontItems As IDictionaryEnumerator = DirectCast(AddInGlobals.ActiveSink.CodeDisplayOptions.CurrentFontItems, DictionaryBase).GetEnumerator()
+            Dim fontItems As IDictionaryEnumerator = AddInGlobals.ActiveSink.CodeDisplayOptions.CurrentFontItems.GetEnumerator()
             For x = 1 To _displayItems.Count
                 ' Collection indexes from 1 and the For bound is read once, so removing item 1
                 ' Count times empties it. With 3 items, item 1 is removed three times.

@@ -232,9 +232,9 @@ Partial Friend Class PrintOptionsWindow
         If e.LeftButton = System.Windows.Input.MouseButtonState.Pressed Then
             ' Mouse capture is released first so the system can take over the mouse for the move.
             Dim retVal As Boolean = ReleaseCapture()
-            ' Sending a non-client left-button-down with hit-test 2 (HTCAPTION) lets the user drag
-            ' the window from any point in it.
-            Dim retVal2 As Integer = SendMessage(CType(PresentationSource.FromVisual(Me), System.Windows.Interop.HwndSource).Handle, WM_NCLBUTTONDOWN, 2, 0)
+            ' Sending a non-client left-button-down with the caption hit-test (HT_CAPTION) lets the
+            ' user drag the window from any point in it.
+            Dim retVal2 As Integer = SendMessage(CType(PresentationSource.FromVisual(Me), System.Windows.Interop.HwndSource).Handle, WM_NCLBUTTONDOWN, HT_CAPTION, 0)
         End If
 
     End Sub
