@@ -34,7 +34,7 @@ Class BrowseOptionsWindow
         ' No resize
         If e.LeftButton = MouseButtonState.Pressed Then
             ReleaseCapture()
-            Dim rtn2 = SendMessage(DirectCast(PresentationSource.FromVisual(Me), System.Windows.Interop.HwndSource).Handle, WM_NCLBUTTONDOWN, HT_CAPTION, 0)
+            SendMessage(DirectCast(PresentationSource.FromVisual(Me), System.Windows.Interop.HwndSource).Handle, WM_NCLBUTTONDOWN, HT_CAPTION, 0)
         End If
     End Sub
 

@@ -20,27 +20,25 @@ Partial Friend Class PrintOptionsWindow
             With cboHeaderLeft
                 .Items.Clear()
                 Dim MenuItem As App.ListItem
-                Dim descHeader As New System.ComponentModel.SortDescription _
-                                        (App.StringTable.GetString(11721), ListSortDirection.Ascending)
                 .DisplayMemberPath = App.StringTable.GetString(11721)
-                Dim x As Integer = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16453)), App.StringTable.GetString(16453)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16718)), App.StringTable.GetString(16718)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39882)), App.StringTable.GetString(39882)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16453)), App.StringTable.GetString(16453)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16718)), App.StringTable.GetString(16718)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39882)), App.StringTable.GetString(39882)))
                 ' Unlike most rows, the two arguments here come from different string entries, so
                 ' this item's shown text and its stored value need not match. The same holds for
                 ' the other rows that pass two different keys.
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39961)), App.StringTable.GetString(52221)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40305)), App.StringTable.GetString(40305)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16844)), App.StringTable.GetString(16844)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40042)), App.StringTable.GetString(40042)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40129)), App.StringTable.GetString(52304)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40218)), App.StringTable.GetString(52395)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(17108)), App.StringTable.GetString(17108)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40384)), App.StringTable.GetString(40384)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40429)), App.StringTable.GetString(40429)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16982)), App.StringTable.GetString(16982)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40661)), App.StringTable.GetString(40661)))
-                x = .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16604)), App.StringTable.GetString(16604)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(39961)), App.StringTable.GetString(52221)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40305)), App.StringTable.GetString(40305)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16844)), App.StringTable.GetString(16844)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40042)), App.StringTable.GetString(40042)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40129)), App.StringTable.GetString(52304)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40218)), App.StringTable.GetString(52395)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(17108)), App.StringTable.GetString(17108)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40384)), App.StringTable.GetString(40384)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40429)), App.StringTable.GetString(40429)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16982)), App.StringTable.GetString(16982)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(40661)), App.StringTable.GetString(40661)))
+                .Items.Add(New App.ListItem(App.AddInGlobals.ActiveHandler.Translate(App.AddInGlobals.CommandCode.DocumentIdentifier, App.StringTable.GetString(16604)), App.StringTable.GetString(16604)))
                 cboHeaderCenter.Items.Clear()
                 cboHeaderRight.Items.Clear()
                 cboFooterLeft.Items.Clear()
@@ -52,25 +50,22 @@ Partial Friend Class PrintOptionsWindow
                 ' choice.
                 For i As Integer = 0 To cboHeaderLeft.Items.Count - 1
                     MenuItem = CType(cboHeaderLeft.Items(i), App.ListItem)
-                    Dim descHeader2 As New System.ComponentModel.SortDescription _
-                                        (App.StringTable.GetString(11721), ListSortDirection.Ascending)
                     cboHeaderCenter.DisplayMemberPath = App.StringTable.GetString(11721)
-                    x = cboHeaderCenter.Items.Add(MenuItem)
+                    cboHeaderCenter.Items.Add(MenuItem)
                     cboHeaderRight.DisplayMemberPath = App.StringTable.GetString(11721)
-                    x = cboHeaderRight.Items.Add(MenuItem)
+                    cboHeaderRight.Items.Add(MenuItem)
                     cboFooterLeft.DisplayMemberPath = App.StringTable.GetString(11721)
-                    x = cboFooterLeft.Items.Add(MenuItem)
+                    cboFooterLeft.Items.Add(MenuItem)
                     cboFooterCenter.DisplayMemberPath = App.StringTable.GetString(11721)
-                    x = cboFooterCenter.Items.Add(MenuItem)
+                    cboFooterCenter.Items.Add(MenuItem)
                     cboFooterRight.DisplayMemberPath = App.StringTable.GetString(11721)
-                    x = cboFooterRight.Items.Add(MenuItem)
+                    cboFooterRight.Items.Add(MenuItem)
                 Next
                 Dim desc As New System.ComponentModel.SortDescription _
                                 (App.StringTable.GetString(11721), ListSortDirection.Ascending)
 
                 ' Sorting is applied after all items are added and sorts the view by the property
-                ' named in DisplayMemberPath. Every item must expose that property. The indexes
-                ' returned by Items.Add give insertion order, not the sorted order shown.
+                ' named in DisplayMemberPath. Every item must expose that property.
                 Me.cboHeaderLeft.Items.SortDescriptions.Add(desc)
                 Me.cboHeaderCenter.Items.SortDescriptions.Add(desc)
                 Me.cboHeaderRight.Items.SortDescriptions.Add(desc)
@@ -366,7 +361,7 @@ Partial Friend Class PrintOptionsWindow
     ''' returned operation is not kept or awaited.
     ''' </summary>
     Public Sub QueueInitialization()
-        Dim test As System.Windows.Threading.DispatcherOperation = Dispatcher.BeginInvoke(New App.UpdateCallback(AddressOf RefreshPreview))
+        Dispatcher.BeginInvoke(New App.UpdateCallback(AddressOf RefreshPreview))
     End Sub
 
     ''' <summary>
@@ -399,10 +394,9 @@ Partial Friend Class PrintOptionsWindow
         m_S1PrintPreviewControl.ShowNavigationPanel = False
         m_S1PrintPreviewControl.ShowPrintableArea = False
         m_S1PrintPreviewControl.Padding = New System.Windows.Forms.Padding(0, 0, 0, 0)
-        ' The control becomes the host's child before the host is added to grdPrintPreview. The
-        ' child index returned by Add is not used.
+        ' The control becomes the host's child before the host is added to grdPrintPreview.
         WindowsFormHost.Child = m_S1PrintPreviewControl
-        Dim index As Integer = grdPrintPreview.Children.Add(WindowsFormHost)
+        grdPrintPreview.Children.Add(WindowsFormHost)
     End Sub
 
 End Class

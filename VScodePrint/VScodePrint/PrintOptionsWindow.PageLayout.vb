@@ -172,7 +172,7 @@ Partial Class PrintOptionsWindow
             Try
                 ' The item ID is the size's RawKind, which SelectPaperKind later compares with a
                 ' PaperKind value.
-                Dim itemIndex As Integer = cboPaperSizes.Items.Add(New LanguageItem(paper.PaperName, paper.RawKind))
+                cboPaperSizes.Items.Add(New LanguageItem(paper.PaperName, paper.RawKind))
             Catch ex As Exception
 
             End Try

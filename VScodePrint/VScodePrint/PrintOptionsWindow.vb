@@ -298,7 +298,6 @@ Partial Friend Class PrintOptionsWindow
     Private Sub InitDividerOptions()
         Dim sProcName As String = ""
 
-        Dim iItemIndex As Integer
         Dim liListItem As LanguageItem
 
         Try
@@ -310,8 +309,8 @@ Partial Friend Class PrintOptionsWindow
 
                 ' The item key set here is what ShowDividerDetails and the kind and thickness
                 ' handlers use to index BlockDividers.
-                iItemIndex = .Items.Add(New LanguageItem(AddInGlobals.ActiveHandler.Translate(CommandCode.OptionsDialog, StringTable.GetString(51755)), CStr(1)))
-                iItemIndex = .Items.Add(New LanguageItem(AddInGlobals.ActiveHandler.Translate(CommandCode.OptionsDialog, StringTable.GetString(51780)), CStr(2)))
+                .Items.Add(New LanguageItem(AddInGlobals.ActiveHandler.Translate(CommandCode.OptionsDialog, StringTable.GetString(51755)), CStr(1)))
+                .Items.Add(New LanguageItem(AddInGlobals.ActiveHandler.Translate(CommandCode.OptionsDialog, StringTable.GetString(51780)), CStr(2)))
 
 
                 .SelectedIndex = 0

@@ -83,7 +83,7 @@ Partial Friend Class PrintOptionsWindow
 
         ' A VB Collection is one-based, so this runs from 1 to Count, not 0 to Count - 1.
         For i = 1 To PrintersCollection.Count()
-            Dim index As Integer = cboOutputDevices.Items.Add(PrintersCollection(i))
+            cboOutputDevices.Items.Add(PrintersCollection(i))
         Next i
 
     End Sub
@@ -94,16 +94,16 @@ Partial Friend Class PrintOptionsWindow
 
             .Items.Clear()
 
-            Dim IEng As Integer = .Items.Add(New LanguageItem(StringTable.GetString(5073), PrintState.FontWeight.LANG_ENGLISH))
+            .Items.Add(New LanguageItem(StringTable.GetString(5073), PrintState.FontWeight.LANG_ENGLISH))
 
-            Dim IHun As Integer = .Items.Add(New LanguageItem(StringTable.GetString(5187), PrintState.FontWeight.LANG_HUNGARIAN))
+            .Items.Add(New LanguageItem(StringTable.GetString(5187), PrintState.FontWeight.LANG_HUNGARIAN))
 
             .Items.Add(New LanguageItem(StringTable.GetString(51277), PrintState.FontWeight.LANG_JAPANESE))
-            Dim TradChinese As Integer = .Items.Add(New LanguageItem(StringTable.GetString(51290), PrintState.FontWeight.LANG_TRADITIONALCHINESE))
+            .Items.Add(New LanguageItem(StringTable.GetString(51290), PrintState.FontWeight.LANG_TRADITIONALCHINESE))
 
-            Dim Chinese As Integer = .Items.Add(New LanguageItem(StringTable.GetString(4906), PrintState.FontWeight.LANG_CHINESE))
-            Dim Portuguese As Integer = .Items.Add(New LanguageItem(StringTable.GetString(4973), PrintState.FontWeight.LANG_PORTUGUESE))
-            Dim Spanish As Integer = .Items.Add(New LanguageItem(StringTable.GetString(5021), PrintState.FontWeight.LANG_SPANISH))
+            .Items.Add(New LanguageItem(StringTable.GetString(4906), PrintState.FontWeight.LANG_CHINESE))
+            .Items.Add(New LanguageItem(StringTable.GetString(4973), PrintState.FontWeight.LANG_PORTUGUESE))
+            .Items.Add(New LanguageItem(StringTable.GetString(5021), PrintState.FontWeight.LANG_SPANISH))
 
             .Items.Add(New LanguageItem(StringTable.GetString(7775), PrintState.FontWeight.LANG_KOREAN))
 
@@ -231,10 +231,10 @@ Partial Friend Class PrintOptionsWindow
 
         If e.LeftButton = System.Windows.Input.MouseButtonState.Pressed Then
             ' Mouse capture is released first so the system can take over the mouse for the move.
-            Dim retVal As Boolean = ReleaseCapture()
+            ReleaseCapture()
             ' Sending a non-client left-button-down with the caption hit-test (HT_CAPTION) lets the
             ' user drag the window from any point in it.
-            Dim retVal2 As Integer = SendMessage(CType(PresentationSource.FromVisual(Me), System.Windows.Interop.HwndSource).Handle, WM_NCLBUTTONDOWN, HT_CAPTION, 0)
+            SendMessage(CType(PresentationSource.FromVisual(Me), System.Windows.Interop.HwndSource).Handle, WM_NCLBUTTONDOWN, HT_CAPTION, 0)
         End If
 
     End Sub
@@ -591,7 +591,7 @@ Partial Friend Class PrintOptionsWindow
         Dim tracker As New AttributeTracker
 
         ' Puts the instance state back from the snapshot, undoing changes made in this window.
-        Dim restored As Boolean = tracker.Restore(f, AddInGlobals.SettingsFile())
+        tracker.Restore(f, AddInGlobals.SettingsFile())
 
         ' Persists the rolled-back state, so a cancelled session leaves the saved settings as they
         ' were.
@@ -608,7 +608,7 @@ Partial Friend Class PrintOptionsWindow
         Dim aWin As New BrowseOptionsWindow
 
         ' Returns false/true/nothing depending on whether the restore was cancelled, closed normally or an error occurred
-        Dim result As Boolean? = aWin.ShowDialog()
+        aWin.ShowDialog()
 
         ' Only a DialogResult of True counts as a completed restore. False and Nothing skip the
         ' rewind.
