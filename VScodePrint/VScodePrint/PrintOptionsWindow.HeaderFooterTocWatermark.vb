@@ -356,7 +356,7 @@ Partial Friend Class PrintOptionsWindow
 #End Region
 
     ''' <summary>
-    ''' BeginInvoke returns at once and queues ShowPrintPreview on this window's dispatcher. It runs
+    ''' BeginInvoke returns at once and queues RefreshPreview on this window's dispatcher. It runs
     ''' only after the current dispatcher work, such as the rest of window setup, has finished. The
     ''' returned operation is not kept or awaited.
     ''' </summary>

@@ -16,7 +16,7 @@ Partial Friend Class PrintOptionsWindow
                 For Each li As ListBoxItem In lstDisplayItems.SelectedItems
                     item = DirectCast(li.Content, LanguageItem)
                     ' When colours are not user-defined, SelectFontItem shows the editor set, so
-                    ' the colour is written there and also to the custom set. Under UserDefined
+                    ' the colour is written there and also to the custom set. Under CUSTOM_FONTS_AND_COLORS
                     ' only the custom set changes.
                     If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing <> enColorUsing.CUSTOM_FONTS_AND_COLORS Then
                         AddInGlobals.ActiveSink.CodeDisplayOptions.EditorFontItems(item.Code).Background = App.ColorConverter.ToStoredColor(color)
@@ -177,7 +177,7 @@ Partial Friend Class PrintOptionsWindow
             ' ApplyForeground also skip queuing a refresh while this is set.
             AddInGlobals.IsPrinting = True
             Dim font As clsFontItem
-            ' Under UserDefined the custom set is shown, otherwise the editor set. This matches
+            ' Under CUSTOM_FONTS_AND_COLORS the custom set is shown, otherwise the editor set. This matches
             ' where ApplyBackground and ApplyForeground write.
             If AddInGlobals.ActiveSink.CodeDisplayOptions.ColorUsing = enColorUsing.CUSTOM_FONTS_AND_COLORS Then
                 font = AddInGlobals.ActiveSink.CodeDisplayOptions.CustomFontItems.Font(fontFor)

@@ -680,12 +680,12 @@ Partial Friend Class PrintOptionsWindow
         Dim hwnd As IntPtr = New WindowInteropHelper(Me).Handle
 
         '  Remove the minimize (WS_MINIMIZEBOX) and maximize (WS_MAXIMIZEBOX) buttons from the window style
-        Dim extendedStyle As Long = GetWindowLong(hwnd, GWL_STYLE)
+        Dim styleBits As Long = GetWindowLong(hwnd, GWL_STYLE)
         ' Clears WS_MINIMIZEBOX (&H20000) and WS_MAXIMIZEBOX (&H10000) and keeps every other style
         ' bit.
-        extendedStyle = extendedStyle And Not &H20000L And Not &H10000L
+        styleBits = styleBits And Not &H20000L And Not &H10000L
 
-        SetWindowLong(hwnd, GWL_STYLE, CInt(extendedStyle))
+        SetWindowLong(hwnd, GWL_STYLE, CInt(styleBits))
 
     End Sub
 
