@@ -1,6 +1,6 @@
 Namespace App
     ''' <summary>
-    ''' Pairs a culture code with the text shown for it.
+    ''' Pairs a code with the text shown for it.
     ''' </summary>
     Friend Class LanguageItem
         Private ReadOnly _code As Object
