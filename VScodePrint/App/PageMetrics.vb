@@ -32,7 +32,7 @@ Partial Friend Class PageMetrics
     Private ReadOnly Property AvailableWidth() As Long
         Get
             ' calculate available width (page width - left margin - right margin)
-            AvailableWidth = CLng(mDocument.PageLayout.PageSettings.Width.ConvertUnit(CType(7, C1.C1Preview.UnitTypeEnum))) - CLng(mDocument.PageLayout.PageSettings.LeftMargin.ConvertUnit(CType(7, C1.C1Preview.UnitTypeEnum))) - CLng(mDocument.PageLayout.PageSettings.RightMargin.ConvertUnit(CType(7, C1.C1Preview.UnitTypeEnum)))
+            AvailableWidth = CLng(mDocument.PageLayout.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.TWIPS)) - CLng(mDocument.PageLayout.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.TWIPS)) - CLng(mDocument.PageLayout.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.TWIPS))
         End Get
     End Property
 
