@@ -52,9 +52,9 @@ Partial Friend Class CodePrintJob
                         For Each task As TaskItem In ReadTaskList(AddInGlobals.ActiveSink.PrintConfiguration.Mode)
                             report.Add(task)
                         Next
-                        m_SubDoc2 = NewDocument(StringTable.GetString(50597), "", "", Nothing)
-                        report.Render(m_SubDoc2)
-                        AddReport(m_SubDoc2, "")
+                        m_TaskDoc = NewDocument(StringTable.GetString(50597), "", "", Nothing)
+                        report.Render(m_TaskDoc)
+                        AddReport(m_TaskDoc, "")
                     End Using
 
                 Case AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION_DETAILS, AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_PROJECT_DETAILS
@@ -65,7 +65,7 @@ Partial Friend Class CodePrintJob
                     Dim tasks As List(Of TaskItem) = Nothing
                     If AddInGlobals.ActiveSink.TaskList.Output AndAlso AddInGlobals.TaskList IsNot Nothing Then tasks = ReadTaskList(AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_SOLUTION_TASK_LIST)
                     For Each job As JobItem In GatherItems(explorer, itemKey)
-                        If winTextExplorer.Cancelled Then Exit For
+                        If winProgress.Cancelled Then Exit For
                         If lastProject IsNot Nothing AndAlso job.ProjectName <> lastProject Then EndProject(lastProject)
                         lastProject = job.ProjectName
                         RenderItem(job, tasks)
@@ -73,7 +73,7 @@ Partial Friend Class CodePrintJob
                     If lastProject IsNot Nothing Then EndProject(lastProject)
             End Select
 
-            If winTextExplorer.Cancelled Then Return
+            If winProgress.Cancelled Then Return
             EndJob(mode)
         Catch ex As Exception
             AddInGlobals.ShowMessage(ex, ClassName & "." & THIS_METHOD)
@@ -99,9 +99,9 @@ Partial Friend Class CodePrintJob
             BeginJob()
             Using report As New ProjectPrintState
                 report.Load(window)
-                m_SubDoc2 = NewDocument(StringTable.GetString(50597), "", "", Nothing)
-                report.Render(m_SubDoc2)
-                AddReport(m_SubDoc2, "")
+                m_TaskDoc = NewDocument(StringTable.GetString(50597), "", "", Nothing)
+                report.Render(m_TaskDoc)
+                AddReport(m_TaskDoc, "")
             End Using
             EndJob(mode)
         Catch ex As Exception
@@ -116,7 +116,7 @@ Partial Friend Class CodePrintJob
     ''' The Options window's sample: the lines of the sample language rendered with the current
     ''' settings, members marking its procedures.
     ''' </summary>
-    Friend Function aap(ByVal sample As PrintState.FontWeight, ByVal members As SortedList, ByVal lines As Collection) As S1PrintDocument
+    Friend Function RenderSample(ByVal sample As PrintState.FontWeight, ByVal members As SortedList, ByVal lines As Collection) As S1PrintDocument
         Dim text(lines.Count - 1) As String
         For I As Integer = 1 To lines.Count
             text(I - 1) = CStr(lines(I))
@@ -297,14 +297,14 @@ Partial Friend Class CodePrintJob
 #Region "Rendering"
     Private Sub BeginJob()
         m_S1MultiDocument = New S1MultiDocument With {.Landscape = (AddInGlobals.ActiveSink.PageSetup.Orientation = AddInGlobals.EnabledKind.Landscape)}
-        filenameBlocks.Clear()
+        projectDocuments.Clear()
         commandnameBlocks.Clear()
         AllCBElements.Clear()
         indexCache.Clear()
         lstManifestItems = New Collection
-        cbelist = New Collection
-        winTextExplorer = New ProgressWindow2
-        winTextExplorer.Show()
+        projectNames = New Collection
+        winProgress = New ProgressWindow2
+        winProgress.Show()
     End Sub
 
     ''' <summary>
@@ -322,7 +322,7 @@ Partial Friend Class CodePrintJob
     ''' then its tasks (of the solution's, when they are printed) and index when the settings ask.
     ''' </summary>
     Private Sub RenderItem(ByVal job As JobItem, ByVal tasks As List(Of TaskItem))
-        winTextExplorer.ReportStatus(Path.GetFileName(job.FileName))
+        winProgress.ReportStatus(Path.GetFileName(job.FileName))
         If m_winSolutionExplorer IsNot Nothing Then m_winSolutionExplorer.SetStatusText(job.FileName)
         AddInGlobals.ActiveProjectItem = job.Item
         AddInGlobals.ActiveProject = job.ProjectName
@@ -340,9 +340,9 @@ Partial Friend Class CodePrintJob
         End If
 
         ' The header's class name is taken from the whole file's members.
-        m_SubDoc1 = NewDocument(Path.GetFileName(job.FileName), job.FileName, job.ProjectName, fileMembers)
-        Dim area As RenderObject = RenderLines(m_SubDoc1, lines, job.Language, members, OutLineList)
-        m_SubDoc1.Body.Children.Add(area)
+        m_ItemDoc = NewDocument(Path.GetFileName(job.FileName), job.FileName, job.ProjectName, fileMembers)
+        Dim area As RenderObject = RenderLines(m_ItemDoc, lines, job.Language, members, OutLineList)
+        m_ItemDoc.Body.Children.Add(area)
         lstManifestItems.Add(New Object() {Path.GetFileName(job.FileName), area, members})
 
         If tasks IsNot Nothing Then
@@ -350,12 +350,12 @@ Partial Friend Class CodePrintJob
                 For Each task As TaskItem In tasks
                     If String.Equals(task.Filename, job.FileName, StringComparison.OrdinalIgnoreCase) Then report.Add(task)
                 Next
-                If report.Count > 0 Then report.Render(m_SubDoc1)
+                If report.Count > 0 Then report.Render(m_ItemDoc)
             End Using
         End If
-        If AddInGlobals.ActiveSink.ts.btx AndAlso AddInGlobals.ActiveSink.ts.bty = AddInGlobals.SideKind.fxProjectItem Then AddIndex(m_SubDoc1)
-        AddReport(m_SubDoc1, job.ProjectName)
-        m_SubDoc1 = Nothing
+        If AddInGlobals.ActiveSink.ts.btx AndAlso AddInGlobals.ActiveSink.ts.bty = AddInGlobals.SideKind.fxProjectItem Then AddIndex(m_ItemDoc)
+        AddReport(m_ItemDoc, job.ProjectName)
+        m_ItemDoc = Nothing
         AddInGlobals.RefreshUi()
     End Sub
 
@@ -386,44 +386,44 @@ Partial Friend Class CodePrintJob
     ''' </summary>
     Private Function RenderLines(ByVal doc As S1PrintDocument, ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage, ByVal members As SortedList, ByVal outlines As SortedList) As RenderObject
         Dim area As New S1RenderArea(doc)
-        cbtoken = New S1RenderSourceCode(area)
+        cbSourceCode = New S1RenderSourceCode(area)
         Dim explorer As SolutionExplorerWindow = m_winSolutionExplorer
         Select Case language
             Case AddInGlobals.SourceLanguage.BASIC
-                cbFunctions = New BasicRenderer(explorer, cbtoken, outlines, indexCache, outlines)
-                cbFunctions.Render(doc, lines, language, members)
-                cbFunctions.Dispose()
+                cbBasic = New BasicRenderer(explorer, cbSourceCode, outlines, indexCache, outlines)
+                cbBasic.Render(doc, lines, language, members)
+                cbBasic.Dispose()
             Case AddInGlobals.SourceLanguage.CSHARP, AddInGlobals.SourceLanguage.FSHARP
-                cbProperties = New OutlineRenderer(explorer, cbtoken, outlines, indexCache, outlines)
-                cbProperties.Render(doc, lines, language, members)
-                cbProperties.Dispose()
+                cbCSharp = New OutlineRenderer(explorer, cbSourceCode, outlines, indexCache, outlines)
+                cbCSharp.Render(doc, lines, language, members)
+                cbCSharp.Dispose()
             Case AddInGlobals.SourceLanguage.Cpp
-                cbVariables = New CppRenderer(explorer, cbtoken, outlines, indexCache, outlines)
-                cbVariables.Render(doc, lines, language, members)
-                cbVariables.Dispose()
+                cbCpp = New CppRenderer(explorer, cbSourceCode, outlines, indexCache, outlines)
+                cbCpp.Render(doc, lines, language, members)
+                cbCpp.Dispose()
             Case AddInGlobals.SourceLanguage.CSS
-                cbClasses = New CssRenderer(explorer, cbtoken, outlines, indexCache, outlines)
-                cbClasses.Render(doc, lines, language, members)
-                cbClasses.Dispose()
+                cbCss = New CssRenderer(explorer, cbSourceCode, outlines, indexCache, outlines)
+                cbCss.Render(doc, lines, language, members)
+                cbCss.Dispose()
             Case AddInGlobals.SourceLanguage.JAVASCRIPT
-                cbInterfaces = New BasicStyleRenderer(explorer, cbtoken, outlines, indexCache, outlines)
-                cbInterfaces.Render(doc, lines, language, members)
-                cbInterfaces.Dispose()
+                cbJavaScript = New BasicStyleRenderer(explorer, cbSourceCode, outlines, indexCache, outlines)
+                cbJavaScript.Render(doc, lines, language, members)
+                cbJavaScript.Dispose()
             Case AddInGlobals.SourceLanguage.SQL
-                cbImports = New SqlRenderer(explorer, cbtoken, indexCache)
-                cbImports.Render(doc, lines, language, members)
-                cbImports.Dispose()
+                cbSql = New SqlRenderer(explorer, cbSourceCode, indexCache)
+                cbSql.Render(doc, lines, language, members)
+                cbSql.Dispose()
             Case AddInGlobals.SourceLanguage.Html, AddInGlobals.SourceLanguage.XML, AddInGlobals.SourceLanguage.Xaml
-                cbModules = New MainRenderer(explorer, cbtoken, outlines, indexCache, outlines)
-                cbModules.Render(doc, lines, language, members)
-                cbModules.Dispose()
+                cbMarkup = New MainRenderer(explorer, cbSourceCode, outlines, indexCache, outlines)
+                cbMarkup.Render(doc, lines, language, members)
+                cbMarkup.Dispose()
             Case Else
-                cbConstructors = New TextRenderer(explorer, cbtoken, AllCBElements, indexCache, outlines)
-                cbConstructors.Render(doc, lines, language, members)
-                cbConstructors.Dispose()
+                cbText = New TextRenderer(explorer, cbSourceCode, AllCBElements, indexCache, outlines)
+                cbText.Render(doc, lines, language, members)
+                cbText.Dispose()
         End Select
-        area.Children.Add(cbtoken)
-        cbtoken = Nothing
+        area.Children.Add(cbSourceCode)
+        cbSourceCode = Nothing
         Return area
     End Function
 
@@ -431,11 +431,11 @@ Partial Friend Class CodePrintJob
     ''' Lays out a finished document and files it under its project (in the order projects come).
     ''' </summary>
     Private Sub AddReport(ByVal doc As S1PrintDocument, ByVal projectName As String)
-        If Not filenameBlocks.ContainsKey(projectName) Then
-            filenameBlocks(projectName) = New List(Of S1PrintDocument)
-            cbelist.Add(projectName)
+        If Not projectDocuments.ContainsKey(projectName) Then
+            projectDocuments(projectName) = New List(Of S1PrintDocument)
+            projectNames.Add(projectName)
         End If
-        CType(filenameBlocks(projectName), List(Of S1PrintDocument)).Add(doc)
+        CType(projectDocuments(projectName), List(Of S1PrintDocument)).Add(doc)
         doc.Generate()
     End Sub
 
@@ -486,8 +486,8 @@ Partial Friend Class CodePrintJob
             If active IsNot Nothing AndAlso active.Length > 0 Then projects.Add(CType(active.GetValue(0), Project))
         End If
         For Each project As Project In projects
-            If winTextExplorer.Cancelled Then Exit For
-            winTextExplorer.ReportStatus(project.Name)
+            If winProgress.Cancelled Then Exit For
+            winProgress.ReportStatus(project.Name)
             Using details As New PageMetrics
                 Dim doc As S1PrintDocument = NewDocument(StringTable.GetString(1898), "", project.Name, Nothing)
                 details.Render(doc, project.Name, project.Properties, m_winSolutionExplorer)
@@ -513,12 +513,12 @@ Partial Friend Class CodePrintJob
         If AddInGlobals.ActiveSink.PrintOptions.OutputCoversheet AndAlso File.Exists(AddInGlobals.ActiveSink.PrintOptions.CoversheetName) Then front.Add(CoverSheet(AddInGlobals.ActiveSink.PrintOptions.CoversheetName))
         If AddInGlobals.ActiveSink.TableOfContents.Output AndAlso lstManifestItems.Count > 0 Then front.Add(Contents())
 
-        winTextExplorer.ReportStatus(StringTable.GetString(1453))
-        dJobEstimatedTime = sw.Elapsed.TotalSeconds
+        winProgress.ReportStatus(StringTable.GetString(1453))
+        dJobElapsedTime = sw.Elapsed.TotalSeconds
         If mode = AddInGlobals.ScanMode.IS_EXPORTING Then
             Export(front)
         Else
-            m_S1MultiDocument = Combine(front, cbelist)
+            m_S1MultiDocument = Combine(front, projectNames)
             CloseProgress()
             If mode = AddInGlobals.ScanMode.IS_PREVIEWING Then
                 ShowPreview()
@@ -527,7 +527,7 @@ Partial Friend Class CodePrintJob
                 isCompleted = True
             End If
         End If
-        AddInGlobals.Logger.WriteEntry(ClassName, "EndJob", String.Format("{0:N1} s", dJobEstimatedTime))
+        AddInGlobals.Logger.WriteEntry(ClassName, "EndJob", String.Format("{0:N1} s", dJobElapsedTime))
     End Sub
 
     ''' <summary>
@@ -558,7 +558,7 @@ Partial Friend Class CodePrintJob
     Private Function Combine(ByVal front As List(Of S1PrintDocument), ByVal projects As ICollection) As S1MultiDocument
         Dim multi As New S1MultiDocument With {.Landscape = m_S1MultiDocument.Landscape, .isReg = isVerified, .Printer = AddInGlobals.ActiveSink.PrinterSetup.OutputDevice}
         For Each key As Object In projects
-            For Each doc As S1PrintDocument In CType(filenameBlocks(key), List(Of S1PrintDocument))
+            For Each doc As S1PrintDocument In CType(projectDocuments(key), List(Of S1PrintDocument))
                 multi.AddDocument(doc, False, False)
             Next
         Next
@@ -576,10 +576,10 @@ Partial Friend Class CodePrintJob
         Dim folder As String = AddInGlobals.ActiveSink.ExportOptions.Name
         Dim solutionName As String = Path.GetFileNameWithoutExtension(AddInGlobals.HostDte.Solution.FullName)
         If Not AddInGlobals.ActiveSink.ExportOptions.IsEnabled Then
-            m_S1MultiDocument = Combine(front, cbelist)
+            m_S1MultiDocument = Combine(front, projectNames)
             OutputControl(m_S1MultiDocument, folder, Rules.ExportFileName(solutionName, "")).Export(False)
         Else
-            For Each key As Object In cbelist
+            For Each key As Object In projectNames
                 m_S1MultiDocument = Combine(New List(Of S1PrintDocument)(front), New Object() {key})
                 OutputControl(m_S1MultiDocument, folder, Rules.ExportFileName(solutionName, CStr(key))).Export(False)
             Next
@@ -678,9 +678,9 @@ Partial Friend Class CodePrintJob
     End Function
 
     Private Sub CloseProgress()
-        If winTextExplorer IsNot Nothing Then
-            winTextExplorer.Close()
-            winTextExplorer = Nothing
+        If winProgress IsNot Nothing Then
+            winProgress.Close()
+            winProgress = Nothing
         End If
     End Sub
 #End Region
@@ -699,7 +699,7 @@ Partial Friend Class CodePrintJob
             OutLineList.Clear()
             AllCBElements.Clear()
             commandnameBlocks.Clear()
-            filenameBlocks.Clear()
+            projectDocuments.Clear()
             indexCache.Clear()
         End If
     End Sub

@@ -46,23 +46,23 @@ Partial Friend Class CodePrintJob : Implements IDisposable
     ''' Hashtable Add throws on a duplicate key, whereas assigning through the indexer overwrites.
     ''' </summary>
     Private commandnameBlocks As New Hashtable
-    Private filenameBlocks As New Hashtable
-    Private winTextExplorer As ProgressWindow2
+    Private projectDocuments As New Hashtable
+    Private winProgress As ProgressWindow2
 
     Private isVerified As Boolean
     Private isLibrary As Boolean
-    Private cbelist As Collection
+    Private projectNames As Collection
 
     Private indexCache As New IndexCache
     Private pi As clsProjectItemMembers
-    Private cbFunctions As BasicRenderer
-    Private cbImports As SqlRenderer
-    Private cbVariables As CppRenderer
-    Private cbClasses As CssRenderer
-    Private cbInterfaces As BasicStyleRenderer
-    Private cbModules As MainRenderer
-    Private cbProperties As OutlineRenderer
-    Private cbConstructors As TextRenderer
+    Private cbBasic As BasicRenderer
+    Private cbSql As SqlRenderer
+    Private cbCpp As CppRenderer
+    Private cbCss As CssRenderer
+    Private cbJavaScript As BasicStyleRenderer
+    Private cbMarkup As MainRenderer
+    Private cbCSharp As OutlineRenderer
+    Private cbText As TextRenderer
 
     Private AllCBElements As New SortedList
 
@@ -74,12 +74,12 @@ Partial Friend Class CodePrintJob : Implements IDisposable
     Private m_jobcodeblocks As String = ""
     Private m_JobHeading As String = ""
 
-    Private dJobEstimatedTime As Double
+    Private dJobElapsedTime As Double
 
-    Private cbtoken As S1RenderSourceCode
+    Private cbSourceCode As S1RenderSourceCode
     Private PrintDoc1 As S1PrintDocument
-    Private m_SubDoc1 As S1PrintDocument
-    Private m_SubDoc2 As S1PrintDocument
+    Private m_ItemDoc As S1PrintDocument
+    Private m_TaskDoc As S1PrintDocument
 
     Private sw As New System.Diagnostics.Stopwatch
 
@@ -114,51 +114,51 @@ Partial Friend Class CodePrintJob : Implements IDisposable
     ''' These accessors return the stored renderer instances themselves, so callers share the job's
     ''' instances.
     ''' </summary>
-    Friend ReadOnly Property CodeSegments() As BasicRenderer
+    Friend ReadOnly Property BasicRenderer() As BasicRenderer
         Get
-            Return cbFunctions
+            Return cbBasic
         End Get
     End Property
 
-    Friend ReadOnly Property LineStyles() As SqlRenderer
+    Friend ReadOnly Property SqlRenderer() As SqlRenderer
         Get
-            Return cbImports
+            Return cbSql
         End Get
     End Property
 
-    Friend ReadOnly Property TokenColors() As CppRenderer
+    Friend ReadOnly Property CppRenderer() As CppRenderer
         Get
-            Return cbVariables
+            Return cbCpp
         End Get
     End Property
 
-    Friend ReadOnly Property KeywordMap() As CssRenderer
+    Friend ReadOnly Property CssRenderer() As CssRenderer
         Get
-            Return cbClasses
+            Return cbCss
         End Get
     End Property
 
-    Friend ReadOnly Property CommentRules() As BasicStyleRenderer
+    Friend ReadOnly Property BasicStyleRenderer() As BasicStyleRenderer
         Get
-            Return cbInterfaces
+            Return cbJavaScript
         End Get
     End Property
 
-    Friend ReadOnly Property StringRules() As MainRenderer
+    Friend ReadOnly Property MainRenderer() As MainRenderer
         Get
-            Return cbModules
+            Return cbMarkup
         End Get
     End Property
 
-    Friend ReadOnly Property IdentifierRules() As OutlineRenderer
+    Friend ReadOnly Property OutlineRenderer() As OutlineRenderer
         Get
-            Return cbProperties
+            Return cbCSharp
         End Get
     End Property
 
-    Friend ReadOnly Property PageSettings() As TextRenderer
+    Friend ReadOnly Property TextRenderer() As TextRenderer
         Get
-            Return cbConstructors
+            Return cbText
         End Get
     End Property
 

@@ -328,7 +328,7 @@ Partial Friend Class PrintOptionsWindow
 
                     ' The document is built from the language value, the element infos and the
                     ' sample lines. All three must be filled in before this call.
-                    m_S1PrintPreviewControl.PrintDocument = oPreviewDoc.aap(eCodePreview, _elementInfos, _sampleLines)
+                    m_S1PrintPreviewControl.PrintDocument = oPreviewDoc.RenderSample(eCodePreview, _elementInfos, _sampleLines)
                     m_S1PrintPreviewControl.Visible = True
                 End With
             Catch ex As Exception
