@@ -25,7 +25,7 @@ Partial Friend Class BasicRenderer
     Private mCurrentOutline As BelveNex.Outlines.Outline
     Private mLineStyle As C1.C1Preview.Style
 
-    Private mRenderTransform As IndexCache
+    Private mIndexCache As IndexCache
     Private mSourceCode As BelveNex.PrintPreview.S1RenderSourceCode
     Private mParser As BasicParser
 
@@ -46,14 +46,14 @@ Partial Friend Class BasicRenderer
     Friend Sub New(ByVal NotUsed As VScodePrint.SolutionExplorerWindow, _
                    ByRef SourceCode As BelveNex.PrintPreview.S1RenderSourceCode, _
                    ByRef OutlineScheme As SortedList, _
-                   ByRef RenderTransform As IndexCache, _
+                   ByRef Index As IndexCache, _
                    ByRef OutlineHash As SortedList)
 
         MyBase.New(SourceCode, NotUsed, OutlineHash)
         With Me
             mSourceCode = SourceCode         'File to be rendered to PrintPreview
             mOutlineScheme = OutlineScheme
-            mRenderTransform = RenderTransform
+            mIndexCache = Index
             mOutlineHash = OutlineHash
 
             mOptionFlag = False

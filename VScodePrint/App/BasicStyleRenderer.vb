@@ -27,7 +27,7 @@ Partial Friend Class BasicStyleRenderer
     Private mLineStyle As C1.C1Preview.Style
     Private mFileDirectory As String
 
-    Private mRenderTransform As IndexCache
+    Private mIndexCache As IndexCache
     Private mParser As JScriptParser
     Private mSourceCode As BelveNex.PrintPreview.S1RenderSourceCode
 
@@ -46,14 +46,14 @@ Partial Friend Class BasicStyleRenderer
     Friend Sub New(ByVal NotUsed As VScodePrint.SolutionExplorerWindow, _
                    ByRef SourceCode As BelveNex.PrintPreview.S1RenderSourceCode, _
                    ByRef OutlineScheme As SortedList, _
-                   ByRef RenderTransform As IndexCache, _
+                   ByRef Index As IndexCache, _
                    ByRef OutlineHash As SortedList)
 
         MyBase.New(SourceCode, NotUsed, OutlineHash)
         With Me
             mSourceCode = SourceCode         'File to be rendered to PrintPreview
             mOutlineScheme = OutlineScheme
-            mRenderTransform = RenderTransform
+            mIndexCache = Index
             mOutlineHash = OutlineHash
 
             mOptionFlag = False

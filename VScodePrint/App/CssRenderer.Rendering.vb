@@ -9,7 +9,7 @@ Partial Friend Class CssRenderer
     ''' </summary>
     Friend Sub Render(ByVal document As S1PrintDocument, ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage, ByVal members As SortedList)
         mScanner.Load(lines)
-        BeginRender(document, members, mRenderTransform)
+        BeginRender(document, members, mIndexCache)
         Using analyser As New ConnectionAnalyser
             Do Until mScanner.AtEnd
                 mColorLine = mScanner.ParseLine()

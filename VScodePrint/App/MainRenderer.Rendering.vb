@@ -13,7 +13,7 @@ Partial Friend Class MainRenderer
         mBufferState.BufferFont = PrintState.WeightOf(language)
         mBufferState.IsOpen = False
         mLineCount = lines.Length
-        BeginRender(document, members, mRenderTransform)
+        BeginRender(document, members, mIndexCache)
         Using analyser As New ConnectionAnalyser
             For I As Integer = 0 To lines.Length - 1
                 mColorLine = New AddInGlobals.SourceLine
@@ -29,8 +29,8 @@ Partial Friend Class MainRenderer
     End Sub
 
     ''' <summary>
-    ''' XML takes the first (Consolas) column, HTML the Verdana one, XAML the Tahoma one and other
-    ''' text the last; kinds without an entry are code runs.
+    ''' XML takes the Primary style, HTML the Tertiary one, XAML the Secondary one and other text
+    ''' the Quaternary one; kinds without an entry are code runs.
     ''' </summary>
     Protected Overrides Function StyleOf(ByVal run As PrintState.FontRun) As C1.C1Preview.Style
         If Not mFontMap.Contains(run.Code) Then Return MyBase.StyleOf(run)

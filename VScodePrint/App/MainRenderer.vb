@@ -30,11 +30,11 @@ Partial Friend Class MainRenderer
     Private mLineStyle As C1.C1Preview.Style
 
     Private mFirstPage As Boolean
-    Private mReportFile As VScodePrint.SolutionExplorerWindow
+    Private mExplorer As VScodePrint.SolutionExplorerWindow
     Private mFileName As String
     Private mFontMap As FontMap
 
-    Private mRenderTransform As New IndexCache
+    Private mIndexCache As New IndexCache
     Private mPrintState As PrintState
     Private mBasicRenderer As BasicRenderer
     Private mOutlineRenderer As OutlineRenderer
@@ -56,24 +56,24 @@ Partial Friend Class MainRenderer
     Friend Sub New(ByVal NotUsed As VScodePrint.SolutionExplorerWindow, _
                    ByRef SourceCode As BelveNex.PrintPreview.S1RenderSourceCode, _
                    ByRef OutlineScheme As SortedList, _
-                   ByRef RenderTransform As IndexCache, _
+                   ByRef Index As IndexCache, _
                    ByRef OutlineHash As SortedList)
 
         MyBase.New(SourceCode, NotUsed, OutlineHash)
         mSourceCode = SourceCode         'File to be rendered to PrintPreview
         mOutlineScheme = OutlineScheme
-        mRenderTransform = RenderTransform
+        mIndexCache = Index
         mOutlineHash = OutlineHash
 
         mOptionFlag = False
         mCommandFlag = False
 
         mPrintState = New PrintState
-        ' mReportFile is still Nothing at this point, so both child renderers receive Nothing for
+        ' mExplorer is still Nothing at this point, so both child renderers receive Nothing for
         ' it. They share this renderer's outline scheme, index cache and outline hash, so a change
         ' made through one is seen by all three.
-        mBasicRenderer = New BasicRenderer(mReportFile, mSourceCode, mOutlineScheme, mRenderTransform, mOutlineHash)
-        mOutlineRenderer = New OutlineRenderer(mReportFile, mSourceCode, mOutlineScheme, mRenderTransform, mOutlineHash)
+        mBasicRenderer = New BasicRenderer(mExplorer, mSourceCode, mOutlineScheme, mIndexCache, mOutlineHash)
+        mOutlineRenderer = New OutlineRenderer(mExplorer, mSourceCode, mOutlineScheme, mIndexCache, mOutlineHash)
         mFontMap = New FontMap
         mFirstPage = True
 
@@ -86,8 +86,8 @@ Partial Friend Class MainRenderer
             .IsDirty = False
         End With
 
-        ' Each entry maps one FontCode to four values given in the order Consolas, Verdana,
-        ' Tahoma, ArialMT. Codes not listed, such as Face5, Face15 or Face30, get no entry.
+        ' Each entry maps one FontCode to four values given in the order XML, HTML, XAML,
+        ' other text. Codes not listed, such as Face5, Face15 or Face30, get no entry.
         With mFontMap
             .Add(New FontEntry(PrintState.FontCode.Face0, fontsenum.TOKEN_Xml_Delimiter, fontsenum.TOKEN_Html_Delimiter, fontsenum.TOKEN_Xaml_Delimiter, fontsenum.TOKEN_Source_Code))
             .Add(New FontEntry(PrintState.FontCode.Face1, fontsenum.TOKEN_Xml_Name, fontsenum.TOKEN_Html_Element_Name, fontsenum.TOKEN_Xaml_Element_Name, fontsenum.TOKEN_Source_Code))
@@ -133,16 +133,16 @@ Partial Friend Class MainRenderer
         Private mQuaternary As fontsenum
 
         ''' <summary>
-        ''' The constructor stores Verdana in mTertiary and Tahoma in mSecondary, so Secondary
+        ''' The constructor stores Html in mTertiary and Xaml in mSecondary, so Secondary
         ''' returns the fourth argument and Tertiary the third. For example, Face0 gives Primary 13,
         ''' Secondary 31, Tertiary 44 and Quaternary 1.
         ''' </summary>
-        Friend Sub New(ByVal HandleType As PrintState.FontCode, ByVal Consolas As fontsenum, ByVal Verdana As fontsenum, ByVal Tahoma As fontsenum, ByVal ArialMT As fontsenum)
+        Friend Sub New(ByVal HandleType As PrintState.FontCode, ByVal Xml As fontsenum, ByVal Html As fontsenum, ByVal Xaml As fontsenum, ByVal Other As fontsenum)
             mCode = HandleType
-            mPrimary = Consolas
-            mSecondary = Tahoma
-            mTertiary = Verdana
-            mQuaternary = ArialMT
+            mPrimary = Xml
+            mSecondary = Xaml
+            mTertiary = Html
+            mQuaternary = Other
         End Sub
         Friend Property Code() As PrintState.FontCode
             Get

@@ -10,7 +10,7 @@ Partial Friend Class OutlineRenderer
     ''' </summary>
     Friend Sub Render(ByVal document As S1PrintDocument, ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage, ByVal members As SortedList)
         mLineCount = lines.Length
-        RenderCode(mParser, mAnalyser, document, lines, language, members, mRenderTransform)
+        RenderCode(mParser, mAnalyser, document, lines, language, members, mIndexCache)
     End Sub
 
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)

@@ -11,7 +11,7 @@ Partial Friend Class PageMetrics
     ''' </summary>
     Friend Function Render(ByVal document As S1PrintDocument, ByVal title As String, ByVal properties As EnvDTE.Properties, ByVal explorer As VScodePrint.SolutionExplorerWindow) As S1RenderArea
         mDocument = document
-        mReportFile = explorer
+        mExplorer = explorer
         mRenderArea = New S1RenderArea(document)
         mRenderArea.Paragraph(mCaption & ": " & title, document.getStyle(enFonts.TOKEN_Page_Header))
         mTable = New RenderTable(0, 2)
@@ -31,7 +31,7 @@ Partial Friend Class PageMetrics
                 Dim row As Integer = mTable.Rows.Count
                 mTable.Cells(row, 0).Text = name
                 mTable.Cells(row, 1).Text = If(value Is Nothing, "", value.ToString)
-                If mReportFile IsNot Nothing Then mReportFile.SetStatusText(name)
+                If mExplorer IsNot Nothing Then mExplorer.SetStatusText(name)
             Next
         End If
         mRenderArea.Children.Add(mTable)
@@ -46,7 +46,7 @@ Partial Friend Class PageMetrics
                 mTable = Nothing
                 mRenderArea = Nothing
                 mDocument = Nothing
-                mReportFile = Nothing
+                mExplorer = Nothing
             End If
         End If
         mDisposedValue = True

@@ -10,7 +10,7 @@ Partial Friend Class PageMetrics
     Private mPageNumber As Integer
     Private mTable As C1.C1Preview.RenderTable
     Private mDocument As BelveNex.PrintPreview.S1PrintDocument
-    Private mReportFile As VScodePrint.SolutionExplorerWindow
+    Private mExplorer As VScodePrint.SolutionExplorerWindow
     Private mDisposedValue As Boolean
 
     ''' <summary>

@@ -16,7 +16,7 @@ Friend Class RenderBase
     Private Const ModuleName As String = "clsRenderBase"
 
     Private mStyle As C1.C1Preview.Style
-    Private mReportFile As VScodePrint.SolutionExplorerWindow
+    Private mExplorer As VScodePrint.SolutionExplorerWindow
     'Local copy of the sourcefile.  We use it to build the report
     Private mRenderSource As BelveNex.PrintPreview.S1RenderSourceCode
 
@@ -30,12 +30,12 @@ Friend Class RenderBase
     Private mInitialized As Boolean
 
     ''' <summary>
-    ''' OutlineScheme is handed to the render source even when it is Nothing. mReportFile and
+    ''' OutlineScheme is handed to the render source even when it is Nothing. mExplorer and
     ''' mOutlines are set only when it is not Nothing. The end-line index is not built here; only
     ''' the Outlines setter builds it.
     ''' </summary>
     Friend Sub New(ByRef RenderSource As BelveNex.PrintPreview.S1RenderSourceCode, _
-                      ByRef ReportFile As VScodePrint.SolutionExplorerWindow, _
+                      ByRef Explorer As VScodePrint.SolutionExplorerWindow, _
                       ByVal OutlineScheme As SortedList)
         MyBase.New()
         mInitialized = True
@@ -43,7 +43,7 @@ Friend Class RenderBase
         mRenderSource = RenderSource
         mRenderSource.OutlinesByStartLineNumber = OutlineScheme
         If OutlineScheme IsNot Nothing Then
-            mReportFile = ReportFile
+            mExplorer = Explorer
             mOutlines = OutlineScheme
         End If
 

@@ -8,14 +8,14 @@ Partial Friend Class SqlRenderer
     ''' holds the item's CodeElementInfo by start line, or Nothing.
     ''' </summary>
     Friend Sub Render(ByVal document As S1PrintDocument, ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage, ByVal members As SortedList)
-        pJoinProject.Load(lines, language)
-        pJoinProject.Detail = True
-        Owner = pJoinProject.Rules.Settings
-        BeginRender(document, members, pExportSheet)
+        pParser.Load(lines, language)
+        pParser.Detail = True
+        Owner = pParser.Rules.Settings
+        BeginRender(document, members, pIndexCache)
         Using analyser As New ConnectionAnalyser
-            Do Until pJoinProject.AtEnd
-                pRenderDocument = pJoinProject.ParseLine()
-                OutputLine(pRenderDocument, analyser.Analyse(pRenderDocument))
+            Do Until pParser.AtEnd
+                pLine = pParser.ParseLine()
+                OutputLine(pLine, analyser.Analyse(pLine))
             Loop
         End Using
         EndRender()
@@ -26,7 +26,7 @@ Partial Friend Class SqlRenderer
             pCollectionOfStyleHandles.Clear()
             pSheets.Clear()
             pColumns.Clear()
-            pRenderDocument = Nothing
+            pLine = Nothing
         End If
     End Sub
 End Class
@@ -40,20 +40,20 @@ Partial Friend Class TextRenderer
     Friend Sub Render(ByVal document As S1PrintDocument, ByVal lines() As String, ByVal language As AddInGlobals.SourceLanguage, ByVal members As SortedList)
         pParser.Load(lines, language)
         Owner = pParser.Rules.Settings
-        pRenderedStyles.Initialize()
-        BeginRender(document, members, pExportSheet)
+        pAnalyser.Initialize()
+        BeginRender(document, members, pIndexCache)
         Do Until pParser.AtEnd
-            pRenderDocument = pParser.ParseLine()
-            OutputLine(pRenderDocument, pRenderedStyles.Analyse(pRenderDocument))
+            pLine = pParser.ParseLine()
+            OutputLine(pLine, pAnalyser.Analyse(pLine))
         Loop
         EndRender()
     End Sub
 
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
-            pRenderedStyles.Dispose()
+            pAnalyser.Dispose()
             pSheets.Clear()
-            pRenderDocument = Nothing
+            pLine = Nothing
         End If
     End Sub
 End Class

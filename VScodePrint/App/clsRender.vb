@@ -41,16 +41,16 @@ Partial Friend Class SqlRenderer
 
     Private pSelectItem As String
 
-    Private pExportSheet As IndexCache
+    Private pIndexCache As IndexCache
 
-    Private pJoinProject As SharpParser
+    Private pParser As SharpParser
 
     ''' <summary>
     ''' To keep track of the different groupifs that are called in a report.
     ''' </summary>
     Private pCollectionOfGroupIf As SortedList
 
-    Private pRenderDocument As AddInGlobals.SourceLine
+    Private pLine As AddInGlobals.SourceLine
 
     Private pSourceCode As S1RenderSourceCode
 
@@ -75,14 +75,14 @@ Partial Friend Class SqlRenderer
         pCollectionOfStyleHandles = New SortedList
 
         pSourceCode = sourceCode
-        pExportSheet = cache
+        pIndexCache = cache
 
         pConnected = False
         ' Starting unreset with no handler connected means the first render must draw the main
         ' part.
         pResetted = False
 
-        pJoinProject = New SharpParser
+        pParser = New SharpParser
     End Sub
 
     Friend Sub Dispose() Implements IDisposable.Dispose
@@ -142,7 +142,7 @@ Partial Friend Class TextRenderer
 
     Private pStyle As C1.C1Preview.Style
 
-    Private pExportSheet As IndexCache
+    Private pIndexCache As IndexCache
 
     Private pSourceCode As S1RenderSourceCode
 
@@ -150,16 +150,16 @@ Partial Friend Class TextRenderer
 
     Private pCollectionOfStyleHandles As SortedList
 
-    Private pRenderDocument As AddInGlobals.SourceLine
+    Private pLine As AddInGlobals.SourceLine
 
-    Private pRenderedStyles As ConnectionAnalyser
+    Private pAnalyser As ConnectionAnalyser
 
     Private pAllowRender As Boolean
 
 #End Region
 
 #Region "Interface"
-    Friend Sub New(ByVal explorer As VScodePrint.SolutionExplorerWindow, ByRef sourceCode As S1RenderSourceCode, ByRef groupIfs As SortedList, ByRef exportSheet As IndexCache, ByRef styleHandles As SortedList)
+    Friend Sub New(ByVal explorer As VScodePrint.SolutionExplorerWindow, ByRef sourceCode As S1RenderSourceCode, ByRef groupIfs As SortedList, ByRef cache As IndexCache, ByRef styleHandles As SortedList)
         MyBase.New(sourceCode, explorer, styleHandles)
 
         pSheets = New ArrayList
@@ -168,14 +168,14 @@ Partial Friend Class TextRenderer
         ' These are references to the caller's lists and cache, so entries added here are seen by
         ' the caller and any other renderer sharing them.
         pCollectionIf = groupIfs
-        pExportSheet = exportSheet
+        pIndexCache = cache
         pCollectionOfStyleHandles = styleHandles
 
         pConnected = False
         pResetted = False
 
         pParser = New BasicParser
-        pRenderedStyles = New ConnectionAnalyser
+        pAnalyser = New ConnectionAnalyser
     End Sub
 
     Friend Sub Dispose() Implements IDisposable.Dispose
