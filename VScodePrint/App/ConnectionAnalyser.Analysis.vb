@@ -17,12 +17,12 @@ Partial Friend Class ConnectionAnalyser
     ''' </summary>
     Friend Sub Initialize()
         arrVariables.Clear()
-        arrFunctions.Clear()
+        arrOpenBlocks.Clear()
         arrDelegates.Clear()
         bModuleItemValid = False
         isInRegion = False
-        intStartMeasure = 0
-        intEndMeasure = 0
+        intBlockStart = 0
+        intBlockEnd = 0
         xReset = True
     End Sub
 
@@ -30,7 +30,7 @@ Partial Friend Class ConnectionAnalyser
     ''' Whether a line opens or closes a block: braces in C-like code and CSS, block keywords and
     ''' their End (or Next, Loop, Wend) in Visual Basic, BEGIN and END in SQL, #Region and its end,
     ''' and tags in markup. A line that closes as many as it opens gives None. The start lines of
-    ''' the open blocks are kept (arrFunctions); intStartMeasure and intEndMeasure hold the last
+    ''' the open blocks are kept (arrOpenBlocks); intBlockStart and intBlockEnd hold the last
     ''' block closed.
     ''' </summary>
     Friend Function Analyse(ByVal line As AddInGlobals.SourceLine) As ConnectionKind
@@ -68,12 +68,12 @@ Partial Friend Class ConnectionAnalyser
         End If
 
         If balance > 0 Then
-            arrFunctions.Add(line.Number)
+            arrOpenBlocks.Add(line.Number)
             Return ConnectionKind.Open
-        ElseIf balance < 0 AndAlso arrFunctions.Count > 0 Then
-            intStartMeasure = CInt(arrFunctions(arrFunctions.Count - 1))
-            intEndMeasure = line.Number
-            arrFunctions.RemoveAt(arrFunctions.Count - 1)
+        ElseIf balance < 0 AndAlso arrOpenBlocks.Count > 0 Then
+            intBlockStart = CInt(arrOpenBlocks(arrOpenBlocks.Count - 1))
+            intBlockEnd = line.Number
+            arrOpenBlocks.RemoveAt(arrOpenBlocks.Count - 1)
             Return ConnectionKind.Close
         End If
         Return ConnectionKind.None
@@ -96,7 +96,7 @@ Partial Friend Class ConnectionAnalyser
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             arrVariables.Clear()
-            arrFunctions.Clear()
+            arrOpenBlocks.Clear()
             arrDelegates.Clear()
         End If
     End Sub

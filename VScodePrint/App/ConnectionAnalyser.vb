@@ -7,9 +7,9 @@ Partial Friend Class ConnectionAnalyser
 
     Private Const strName As String = "clsAnalyseConnections"
 
-    Private arrVariables, arrFunctions, arrDelegates As ArrayList
+    Private arrVariables, arrOpenBlocks, arrDelegates As ArrayList
     Private bModuleItemValid, xReset, isInRegion As Boolean
-    Private intStartMeasure, intEndMeasure As Integer
+    Private intBlockStart, intBlockEnd As Integer
     Private blnVariabelesAree As Boolean
 
 #End Region 'Declarations
@@ -25,11 +25,11 @@ Partial Friend Class ConnectionAnalyser
         blnVariabelesAree = False
         xReset = True
         bModuleItemValid = False
-        intStartMeasure = 0
-        intEndMeasure = 0
+        intBlockStart = 0
+        intBlockEnd = 0
         isInRegion = False
         arrVariables = New ArrayList
-        arrFunctions = New ArrayList
+        arrOpenBlocks = New ArrayList
         arrDelegates = New ArrayList
         Call Initialize()
 
