@@ -10,7 +10,7 @@ Namespace App
         ''' Carries the element name, the attribute name, and its old and new values.
         ''' </summary>
         Friend Event AttributeChanged As AttributeChangedHandler
-        Friend Delegate Sub AttributeChangedHandler(Name As String, AttributeName As String, OldVAlue As String, NewValue As String)
+        Friend Delegate Sub AttributeChangedHandler(Name As String, AttributeName As String, OldValue As String, NewValue As String)
 
         ''' <summary>
         ''' Copies every value of the snapshot back into the settings file, raising AttributeChanged
