@@ -184,9 +184,7 @@ Partial Friend Class CodePrintJob : Implements IDisposable
             If iSolnDot = -1 Then
                 sProjectSolutionName = AddInGlobals.HostDte.Solution.FullName
             Else
-                Dim s1 As String = sProjectSolutionName.Substring(iSolnDot + 1)
-                Dim s2 As String = "sln"
-                sProjectSolutionName = Replace(s1, s2, "")
+                sProjectSolutionName = Replace(sProjectSolutionName.Substring(iSolnDot + 1), "sln", "")
 
             End If
             Return sProjectSolutionName
