@@ -70,7 +70,7 @@ Namespace App
             adoldSectionHandleType = adcurrentSectionHandleType
             adCursor = New CharCursor("")
             adText = New System.Text.StringBuilder
-            adleft = False
+            adInTag = False
             adSectionTag = ""
         End Sub
 
@@ -80,7 +80,7 @@ Namespace App
         ''' </summary>
         Friend ReadOnly Property IsOpen As Boolean
             Get
-                Return adleft OrElse adCursor.InComment OrElse adCursor.InString OrElse adcurrentSectionHandleType <> adoldSectionHandleType
+                Return adInTag OrElse adCursor.InComment OrElse adCursor.InString OrElse adcurrentSectionHandleType <> adoldSectionHandleType
             End Get
         End Property
 
@@ -99,7 +99,7 @@ Namespace App
                     ReadRule()
                 ElseIf adcurrentSectionHandleType <> adoldSectionHandleType Then
                     ReadSection()
-                ElseIf adleft Then
+                ElseIf adInTag Then
                     ReadInsideTag()
                 Else
                     ReadContent()
@@ -160,7 +160,7 @@ Namespace App
                 Add(CODE_TAG, adCursor.Take(If(closing, 2, 1)))
                 Dim name As String = adCursor.TakeWhile(AddressOf IsNameChar)
                 Add(NameKind(name, CODE_ELEMENT), name)
-                adleft = True
+                adInTag = True
                 adSectionTag = ""
                 If Not closing AndAlso adoldSectionHandleType = WeightOf(AddInGlobals.SourceLanguage.Html) Then
                     If String.Compare(name, "script", True) = 0 OrElse String.Compare(name, "style", True) = 0 Then adSectionTag = "</" & name
@@ -185,7 +185,7 @@ Namespace App
                 Add(CODE_PLAIN, adCursor.TakeWhile(AddressOf Char.IsWhiteSpace))
             ElseIf c = ">"c OrElse adCursor.StartsWith("/>", False) OrElse adCursor.StartsWith("?>", False) Then
                 Add(CODE_TAG, adCursor.Take(If(c = ">"c, 1, 2)))
-                adleft = False
+                adInTag = False
                 If c = ">"c AndAlso adSectionTag.Length > 0 Then adcurrentSectionHandleType = WeightOf(AddInGlobals.SourceLanguage.JAVASCRIPT)
             ElseIf c = """"c OrElse c = "'"c Then
                 ReadRule()

@@ -6,40 +6,40 @@ Namespace App
 Partial Friend Class PrintState
     Implements IDisposable
 
-    Private adleft As Boolean
+    Private adInTag As Boolean
     Private adpagingIsComplete As Boolean
     Private adSpaceChar As Char
 
     Private adcurrentSectionHandleType As FontWeight
     Private adoldSectionHandleType As FontWeight
 
-    Private addPpi As RenderMode
+    Private adRenderMode As RenderMode
     Private adText As System.Text.StringBuilder
     Private adCursor As CharCursor
     Private adRuns As List(Of FontRun)
     Private adDisposedValue As Boolean
 
     ''' <summary>
-    ''' Starts in Mode14 with paging not yet complete, adleft off and adSpaceChar set to a single
+    ''' Starts in Mode14 with paging not yet complete, adInTag off and adSpaceChar set to a single
     ''' space. Mode can change the render mode afterwards.
     ''' </summary>
     Friend Sub New()
-        addPpi = RenderMode.Mode14
+        adRenderMode = RenderMode.Mode14
         adpagingIsComplete = False
         adSpaceChar = " "c
-        adleft = False
+        adInTag = False
     End Sub
 
     ''' <summary>
-    ''' A plain get and set over addPpi with no range check. A value cast from outside Mode0 to
+    ''' A plain get and set over adRenderMode with no range check. A value cast from outside Mode0 to
     ''' Mode14 is stored as given.
     ''' </summary>
     Friend Property Mode() As RenderMode
         Get
-            Mode = addPpi
+            Mode = adRenderMode
         End Get
         Set(ByVal value As RenderMode)
-            addPpi = value
+            adRenderMode = value
         End Set
     End Property
 
