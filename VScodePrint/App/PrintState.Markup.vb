@@ -37,23 +37,23 @@ Namespace App
         Friend Shared Function WeightOf(ByVal language As AddInGlobals.SourceLanguage) As FontWeight
             Select Case language
                 Case AddInGlobals.SourceLanguage.BASIC
-                    Return FontWeight.LANG_ENGLISH
+                    Return FontWeight.LANG_BASIC
                 Case AddInGlobals.SourceLanguage.CSHARP, AddInGlobals.SourceLanguage.FSHARP
-                    Return FontWeight.LANG_HUNGARIAN
+                    Return FontWeight.LANG_CSHARP
                 Case AddInGlobals.SourceLanguage.Cpp
-                    Return FontWeight.LANG_JAPANESE
+                    Return FontWeight.LANG_CPP
                 Case AddInGlobals.SourceLanguage.JAVASCRIPT
-                    Return FontWeight.LANG_TRADITIONALCHINESE
+                    Return FontWeight.LANG_JAVASCRIPT
                 Case AddInGlobals.SourceLanguage.SQL
                     Return FontWeight.Weight4
                 Case AddInGlobals.SourceLanguage.Html
-                    Return FontWeight.LANG_CHINESE
+                    Return FontWeight.LANG_HTML
                 Case AddInGlobals.SourceLanguage.XML
-                    Return FontWeight.LANG_PORTUGUESE
+                    Return FontWeight.LANG_XML
                 Case AddInGlobals.SourceLanguage.Xaml
-                    Return FontWeight.LANG_SPANISH
+                    Return FontWeight.LANG_XAML
                 Case AddInGlobals.SourceLanguage.CSS
-                    Return FontWeight.LANG_KOREAN
+                    Return FontWeight.LANG_CSS
                 Case Else
                     Return FontWeight.Weight9
             End Select

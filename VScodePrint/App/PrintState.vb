@@ -168,14 +168,14 @@ Partial Friend Class PrintState
         Weight9 = 9
         Weight10 = 10
         ' The sample source languages of the options preview, one per sample.
-        LANG_ENGLISH = 0
-        LANG_HUNGARIAN = 1
-        LANG_JAPANESE = 5
-        LANG_TRADITIONALCHINESE = 8
-        LANG_CHINESE = 3
-        LANG_PORTUGUESE = 6
-        LANG_SPANISH = 7
-        LANG_KOREAN = 2
+        LANG_BASIC = 0
+        LANG_CSHARP = 1
+        LANG_CPP = 5
+        LANG_JAVASCRIPT = 8
+        LANG_HTML = 3
+        LANG_XML = 6
+        LANG_XAML = 7
+        LANG_CSS = 2
     End Enum
 
     ''' <summary>

@@ -94,43 +94,43 @@ Partial Friend Class PrintOptionsWindow
 
             .Items.Clear()
 
-            .Items.Add(New LanguageItem(StringTable.GetString(5073), PrintState.FontWeight.LANG_ENGLISH))
+            .Items.Add(New LanguageItem(StringTable.GetString(5073), PrintState.FontWeight.LANG_BASIC))
 
-            .Items.Add(New LanguageItem(StringTable.GetString(5187), PrintState.FontWeight.LANG_HUNGARIAN))
+            .Items.Add(New LanguageItem(StringTable.GetString(5187), PrintState.FontWeight.LANG_CSHARP))
 
-            .Items.Add(New LanguageItem(StringTable.GetString(51277), PrintState.FontWeight.LANG_JAPANESE))
-            .Items.Add(New LanguageItem(StringTable.GetString(51290), PrintState.FontWeight.LANG_TRADITIONALCHINESE))
+            .Items.Add(New LanguageItem(StringTable.GetString(51277), PrintState.FontWeight.LANG_CPP))
+            .Items.Add(New LanguageItem(StringTable.GetString(51290), PrintState.FontWeight.LANG_JAVASCRIPT))
 
-            .Items.Add(New LanguageItem(StringTable.GetString(4906), PrintState.FontWeight.LANG_CHINESE))
-            .Items.Add(New LanguageItem(StringTable.GetString(4973), PrintState.FontWeight.LANG_PORTUGUESE))
-            .Items.Add(New LanguageItem(StringTable.GetString(5021), PrintState.FontWeight.LANG_SPANISH))
+            .Items.Add(New LanguageItem(StringTable.GetString(4906), PrintState.FontWeight.LANG_HTML))
+            .Items.Add(New LanguageItem(StringTable.GetString(4973), PrintState.FontWeight.LANG_XML))
+            .Items.Add(New LanguageItem(StringTable.GetString(5021), PrintState.FontWeight.LANG_XAML))
 
-            .Items.Add(New LanguageItem(StringTable.GetString(7775), PrintState.FontWeight.LANG_KOREAN))
+            .Items.Add(New LanguageItem(StringTable.GetString(7775), PrintState.FontWeight.LANG_CSS))
 
             ' These indexes follow the order of the Add calls above. Reordering the Adds means
             ' renumbering these cases. A language not listed here leaves the selection unchanged.
             Select Case AddInGlobals.ActiveSink.General.PreviewLanguage
-                Case PrintState.FontWeight.LANG_ENGLISH
+                Case PrintState.FontWeight.LANG_BASIC
                     .SelectedIndex = 0
-                Case PrintState.FontWeight.LANG_HUNGARIAN
+                Case PrintState.FontWeight.LANG_CSHARP
                     .SelectedIndex = 1
 
-                Case PrintState.FontWeight.LANG_JAPANESE
+                Case PrintState.FontWeight.LANG_CPP
                     .SelectedIndex = 2
 
-                Case PrintState.FontWeight.LANG_TRADITIONALCHINESE
+                Case PrintState.FontWeight.LANG_JAVASCRIPT
                     .SelectedIndex = 3
 
-                Case PrintState.FontWeight.LANG_CHINESE
+                Case PrintState.FontWeight.LANG_HTML
                     .SelectedIndex = 4
 
-                Case PrintState.FontWeight.LANG_PORTUGUESE
+                Case PrintState.FontWeight.LANG_XML
                     .SelectedIndex = 5
 
-                Case PrintState.FontWeight.LANG_SPANISH
+                Case PrintState.FontWeight.LANG_XAML
                     .SelectedIndex = 6
 
-                Case PrintState.FontWeight.LANG_KOREAN
+                Case PrintState.FontWeight.LANG_CSS
                     .SelectedIndex = 7
 
             End Select

@@ -147,14 +147,14 @@ Public Class PrintJobTests
 
     <Fact>
     Public Sub SampleLanguageIsTheOneTheOptionsWindowNames()
-        Assert.Equal(AddInGlobals.SourceLanguage.BASIC, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_ENGLISH))
-        Assert.Equal(AddInGlobals.SourceLanguage.CSHARP, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_HUNGARIAN))
-        Assert.Equal(AddInGlobals.SourceLanguage.Cpp, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_JAPANESE))
-        Assert.Equal(AddInGlobals.SourceLanguage.JAVASCRIPT, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_TRADITIONALCHINESE))
-        Assert.Equal(AddInGlobals.SourceLanguage.Html, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_CHINESE))
-        Assert.Equal(AddInGlobals.SourceLanguage.XML, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_PORTUGUESE))
-        Assert.Equal(AddInGlobals.SourceLanguage.Xaml, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_SPANISH))
-        Assert.Equal(AddInGlobals.SourceLanguage.CSS, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_KOREAN))
+        Assert.Equal(AddInGlobals.SourceLanguage.BASIC, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_BASIC))
+        Assert.Equal(AddInGlobals.SourceLanguage.CSHARP, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_CSHARP))
+        Assert.Equal(AddInGlobals.SourceLanguage.Cpp, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_CPP))
+        Assert.Equal(AddInGlobals.SourceLanguage.JAVASCRIPT, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_JAVASCRIPT))
+        Assert.Equal(AddInGlobals.SourceLanguage.Html, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_HTML))
+        Assert.Equal(AddInGlobals.SourceLanguage.XML, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_XML))
+        Assert.Equal(AddInGlobals.SourceLanguage.Xaml, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_XAML))
+        Assert.Equal(AddInGlobals.SourceLanguage.CSS, CodePrintJob.Rules.LanguageOf(PrintState.FontWeight.LANG_CSS))
     End Sub
 
     <Fact>
