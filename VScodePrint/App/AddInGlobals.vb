@@ -59,20 +59,20 @@ Namespace App
         Friend IsPreviewing As Boolean = False
         Friend IsPrinting As Boolean = False
         Friend IsSuspended As Boolean = False
-        Friend IsTracing As Boolean = False
+        Friend IsPreviewReady As Boolean = False
         ''' <summary>
         ''' True once an error report was sent in this session.
         ''' </summary>
-        Friend IsReady As Boolean = False
+        Friend IsErrorReported As Boolean = False
         Friend ActiveIndex As Integer
         Friend SecondIndex As Integer
         Friend ThirdIndex As Integer
-        Friend OutputPath As String = ""
-        Friend TempPath As String = ""
+        Friend ProductName As String = ""
+        Friend VersionText As String = ""
         ''' <summary>
         ''' The path of the current log file.
         ''' </summary>
-        Friend EmptyPath As String = ""
+        Friend LogFilePath As String = ""
 #End Region
 
 #Region " Host version and licence "
@@ -248,7 +248,7 @@ Namespace App
         End Sub
 
         Friend Function ShowMessage(ByVal text As String, ByVal caption As String, Optional ByVal style As MsgBoxStyle = MsgBoxStyle.OkOnly) As MsgBoxResult
-            If caption = "" Then caption = OutputPath
+            If caption = "" Then caption = ProductName
             Return MsgBox(text, style, caption)
         End Function
 
@@ -276,7 +276,7 @@ Namespace App
         ''' sent the error is shown in a message box.
         ''' </summary>
         Friend Sub MsgBoxMail(ByVal ex As Exception, ByVal source As String)
-            If IsReady Then
+            If IsErrorReported Then
                 ShowMessage(ex, source)
             Else
                 HandleExceptionSilently(ex, source)

@@ -41,7 +41,7 @@ Namespace App
         ''' Appends a line to the log file; a failed write is dropped.
         ''' </summary>
         Private Sub WriteToFile(ByVal line As String)
-            msLogFile = AddInGlobals.EmptyPath
+            msLogFile = AddInGlobals.LogFilePath
             If String.IsNullOrEmpty(msLogFile) Then Exit Sub
             Dim writer As StreamWriter = Nothing
             Try

@@ -18,7 +18,7 @@ Namespace App
             mTraceLevelSwitch = New TraceSwitch(StringTable.GetString(24333), StringTable.GetString(24358))
             ' Builds a temp-folder path from product name, version and the current ticks, so each
             ' construction yields a new name.
-            AddInGlobals.EmptyPath = IO.Path.Combine(IO.Path.GetTempPath, String.Format(StringTable.GetString(25440), My.Application.Info.ProductName,
+            AddInGlobals.LogFilePath = IO.Path.Combine(IO.Path.GetTempPath, String.Format(StringTable.GetString(25440), My.Application.Info.ProductName,
                                                                  My.Application.Info.Version, Now.Ticks))
         End Sub
         Friend Property VerboseEnabled As Boolean

@@ -25,7 +25,7 @@ Partial Class ErrorReportWindow
 
     Public Sub New()
         InitializeComponent()
-        Me.ucWindowTitle.Version = TempPath
+        Me.ucWindowTitle.Version = VersionText
         Me.Title = ""
     End Sub
 
@@ -72,9 +72,9 @@ Partial Class ErrorReportWindow
         Catch ex As Exception
             Dim ret As MsgBoxResult = ShowMessage(String.Format(ActiveHandler.Translate(CommandCode.InvalidEmail, "Email address is invalid: {0}"), ex.Message), "", MsgBoxStyle.Critical)
         End Try
-        ' Set even when launching failed; later ShowError calls return at once while IsReady stays
+        ' Set even when launching failed; later ShowError calls return at once while IsErrorReported stays
         ' True. Close alone leaves it unset.
-        IsReady = True
+        IsErrorReported = True
         Me.Close()
     End Sub
 
@@ -118,7 +118,7 @@ Partial Class ErrorReportWindow
         ai = New Microsoft.VisualBasic.ApplicationServices.
             AssemblyInfo(Assembly.GetExecutingAssembly)
 
-        If IsReady = True Then Exit Sub
+        If IsErrorReported = True Then Exit Sub
         Dim appTitle As String
         If msg Is Nothing Then msg = ""
         If (ai.Title.Length > 0) Then
@@ -126,10 +126,10 @@ Partial Class ErrorReportWindow
         Else
             appTitle = System.IO.Path.GetFileNameWithoutExtension(ai.AssemblyName)
         End If
-        OutputPath = ai.AssemblyName
-        TempPath = $"V{ai.Version.Major}.{ai.Version.Minor}.{ai.Version.Build}.{ai.Version.Revision}"
-        TempPath = "Version " + TempPath
-        txtSubject.Text = "Auto Error Report: " + OutputPath + " " + TempPath
+        ProductName = ai.AssemblyName
+        VersionText = $"V{ai.Version.Major}.{ai.Version.Minor}.{ai.Version.Build}.{ai.Version.Revision}"
+        VersionText = "Version " + VersionText
+        txtSubject.Text = "Auto Error Report: " + ProductName + " " + VersionText
         reportBody = txtSubject.Text + vbCrLf
         If ex IsNot Nothing Then reportBody += "Error: " + ex.Message + vbCrLf
         reportBody += "Notes: " + msg + vbCrLf
@@ -145,8 +145,8 @@ Partial Class ErrorReportWindow
     End Sub
 
     Private Sub WinError_ContentRendered(sender As Object, e As EventArgs) Handles Me.ContentRendered
-        ' The constructor read TempPath before ShowError set it, so the title is refreshed here.
-        Me.ucWindowTitle.Version = TempPath
+        ' The constructor read VersionText before ShowError set it, so the title is refreshed here.
+        Me.ucWindowTitle.Version = VersionText
     End Sub
 
 End Class

@@ -129,7 +129,7 @@ Class BrowseOptionsWindow
     End Sub
 
     Private Sub WinBrowseOptions_ContentRendered(sender As Object, e As EventArgs) Handles Me.ContentRendered
-        ucWindowTitle.Version = AddInGlobals.TempPath
+        ucWindowTitle.Version = AddInGlobals.VersionText
     End Sub
 
 End Class

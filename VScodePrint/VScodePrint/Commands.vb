@@ -745,8 +745,8 @@ Namespace VScodePrint
                     licenseKey = Trim(AddInGlobals.ActiveSink.UserData.LicenseKey)
                     Dim user As WindowsIdentity = WindowsIdentity.GetCurrent()
                     Dim chunkAfterSlash As String = user.Name.Substring(user.Name.IndexOf(StringTable.GetString(1134)) + 1)
-                    AppEntry.Track(iHightlyUsedItem, AddInGlobals.OutputPath, AddInGlobals.TempPath, verificationStatusCode, licenseKey, System.Enum.GetName(GetType(ACTIONS), aAction),
-                           System.Enum.GetName(GetType(ACTION_ITEMS), aItem), user.Name, AddInGlobals.EmptyPath)
+                    AppEntry.Track(iHightlyUsedItem, AddInGlobals.ProductName, AddInGlobals.VersionText, verificationStatusCode, licenseKey, System.Enum.GetName(GetType(ACTIONS), aAction),
+                           System.Enum.GetName(GetType(ACTION_ITEMS), aItem), user.Name, AddInGlobals.LogFilePath)
 
                     AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(240), String.Format(StringTable.GetString(1137), System.Enum.GetName(GetType(ACTIONS), aAction), System.Enum.GetName(GetType(ACTION_ITEMS), aItem)))
 

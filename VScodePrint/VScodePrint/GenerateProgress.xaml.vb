@@ -26,7 +26,7 @@ Partial Class ProgressWindow2
 
     Public Sub New()
         InitializeComponent()
-        Me.ucWindowTitle.Version = TempPath
+        Me.ucWindowTitle.Version = VersionText
         TranslateControls()
     End Sub
 
@@ -99,7 +99,7 @@ Partial Class ProgressWindow2
 
     Private Sub winUpdates_ContentRendered(sender As Object, e As EventArgs) Handles Me.ContentRendered
         Dim checker As New UpdateChecker()
-        Me.ucWindowTitle.Version = TempPath
+        Me.ucWindowTitle.Version = VersionText
     End Sub
 
 End Class

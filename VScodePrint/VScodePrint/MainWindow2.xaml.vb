@@ -37,10 +37,10 @@ Partial Friend Class MainWindow2
             strTitle = System.IO.Path.GetFileNameWithoutExtension(ai.AssemblyName)
         End If
 
-        AddInGlobals.OutputPath = ai.ProductName
-        AddInGlobals.TempPath = String.Format(My.Resources.rs_Version, ai.Version.Major, ai.Version.Minor, ai.Version.Build, ai.Version.Revision)
-        AddInGlobals.TempPath = My.Resources.rs_EditionLabel & AddInGlobals.TempPath
-        ucWindowTitle.Version = AddInGlobals.TempPath
+        AddInGlobals.ProductName = ai.ProductName
+        AddInGlobals.VersionText = String.Format(My.Resources.rs_Version, ai.Version.Major, ai.Version.Minor, ai.Version.Build, ai.Version.Revision)
+        AddInGlobals.VersionText = My.Resources.rs_EditionLabel & AddInGlobals.VersionText
+        ucWindowTitle.Version = AddInGlobals.VersionText
     End Sub
 
     Private Sub Window_MouseDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseDown
@@ -77,7 +77,7 @@ Partial Friend Class MainWindow2
         Canvas.SetLeft(ucWindowTitle, CanvasLeft)
         Canvas.SetTop(ucWindowTitle, CanvasTop)
 
-        ucWindowTitle.Version = AddInGlobals.TempPath
+        ucWindowTitle.Version = AddInGlobals.VersionText
     End Sub
 
     Public Sub PostStatus(strMsg As String, sngProgress As Single)

@@ -26,7 +26,7 @@ Partial Class NagWindow
     Public Sub New()
         InitializeComponent()
         TranslateControls()
-        Me.ucWindowTitle.Version = TempPath
+        Me.ucWindowTitle.Version = VersionText
     End Sub
 
     ''' <summary>
@@ -51,8 +51,8 @@ Partial Class NagWindow
         Dim YPos As Double = ((Me.ActualHeight - (BorderThickness * 2) - CtrlHeight) / 2) + BorderThickness
         Canvas.SetLeft(Me.ucWindowTitle, XPos)
         Canvas.SetTop(Me.ucWindowTitle, YPos)
-        ' TempPath may change after construction, so Version is set again.
-        Me.ucWindowTitle.Version = TempPath
+        ' VersionText may change after construction, so Version is set again.
+        Me.ucWindowTitle.Version = VersionText
     End Sub
 
     Private Sub btnClose_Click(sender As Object, e As RoutedEventArgs)

@@ -39,7 +39,7 @@ Partial Friend Class SmartFormatProgressWindow
         ' This call is required by the designer.
         InitializeComponent()
         ' Add any initialization after the InitializeComponent() call.
-        Me.ucWindowTitle.Version = AddInGlobals.TempPath
+        Me.ucWindowTitle.Version = AddInGlobals.VersionText
         Me.Title = "Smart Format"
         ResetProgress()
     End Sub
@@ -123,7 +123,7 @@ Partial Friend Class SmartFormatProgressWindow
         Dim WindowTitleTop As Double = (Me.ActualHeight - (BorderWidth * 2) - WindowTitleHeight) / 2 + BorderWidth
         Canvas.SetLeft(Me.ucWindowTitle, WindowTitleLeft)
         Canvas.SetTop(Me.ucWindowTitle, WindowTitleTop)
-        Me.ucWindowTitle.Version = AddInGlobals.TempPath
+        Me.ucWindowTitle.Version = AddInGlobals.VersionText
     End Sub
 
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged

@@ -43,7 +43,7 @@ Partial Friend Class SolutionExplorerWindow
 
     Public Sub New()
         InitializeComponent()
-        Me.ucWindowTitle.Version = AddInGlobals.TempPath
+        Me.ucWindowTitle.Version = AddInGlobals.VersionText
     End Sub
 
     ''' <summary>The print job that Preview, Print and Export run.</summary>

@@ -28,7 +28,7 @@ Friend Class SolutionLoaderProgressWindow
         ' created there.
         SetupThemeResourceDictionaries()
         ' Add any initialization after the InitializeComponent() call.
-        Me.ucWindowTitle.Version = AddInGlobals.TempPath
+        Me.ucWindowTitle.Version = AddInGlobals.VersionText
     End Sub
 
     Private Sub Window_MouseDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles Me.MouseDown
@@ -75,7 +75,7 @@ Friend Class SolutionLoaderProgressWindow
     End Sub
 
     Private Sub WinSolutionLoaderProgress_ContentRendered(sender As Object, e As EventArgs) Handles Me.ContentRendered
-        Me.ucWindowTitle.Version = AddInGlobals.TempPath
+        Me.ucWindowTitle.Version = AddInGlobals.VersionText
     End Sub
 
     Friend Enum LoaderMode As Integer

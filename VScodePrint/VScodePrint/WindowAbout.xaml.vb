@@ -34,7 +34,7 @@ Class AboutWindow
     Public Sub New()
         Try
             InitializeComponent()
-            Me.ucWindowTitle.Version = AddInGlobals.TempPath
+            Me.ucWindowTitle.Version = AddInGlobals.VersionText
             Dim sRegisteredTo As String = AddInGlobals.ActiveSink.UserData.RegisteredTo
             LoadDocumentation()
             ' This sets IsExpanded to False, so it must stay ahead of the IsExpanded test below.
@@ -189,7 +189,7 @@ Class AboutWindow
         Canvas.SetLeft(ucWindowTitle, nLeft)
         Canvas.SetTop(ucWindowTitle, nTop)
 
-        ucWindowTitle.Version = AddInGlobals.TempPath
+        ucWindowTitle.Version = AddInGlobals.VersionText
     End Sub
 
 End Class

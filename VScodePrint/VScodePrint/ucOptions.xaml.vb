@@ -671,7 +671,7 @@ Partial Friend Class PrintOptionsWindow
 
 
     Private Sub winOptions_ContentRendered(sender As Object, e As EventArgs) Handles Me.ContentRendered
-        ucWindowTitle.Version = AddInGlobals.TempPath
+        ucWindowTitle.Version = AddInGlobals.VersionText
     End Sub
 
 

@@ -128,7 +128,7 @@ Namespace VScodePrint
             Next
             m_ZoomFactorChanging = False
 
-            ucWindowTitle.Version = AddInGlobals.TempPath
+            ucWindowTitle.Version = AddInGlobals.VersionText
 
         Catch ex As Exception
             AddInGlobals.ShowMessage(ex, sMessage)
@@ -203,11 +203,11 @@ Namespace VScodePrint
     End Sub
 
     ''' <summary>
-    ''' Closing lets the window close only while IsTracing is True. Setting it here means the window
+    ''' Closing lets the window close only while IsPreviewReady is True. Setting it here means the window
     ''' can be closed once a preview has been produced.
     ''' </summary>
     Private Sub m_S1PrintPreviewControl_PreviewReady() Handles m_S1PrintPreviewControl.PreviewReady
-        AddInGlobals.IsTracing = True
+        AddInGlobals.IsPreviewReady = True
 
         ' Must run before the next lines. It assigns m_PrintPreviewPane, which they dereference
         ' and whose PropertyChanged events are handled only after that assignment.
@@ -279,7 +279,7 @@ Namespace VScodePrint
                 e.Cancel = True
                 Return
             End If
-            If (AddInGlobals.IsTracing) Then
+            If (AddInGlobals.IsPreviewReady) Then
 
 
                 ' Stored as Left, Top, Height, Width in that order, joined by FS_DELIM. For
@@ -298,7 +298,7 @@ Namespace VScodePrint
                 AddInGlobals.Logger.WriteEntry(COMPONENT_NAME, "winPrintPreview_Closing", "Close Ending")
                 Return
             End If
-            ' Reached when IsTracing is False: the close is cancelled and nothing is saved.
+            ' Reached when IsPreviewReady is False: the close is cancelled and nothing is saved.
             e.Cancel = True
         End If
 
@@ -310,7 +310,7 @@ Namespace VScodePrint
         Try
             AddInGlobals.Logger.WriteEntry(COMPONENT_NAME, THIS_METHOD, "")
 
-            ucWindowTitle.Version = AddInGlobals.TempPath
+            ucWindowTitle.Version = AddInGlobals.VersionText
 
             ' init vars
             AddInGlobals.IsSuspended = False

@@ -47,7 +47,7 @@ Partial Friend Class RegistrationWindow
 
         FormInitialise()
         ' Set again in meContentRendered after the first render.
-        ucWindowTitle.Version = App.AddInGlobals.TempPath
+        ucWindowTitle.Version = App.AddInGlobals.VersionText
         txtUpgrade_RegisteredTo.IsEnabled = True
         txtUpgrade_RegistrationCode.IsEnabled = True
 
@@ -110,7 +110,7 @@ Partial Friend Class RegistrationWindow
                 Dim Product As String = App.StringTable.GetString(1047)
                 RegisteredTo = Trim$(App.AddInGlobals.ActiveSink.UserData.RegisteredTo)
                 RegisteredCode = Trim$(App.AddInGlobals.ActiveSink.UserData.LicenseKey)
-                App.AppEntry.Track(Product, New String() {App.AddInGlobals.OutputPath, App.AddInGlobals.TempPath, RegisteredTo, RegisteredCode, App.StringTable.GetString(2017), App.StringTable.GetString(68566)})
+                App.AppEntry.Track(Product, New String() {App.AddInGlobals.ProductName, App.AddInGlobals.VersionText, RegisteredTo, RegisteredCode, App.StringTable.GetString(2017), App.StringTable.GetString(68566)})
             End If
             ' Counter for number of operations
             App.AddInGlobals.ActiveSink.UserData.UsageCount += 1
@@ -352,7 +352,7 @@ Partial Friend Class RegistrationWindow
 
         System.Windows.Controls.Canvas.SetLeft(ucWindowTitle, ucCanvasLeft)
         System.Windows.Controls.Canvas.SetTop(ucWindowTitle, ucCanvasTop)
-        ucWindowTitle.Version = App.AddInGlobals.TempPath
+        ucWindowTitle.Version = App.AddInGlobals.VersionText
         btnApply.Visibility = System.Windows.Visibility.Visible
 
     End Sub

@@ -49,7 +49,7 @@ Partial Friend Class TaskListWindow
 
     Private Sub FormLoad()
         If FormLoaded_ = False Then
-            Me.ucWindowTitle.Version = App.AddInGlobals.TempPath
+            Me.ucWindowTitle.Version = App.AddInGlobals.VersionText
             Me.DataContext = Me
             FormLoaded_ = True
         End If
@@ -329,7 +329,7 @@ Partial Friend Class TaskListWindow
     Private Sub winTaskList_ContentRendered(sender As Object, e As EventArgs) Handles MyBase.ContentRendered
         ' This repeats the title assignment from FormLoad once the window content has been
         ' rendered.
-        Me.ucWindowTitle.Version = App.AddInGlobals.TempPath
+        Me.ucWindowTitle.Version = App.AddInGlobals.VersionText
     End Sub
 
 

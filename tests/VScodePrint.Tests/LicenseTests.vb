@@ -16,8 +16,8 @@ Public Class LicenseTests
     Private Shared Function LogOf(ByVal action As Action, Optional ByVal waitFor As String = Nothing) As String()
         SyncLock LogLock
             Dim logFile As String = Path.GetTempFileName()
-            Dim previous As String = AddInGlobals.EmptyPath
-            AddInGlobals.EmptyPath = logFile
+            Dim previous As String = AddInGlobals.LogFilePath
+            AddInGlobals.LogFilePath = logFile
             Try
                 action()
                 Dim deadline As Date = Now.AddSeconds(20)
@@ -26,7 +26,7 @@ Public Class LicenseTests
                 Loop
                 Return File.ReadAllLines(logFile)
             Finally
-                AddInGlobals.EmptyPath = previous
+                AddInGlobals.LogFilePath = previous
                 File.Delete(logFile)
             End Try
         End SyncLock

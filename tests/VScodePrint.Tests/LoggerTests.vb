@@ -10,9 +10,9 @@ Public Class LoggerTests
     <Fact>
     Public Sub EntriesGoToTheLogFileAndMessagesFollowTheSwitch()
         Dim logFile As String = Path.GetTempFileName()
-        Dim previous As String = AddInGlobals.EmptyPath
+        Dim previous As String = AddInGlobals.LogFilePath
         Try
-            AddInGlobals.EmptyPath = logFile
+            AddInGlobals.LogFilePath = logFile
             With AddInGlobals.Logger
                 .BeginSection("Cmds", "Execute_Command", "start")
                 .GeneralEnabled = False
@@ -29,7 +29,7 @@ Public Class LoggerTests
             Assert.EndsWith("Tasks.Refresh: ", lines(2))
         Finally
             AddInGlobals.Logger.GeneralEnabled = False
-            AddInGlobals.EmptyPath = previous
+            AddInGlobals.LogFilePath = previous
             File.Delete(logFile)
         End Try
     End Sub
