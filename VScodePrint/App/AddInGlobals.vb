@@ -439,13 +439,13 @@ Namespace App
         End Enum
 
         ''' <summary>
-        ''' One code element of a project item: ElementDepth is its start line (the list key) and
-        ''' ColumnIndex its end line.
+        ''' One code element of a project item: StartPointLine is its start line (the list key) and
+        ''' EndPointLine its end line.
         ''' </summary>
         Friend Structure CodeElementInfo
             Friend ElementText As String
-            Friend ElementDepth As Integer
-            Friend ColumnIndex As Integer
+            Friend StartPointLine As Integer
+            Friend EndPointLine As Integer
             Friend StartLine As Integer
             Friend EndLine As Integer
             Friend ElementKind As EnvDTE.vsCMElement

@@ -853,8 +853,8 @@ Partial Friend Class CodePrintJob
             For Each entry As DictionaryEntry In members
                 Dim member As AddInGlobals.CodeElementInfo = CType(entry.Value, AddInGlobals.CodeElementInfo)
                 If CInt(entry.Key) < first OrElse CInt(entry.Key) > last Then Continue For
-                member.ElementDepth -= first - 1
-                member.ColumnIndex -= first - 1
+                member.StartPointLine -= first - 1
+                member.EndPointLine -= first - 1
                 If member.StartLine > 0 Then member.StartLine -= first - 1
                 If member.EndLine > 0 Then member.EndLine -= first - 1
                 shifted.Add(CInt(entry.Key) - first + 1, member)

@@ -343,30 +343,30 @@ Partial Friend Class PrintOptionsWindow
     End Sub
 
     ''' <summary>
-    ''' Each number becomes both the sort key and the depth of one entry. For example,
-    ''' AddElementInfos(9, 15) gives keys 9 and 15 with ColumnIndex 19 and 25.
+    ''' Each number becomes both the sort key and the start line of one entry. For example,
+    ''' AddElementInfos(9, 15) gives keys 9 and 15 with EndPointLine 19 and 25.
     ''' </summary>
-    Friend Sub AddElementInfos(ParamArray nDepths As Integer())
+    Friend Sub AddElementInfos(ParamArray nStartLines As Integer())
 
         ' _elementInfos must already exist, and RefreshPreview creates it. The list is cleared so
         ' that only the numbers from this call remain.
         _elementInfos.Clear()
         ' With no arguments, LBound is 0 and UBound is -1, so the loop does not run and the list
         ' stays empty.
-        For nNext As Integer = LBound(nDepths) To UBound(nDepths)
+        For nNext As Integer = LBound(nStartLines) To UBound(nStartLines)
             Dim oElementInfo As New App.AddInGlobals.CodeElementInfo
             With oElementInfo
                 .ElementText = ""
-                .ElementDepth = nDepths(nNext)
-                .ColumnIndex = nDepths(nNext) + 10
+                .StartPointLine = nStartLines(nNext)
+                .EndPointLine = nStartLines(nNext) + 10
                 ' Every entry is marked as a function and has no CodeElement attached. Only the
-                ' depth and the column carry information.
+                ' start and end lines carry information.
                 .ElementKind = EnvDTE.vsCMElement.vsCMElementFunction
                 .CodeElement = Nothing
             End With
             ' SortedList.Add throws ArgumentException on a duplicate key, so the same number must
             ' not be passed twice in one call.
-            _elementInfos.Add(nDepths(nNext), oElementInfo)
+            _elementInfos.Add(nStartLines(nNext), oElementInfo)
         Next
 
     End Sub

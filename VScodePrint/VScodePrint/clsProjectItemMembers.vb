@@ -9,7 +9,7 @@ Namespace VScodePrint
         Implements IDisposable
         Private Const vm As String = "clsProjectItemMembers"
         ''' <summary>
-        ''' Members keyed by ElementDepth, which holds each element's start line, so the list runs
+        ''' Members keyed by StartPointLine, which holds each element's start line, so the list runs
         ''' in line order. Each key holds one entry, and a repeated line is handled in AddMember.
         ''' </summary>
         Private lvMembers As SortedList
@@ -36,19 +36,19 @@ Namespace VScodePrint
             Dim lsPrefix As String = ""
             Try
                 ' The prefix (line, separator, name) only gives context to HandleException.
-                lsPrefix = CStr(a.ElementDepth) & App.StringTable.GetString(21662) & a.ElementText
-                If lvMembers.ContainsKey(a.ElementDepth) Then
+                lsPrefix = CStr(a.StartPointLine) & App.StringTable.GetString(21662) & a.ElementText
+                If lvMembers.ContainsKey(a.StartPointLine) Then
                     Dim lt As New App.AddInGlobals.CodeElementInfo
-                    lt.ElementDepth = -1
+                    lt.StartPointLine = -1
                     ResolveMemberLines(lt)
-                    lsPrefix = CStr(lt.ElementDepth) & App.StringTable.GetString(21662) & lt.ElementText
-                    If Not lvMembers.ContainsKey(lt.ElementDepth) Then
-                        lvMembers.Add(lt.ElementDepth, lt)
+                    lsPrefix = CStr(lt.StartPointLine) & App.StringTable.GetString(21662) & lt.ElementText
+                    If Not lvMembers.ContainsKey(lt.StartPointLine) Then
+                        lvMembers.Add(lt.StartPointLine, lt)
                         lvWindow.SetStatusText(String.Format(App.StringTable.GetString(21667), a.ElementText, lvMembers.Count))
                     End If
                 Else
-                    lsPrefix = CStr(a.ElementDepth) & App.StringTable.GetString(21662) & a.ElementText
-                    lvMembers.Add(a.ElementDepth, a)
+                    lsPrefix = CStr(a.StartPointLine) & App.StringTable.GetString(21662) & a.ElementText
+                    lvMembers.Add(a.StartPointLine, a)
                     lvWindow.SetStatusText(String.Format(App.StringTable.GetString(21667), a.ElementText, lvMembers.Count))
                 End If
             Catch ex As Exception
@@ -96,10 +96,10 @@ Namespace VScodePrint
                                         Dim ln As CodeNamespace = DirectCast(e, CodeNamespace)
                                         lm = New App.AddInGlobals.CodeElementInfo
                                         lm.ElementText = ln.Name
-                                        ' ElementDepth carries the start line (the list key) and
-                                        ' ColumnIndex the end line.
-                                        lm.ElementDepth = e.StartPoint.Line
-                                        lm.ColumnIndex = e.EndPoint.Line
+                                        ' StartPointLine carries the start line (the list key) and
+                                        ' EndPointLine the end line.
+                                        lm.StartPointLine = e.StartPoint.Line
+                                        lm.EndPointLine = e.EndPoint.Line
                                         lm.ElementKind = ln.Kind
                                         lm.CodeElement = ln
                                         AddMember(lm)
@@ -127,8 +127,8 @@ Namespace VScodePrint
                                             llLineStartName = lcp.Line
                                         Catch ex As Exception
                                         End Try
-                                        lm.ElementDepth = llLineEndName
-                                        lm.ColumnIndex = e.EndPoint.Line
+                                        lm.StartPointLine = llLineEndName
+                                        lm.EndPointLine = e.EndPoint.Line
                                         lm.StartLine = llLineStartName
                                         lm.ElementKind = lcc.Kind
                                         lm.CodeElement = lcc
@@ -148,8 +148,8 @@ Namespace VScodePrint
                                         Dim scp As CodeClass = DirectCast(e, CodeClass)
                                         lm = New App.AddInGlobals.CodeElementInfo
                                         lm.ElementText = scp.Name
-                                        lm.ElementDepth = e.StartPoint.Line
-                                        lm.ColumnIndex = e.EndPoint.Line
+                                        lm.StartPointLine = e.StartPoint.Line
+                                        lm.EndPointLine = e.EndPoint.Line
                                         lm.ElementKind = scp.Kind
                                         lm.CodeElement = scp
                                         AddMember(lm)
@@ -190,8 +190,8 @@ Namespace VScodePrint
                                         lm = New App.AddInGlobals.CodeElementInfo
                                         lm.ElementText = lfun.Name
                                         lm.EndLine = llLineStartName
-                                        lm.ElementDepth = llLineEndDocComment
-                                        lm.ColumnIndex = e.EndPoint.Line
+                                        lm.StartPointLine = llLineEndDocComment
+                                        lm.EndPointLine = e.EndPoint.Line
                                         lm.StartLine = llLineStartDocComment
                                         lm.ElementKind = lfun.Kind
                                         lm.CodeElement = lfun
@@ -210,8 +210,8 @@ Namespace VScodePrint
                                         ' Properties never get a header or body line, so StartLine
                                         ' and EndLine are always -1.
                                         lm.StartLine = -1
-                                        lm.ElementDepth = lcp.Line
-                                        lm.ColumnIndex = lcpEnd.Line
+                                        lm.StartPointLine = lcp.Line
+                                        lm.EndPointLine = lcpEnd.Line
                                         lm.EndLine = llLineStartName
                                         lm.ElementKind = lp2.Kind
 
@@ -240,7 +240,7 @@ Namespace VScodePrint
         End Function
         ''' <summary>
         ''' Searches the active item's text for a line holding both the element name and its kind
-        ''' name between separators. Hits set ElementDepth, and ColumnIndex is set to the first
+        ''' name between separators. Hits set StartPointLine, and EndPointLine is set to the first
         ''' later line starting with the closing text plus kind name. ByRef passes the results back.
         ''' </summary>
         Private Sub ResolveMemberLines(ByRef a As App.AddInGlobals.CodeElementInfo)
@@ -250,7 +250,7 @@ Namespace VScodePrint
 
             Dim lcpName As EditPoint
             ' Without a known line there is nothing to search for.
-            If a.ElementDepth = -1 Then
+            If a.StartPointLine = -1 Then
 
                 Exit Sub
             End If
@@ -268,7 +268,7 @@ Namespace VScodePrint
                                         ls2 = App.AddInGlobals.GetLineText(lcpName, llLineNumCtr, -1)
 
                                         If FindText(ls2, a.ElementText) > 0 And FindText(ls2, App.StringTable.GetString(2847) & lsKindName & App.StringTable.GetString(2847)) > 0 Then
-                                            a.ElementDepth = llLineNumCtr
+                                            a.StartPointLine = llLineNumCtr
                                             lcpName.MoveToLineAndOffset(llLineNumCtr, 1)
 
                                             For llEndLine As Integer = llLineNumCtr To laCodeEle.EndPoint.Line
@@ -278,7 +278,7 @@ Namespace VScodePrint
                                                 lslt = lslt.Trim
                                                 If lslt.StartsWith(App.StringTable.GetString(21941) & lsKindName) Then
 
-                                                    a.ColumnIndex = llEndLine
+                                                    a.EndPointLine = llEndLine
                                                     Exit For
                                                 End If
                                             Next

@@ -164,12 +164,12 @@ Public Class PrintJobTests
         Assert.Equal(11, CodePrintJob.Rules.Slice(lines, 10, 20).Length)
 
         Dim members As New SortedList From {
-            {12, New AddInGlobals.CodeElementInfo With {.ElementText = "Run", .ElementDepth = 12, .ColumnIndex = 18, .StartLine = 11, .EndLine = -1}},
-            {25, New AddInGlobals.CodeElementInfo With {.ElementText = "Later", .ElementDepth = 25, .ColumnIndex = 28}}}
+            {12, New AddInGlobals.CodeElementInfo With {.ElementText = "Run", .StartPointLine = 12, .EndPointLine = 18, .StartLine = 11, .EndLine = -1}},
+            {25, New AddInGlobals.CodeElementInfo With {.ElementText = "Later", .StartPointLine = 25, .EndPointLine = 28}}}
         Dim shifted As SortedList = CodePrintJob.Rules.ShiftMembers(members, 10, 20)
         Assert.Equal({3}, shifted.Keys.Cast(Of Integer).ToArray)
         Dim run = CType(shifted(3), AddInGlobals.CodeElementInfo)
-        Assert.Equal({3, 9, 2, -1}, {run.ElementDepth, run.ColumnIndex, run.StartLine, run.EndLine})
+        Assert.Equal({3, 9, 2, -1}, {run.StartPointLine, run.EndPointLine, run.StartLine, run.EndLine})
         Assert.Null(CodePrintJob.Rules.ShiftMembers(Nothing, 10, 20))
 
         Dim outlines As New SortedList From {
