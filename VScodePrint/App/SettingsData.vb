@@ -4,8 +4,8 @@ Namespace App
     ''' </summary>
     Friend Class SettingsData
         Friend _name As String
-        Friend _count As Integer
-        Friend _limit As Integer
+        Friend _maxLength As Integer
+        Friend _minLength As Integer
         Friend _stringEnabled As Boolean
         Friend _caseSensitive As Boolean
         Friend _lineCommentEnabled As Boolean

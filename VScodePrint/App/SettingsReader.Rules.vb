@@ -18,16 +18,16 @@ Namespace App
 
         ''' <summary>
         ''' Reads the Language element whose Name is the language's name (any case): its flags, the
-        ''' keywords (_table1), line comment markers (_table2), block comments (_table3, open to
-        ''' close), strings (_table4, open to close; _table5, open to escape) and the preprocessor
-        ''' mark. A language without an element keeps no rules, so its text stays plain.
+        ''' keywords, line comment markers, block comments (open to close), strings (open to close,
+        ''' and open to escape) and the preprocessor mark. A language without an element keeps no
+        ''' rules, so its text stays plain.
         ''' </summary>
         Friend Sub Load(ByVal fileName As String, ByVal language As AddInGlobals.SourceLanguage)
             Dim name As String = [Enum].GetName(GetType(AddInGlobals.SourceLanguage), language).ToUpper(AddInGlobals.InvariantCulture)
             _settings = New SettingsData
             _settings._name = name
             _settings._keywords = New String() {}
-            For Each table As Hashtable In New Hashtable() {_table1, _table2, _table3, _table4, _table5}
+            For Each table As Hashtable In New Hashtable() {_keywordTable, _lineCommentTable, _blockCommentTable, _stringCloseTable, _stringEscapeTable}
                 table.Clear()
             Next
 
@@ -40,14 +40,14 @@ Namespace App
                 _settings._numericEnabled = (node.GetAttribute("Numbers") = "True")
                 _settings._preprocessor = node.GetAttribute("Preprocessor")
                 For Each item As XmlElement In node.SelectNodes("LineComment")
-                    _table2(item.InnerText) = item.InnerText
+                    _lineCommentTable(item.InnerText) = item.InnerText
                 Next
                 For Each item As XmlElement In node.SelectNodes("BlockComment")
-                    _table3(item.GetAttribute("Open")) = item.GetAttribute("Close")
+                    _blockCommentTable(item.GetAttribute("Open")) = item.GetAttribute("Close")
                 Next
                 For Each item As XmlElement In node.SelectNodes("String")
-                    _table4(item.GetAttribute("Open")) = item.GetAttribute("Close")
-                    _table5(item.GetAttribute("Open")) = item.GetAttribute("Escape")
+                    _stringCloseTable(item.GetAttribute("Open")) = item.GetAttribute("Close")
+                    _stringEscapeTable(item.GetAttribute("Open")) = item.GetAttribute("Escape")
                 Next
                 Dim words As XmlNode = node.SelectSingleNode(KeywordsNode)
                 If words IsNot Nothing Then
@@ -55,15 +55,15 @@ Namespace App
                 End If
             Next
 
-            _settings._lineCommentEnabled = _table2.Count > 0
-            _settings._blockCommentEnabled = _table3.Count > 0
-            _settings._stringEnabled = _table4.Count > 0
-            _settings._limit = Integer.MaxValue
+            _settings._lineCommentEnabled = _lineCommentTable.Count > 0
+            _settings._blockCommentEnabled = _blockCommentTable.Count > 0
+            _settings._stringEnabled = _stringCloseTable.Count > 0
+            _settings._minLength = Integer.MaxValue
             MaxLength = 0
             For Each word As String In Keywords
-                _table1(If(IsCaseSensitive, word, word.ToUpper(AddInGlobals.InvariantCulture))) = word
+                _keywordTable(If(IsCaseSensitive, word, word.ToUpper(AddInGlobals.InvariantCulture))) = word
                 MaxLength = Math.Max(MaxLength, word.Length)
-                _settings._limit = Math.Min(_settings._limit, word.Length)
+                _settings._minLength = Math.Min(_settings._minLength, word.Length)
             Next
         End Sub
 
@@ -82,7 +82,7 @@ Namespace App
         ''' </summary>
         Friend Function IsKeyword(ByVal word As String) As Boolean
             If word.Length < MinLength OrElse word.Length > MaxLength Then Return False
-            Return _table1.ContainsKey(If(IsCaseSensitive, word, word.ToUpper(AddInGlobals.InvariantCulture)))
+            Return _keywordTable.ContainsKey(If(IsCaseSensitive, word, word.ToUpper(AddInGlobals.InvariantCulture)))
         End Function
 
         Friend ReadOnly Property Preprocessor As String
@@ -96,13 +96,13 @@ Namespace App
         ''' </summary>
         Friend ReadOnly Property LineComments As String()
             Get
-                Return LongestFirst(_table2.Keys)
+                Return LongestFirst(_lineCommentTable.Keys)
             End Get
         End Property
 
         Friend ReadOnly Property BlockComments As Hashtable
             Get
-                Return _table3
+                Return _blockCommentTable
             End Get
         End Property
 
@@ -111,19 +111,19 @@ Namespace App
         ''' </summary>
         Friend ReadOnly Property StringOpeners As String()
             Get
-                Return LongestFirst(_table4.Keys)
+                Return LongestFirst(_stringCloseTable.Keys)
             End Get
         End Property
 
         Friend ReadOnly Property StringClose(ByVal open As String) As String
             Get
-                Return CStr(_table4(open))
+                Return CStr(_stringCloseTable(open))
             End Get
         End Property
 
         Friend ReadOnly Property StringEscape(ByVal open As String) As String
             Get
-                Return CStr(_table5(open))
+                Return CStr(_stringEscapeTable(open))
             End Get
         End Property
 
@@ -139,7 +139,7 @@ Namespace App
         Protected Overridable Sub Dispose(ByVal disposing As Boolean)
             If Not _disposed Then
                 If disposing Then
-                    For Each table As Hashtable In New Hashtable() {_table1, _table2, _table3, _table4, _table5}
+                    For Each table As Hashtable In New Hashtable() {_keywordTable, _lineCommentTable, _blockCommentTable, _stringCloseTable, _stringEscapeTable}
                         table.Clear()
                     Next
                     _settings = Nothing

@@ -3,11 +3,11 @@ Namespace App
         Implements IDisposable
 
         Private Const KeywordsNode As String = "Keywords"
-        Private _table1 As Hashtable
-        Private _table2 As Hashtable
-        Private _table3 As Hashtable
-        Private _table4 As Hashtable
-        Private _table5 As Hashtable
+        Private _keywordTable As Hashtable
+        Private _lineCommentTable As Hashtable
+        Private _blockCommentTable As Hashtable
+        Private _stringCloseTable As Hashtable
+        Private _stringEscapeTable As Hashtable
         Private _settings As SettingsData
         Private _disposed As Boolean
 
@@ -16,11 +16,11 @@ Namespace App
         ''' is read, or the read throws NullReferenceException.
         ''' </summary>
         Friend Sub New()
-            _table2 = New Hashtable()
-            _table3 = New Hashtable()
-            _table1 = New Hashtable()
-            _table4 = New Hashtable()
-            _table5 = New Hashtable()
+            _lineCommentTable = New Hashtable()
+            _blockCommentTable = New Hashtable()
+            _keywordTable = New Hashtable()
+            _stringCloseTable = New Hashtable()
+            _stringEscapeTable = New Hashtable()
         End Sub
 
         Friend ReadOnly Property IsCaseSensitive() As Boolean
@@ -59,19 +59,18 @@ Namespace App
 
         Friend Property MaxLength() As Long
             Get
-                ' MaxLength is backed by _count, and MinLength by _limit.
-                Return _settings._count
+                Return _settings._maxLength
             End Get
             Set(ByVal value As Long)
                 ' CInt narrows the Long. A value outside the Integer range, e.g. 3,000,000,000,
                 ' throws OverflowException.
-                _settings._count = CInt(value)
+                _settings._maxLength = CInt(value)
             End Set
         End Property
 
         Friend ReadOnly Property MinLength() As Long
             Get
-                Return _settings._limit
+                Return _settings._minLength
             End Get
         End Property
 
