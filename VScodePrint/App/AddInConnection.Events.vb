@@ -9,7 +9,7 @@ Partial Friend Class AddInConnection
     ''' </summary>
     Friend WriteOnly Property ProjectMembers As VScodePrint.clsProjectItemMembers
         Set(ByVal value As VScodePrint.clsProjectItemMembers)
-            commandsToHandle = value
+            projectItemMembers = value
         End Set
     End Property
 
@@ -42,7 +42,7 @@ Partial Friend Class AddInConnection
     Private Sub SetProjectItemHasChanged(ByVal name As String)
         If blnIsShuttingDown Then Return
         ProjectItemHasChanged = name
-        If commandsToHandle IsNot Nothing Then commandsToHandle.SettProjectItemFileNameToBlank()
+        If projectItemMembers IsNot Nothing Then projectItemMembers.SettProjectItemFileNameToBlank()
     End Sub
 
     Private Sub ProjectItems_ItemChanged(ByVal item As EnvDTE.ProjectItem) Handles _VBProjectItemsEvents.ItemAdded, _VBProjectItemsEvents.ItemRemoved, _CSharpProjectItemsEvents.ItemAdded, _CSharpProjectItemsEvents.ItemRemoved
@@ -95,7 +95,7 @@ Partial Friend Class AddInConnection
             _CSharpProjectsEvents = Nothing
             _CodeModelEvents = Nothing
             TaskListEvents = Nothing
-            commandsToHandle = Nothing
+            projectItemMembers = Nothing
         End If
     End Sub
 

@@ -23,7 +23,7 @@ Partial Friend Class AddInConnection
     Private ProjectItemHasChanged As String
     Private cbAnalyseCode As CommandBarButton
     Private myVSTarget As CodePrintJob
-    Private commandsToHandle As VScodePrint.clsProjectItemMembers
+    Private projectItemMembers As VScodePrint.clsProjectItemMembers
     Private isDebugging As Boolean
     Private WithEvents _CodeModelEvents As CodeModelEvents
     Private WithEvents _CheckRegistration As LicenseEvents

@@ -13,7 +13,7 @@ Partial Friend Class PrintOptions
     ''' IDE options. Getters for settings the active font style can turn off report 2 while that
     ''' setting is off.
     ''' </summary>
-    Private Const cls_colorizesource As String = "clsOptions"
+    Private Const CLASS_NAME As String = "clsOptions"
     ''' <summary>
     ''' Only the IsDirty property changes this. None of the setters below mark the options dirty.
     ''' </summary>
@@ -311,7 +311,7 @@ Partial Friend Class PrintOptions
             AddInGlobals.HostDte.Solution.AddFromFile(projectFile, False)
             Return True
         Catch ex As Exception
-            AddInGlobals.HandleExceptionSilently(ex, cls_colorizesource)
+            AddInGlobals.HandleExceptionSilently(ex, CLASS_NAME)
             Return False
         End Try
     End Function
@@ -323,7 +323,7 @@ Partial Friend Class PrintOptions
     Friend Function SaveSettings(ByVal tag As String, Optional ByVal fileName As String = "", Optional ByVal showErrors As Boolean = False) As Boolean
         Try
             If fileName = "" Then fileName = AddInGlobals.SettingsFile()
-            AddInGlobals.Logger.WriteEntry(cls_colorizesource, tag, fileName)
+            AddInGlobals.Logger.WriteEntry(CLASS_NAME, tag, fileName)
             Dim document As New XmlDocument
             Dim root As XmlElement = document.CreateElement(StringTable.GetString(23227))
             document.AppendChild(root)
@@ -358,7 +358,7 @@ Partial Friend Class PrintOptions
             Next
             Return True
         Catch ex As Exception
-            AddInGlobals.HandleExceptionSilently(ex, cls_colorizesource)
+            AddInGlobals.HandleExceptionSilently(ex, CLASS_NAME)
             Return False
         End Try
     End Function
@@ -484,7 +484,7 @@ Partial Friend Class PrintOptions
 #Region " IDisposable implementation "
 
     ' Track whether Dispose has been called.
-    Private ______calledDispose As Boolean = False
+    Private _disposed As Boolean = False
     Friend Sub Dispose() Implements IDisposable.Dispose
         ' Runs the disposing path, then tells the GC not to call the finalizer for this object.
         Dispose(True)
@@ -492,12 +492,12 @@ Partial Friend Class PrintOptions
     End Sub
 
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
-        If ______calledDispose Then Exit Sub
+        If _disposed Then Exit Sub
         If disposing Then
             PaperSizeCache.Clear()
             CodeDisplayOptions.Dispose()
         End If
-        ______calledDispose = True
+        _disposed = True
     End Sub
 
 #End Region
