@@ -23,8 +23,7 @@ Namespace App
         End Sub
         Friend Property VerboseEnabled As Boolean
             Get
-                Dim b As Boolean = mVerboseSwitch.Enabled
-                Return b
+                Return mVerboseSwitch.Enabled
             End Get
             Set
                 mVerboseSwitch.Enabled = value
@@ -32,8 +31,7 @@ Namespace App
         End Property
         Friend Property GeneralEnabled As Boolean
             Get
-                Dim b As Boolean = mGeneralSwitch.Enabled
-                Return b
+                Return mGeneralSwitch.Enabled
             End Get
             Set
                 mGeneralSwitch.Enabled = value
@@ -60,8 +58,7 @@ Namespace App
         ''' </summary>
         Friend Property LastMessage As String
             Get
-                Dim s As String = msLastMessage
-                Return s
+                Return msLastMessage
             End Get
             Set
                 msLastMessage = value
