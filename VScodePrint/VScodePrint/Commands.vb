@@ -80,8 +80,8 @@ Namespace VScodePrint
         Friend CurrentCommandId As UInteger
         Friend ProgressWindow As MainWindow2 = Nothing
         Private blnShowStatusBarInformation As Boolean = True
-        Private isUsingSelectionInRegedit As Boolean = False
-        Private isOkEnabled As Boolean = False
+        Private isArgumentCall As Boolean = False
+        Private hasArguments As Boolean = False
         Private Shared instance_ As Commands
         Private blnDisposed As Boolean
         Private Shared tlogFile As System.IO.FileStream
@@ -92,15 +92,15 @@ Namespace VScodePrint
         Private licenseKey As String = ""
         Private verificationStatusCode As String = ""
         Private myfactor As Double
-        Private objStorageRepository As AddInConnection
-        Private objActionsManager As SolutionExplorerWindow
-        Private objPageSetups As TaskListWindow
+        Private objConnection As AddInConnection
+        Private objSolutionExplorer As SolutionExplorerWindow
+        Private objTaskListWindow As TaskListWindow
         Private objCodeProcessor As CodePrintJob
-        Private objProjectItemValuesHash As clsProjectItemMembers
+        Private objProjectItemMembers As clsProjectItemMembers
         Private SolutionHasBeenOpen As Boolean = False
         Private nItemsSelected As Integer = 1
         Public Shared ReadOnly CommandSet As New Guid(StringTable.GetString(2724))
-        Private Shared tmpPath As String = ""
+        Private Shared argumentLogPath As String = ""
 
         Public Shared Property Instance() As Commands
             Get
@@ -222,18 +222,18 @@ Namespace VScodePrint
                     MnuItem = New OleMenuCommand(handler, menuCommandID)
             End Select
 
-            AddHandler MnuItem.BeforeQueryStatus, AddressOf SetCommand
+            AddHandler MnuItem.BeforeQueryStatus, AddressOf Command_BeforeQueryStatus
 
             commandService.AddCommand(MnuItem)
 
         End Sub
 
-        Private Sub SetCommand(ByVal sender As Object, ByVal e As EventArgs)
+        Private Sub Command_BeforeQueryStatus(ByVal sender As Object, ByVal e As EventArgs)
             Dim menuCommand As OleMenuCommand = TryCast(sender, OleMenuCommand)
             If menuCommand Is Nothing Then
                 Return
             End If
-            If AddInGlobals.ActiveHandler IsNot Nothing Then SampleBeforeQueryStatus(menuCommand)
+            If AddInGlobals.ActiveHandler IsNot Nothing Then SetCommandText(menuCommand)
 
             ' Register is always shown under a debugger and is otherwise hidden once IsExpanded is
             ' set. Print and export items stay visible but are disabled until IsExpanded. All
@@ -274,10 +274,10 @@ Namespace VScodePrint
         Friend Shared Sub SetOwner(ByVal owner As Object)
             ' The host main window becomes the owner, so the owned window stays above Visual
             ' Studio. Calls passing a WPF Window bind to the Window overload below instead.
-            Dim ci As Integer = CInt(AddInGlobals.HostDte.MainWindow.HWnd)
+            Dim hwnd As Integer = CInt(AddInGlobals.HostDte.MainWindow.HWnd)
 
             Dim help As New WindowInteropHelper(owner)
-            help.Owner = New IntPtr(ci)
+            help.Owner = New IntPtr(hwnd)
         End Sub
 
         ''' <summary>
@@ -300,7 +300,7 @@ Namespace VScodePrint
                 Dim commandArgs As OleMenuCmdEventArgs = TryCast(e, OleMenuCmdEventArgs)
                 ' Any InValue switches to the argument path. If e is not OleMenuCmdEventArgs,
                 ' commandArgs is Nothing, and the NullReferenceException lands in the catch below.
-                isUsingSelectionInRegedit = commandArgs.InValue IsNot Nothing
+                isArgumentCall = commandArgs.InValue IsNot Nothing
 
                 If blnShowStatusBarInformation Then
                     ProgressWindow = New MainWindow2
@@ -331,7 +331,7 @@ Namespace VScodePrint
                 Dim message As String = ""
                 Arguments.Clear()
 
-                If isUsingSelectionInRegedit Then
+                If isArgumentCall Then
                     If ProgressWindow IsNot Nothing Then
                         ProgressWindow.PostStatus(StringTable.GetString(69627), 0)
                     End If
@@ -340,56 +340,56 @@ Namespace VScodePrint
                     AddInGlobals.Logger.WriteMessage(message)
                     LoadKvPairs(inValue)
 
-                    tmpPath = ""
-                    ' tmpPath is reset on each argument call so a log path from an earlier call is
+                    argumentLogPath = ""
+                    ' argumentLogPath is reset on each argument call so a log path from an earlier call is
                     ' not reused. It is set before the header lines so they reach the file as
                     ' well.
                     If Arguments.ContainsKey(4) Then
-                        tmpPath = Arguments.Item(4)
+                        argumentLogPath = Arguments.Item(4)
                     ElseIf Arguments.ContainsKey(0) Then
                         ' Without slot 4, the log goes into the slot 0 folder under a name
                         ' built from product name, version and Now.Ticks, so each run gets its
                         ' own file. If that folder does not exist, the lines reach only Logger.
-                        tmpPath = Path.Combine(Arguments.Item(0), String.Format(StringTable.GetString(27726), My.Application.Info.ProductName, My.Application.Info.Version, Now.Ticks))
+                        argumentLogPath = Path.Combine(Arguments.Item(0), String.Format(StringTable.GetString(27726), My.Application.Info.ProductName, My.Application.Info.Version, Now.Ticks))
                     End If
 
-                    WriteToTLIFile(StringTable.GetString(69769))
-                    WriteToTLIFile(separatorLine)
+                    WriteToArgumentLog(StringTable.GetString(69769))
+                    WriteToArgumentLog(separatorLine)
                     If Arguments.ContainsKey(0) Then
                         message = String.Format(StringTable.GetString(69868), Arguments.Item(0))
-                        WriteToTLIFile(message)
+                        WriteToArgumentLog(message)
                     End If
                     If Arguments.ContainsKey(1) Then
                         message = String.Format(StringTable.GetString(69903), Arguments.Item(1))
-                        WriteToTLIFile(message)
+                        WriteToArgumentLog(message)
                     End If
                     If Arguments.ContainsKey(4) Then
                         message = String.Format(StringTable.GetString(69938), Arguments.Item(4))
-                        WriteToTLIFile(message)
+                        WriteToArgumentLog(message)
                     End If
                     If Arguments.ContainsKey(2) Then
                         message = String.Format(StringTable.GetString(69973), Arguments.Item(2))
-                        WriteToTLIFile(message)
+                        WriteToArgumentLog(message)
                     End If
                     If Arguments.ContainsKey(3) Then
                         message = String.Format(StringTable.GetString(70006), Arguments.Item(3))
-                        WriteToTLIFile(message)
+                        WriteToArgumentLog(message)
                     End If
-                    WriteToTLIFile(separatorLine)
+                    WriteToArgumentLog(separatorLine)
                 End If
 
                 ' With no parsed arguments, no validation runs and the command always executes.
                 ' With arguments, any error found below is logged and the command is skipped.
-                isOkEnabled = Arguments.Count > 0
+                hasArguments = Arguments.Count > 0
                 Dim hasErrors As Boolean = False
 
-                If isOkEnabled Then
+                If hasArguments Then
                     ' Slot 1 is required and slot 0 must name an existing directory. Every failure
                     ' is logged before deciding, so one run reports all problems.
                     If Not Arguments.ContainsKey(1) Then
                         hasErrors = True
                         message = String.Format(StringTable.GetString(70041))
-                        WriteToTLIFile(message)
+                        WriteToArgumentLog(message)
                     End If
 
                     If Arguments.ContainsKey(0) Then
@@ -397,19 +397,19 @@ Namespace VScodePrint
                         If Not Directory.Exists(folder) Then
                             hasErrors = True
                             message = String.Format(StringTable.GetString(70132), folder)
-                            WriteToTLIFile(message)
+                            WriteToArgumentLog(message)
                         End If
                     Else
                         hasErrors = True
                         message = String.Format(StringTable.GetString(70199))
-                        WriteToTLIFile(message)
+                        WriteToArgumentLog(message)
                     End If
 
                 End If
 
-                If isOkEnabled And hasErrors Then
+                If hasArguments And hasErrors Then
                     message = String.Format(StringTable.GetString(70290))
-                    WriteToTLIFile(message)
+                    WriteToArgumentLog(message)
                 Else
                     Execute_Command()
                 End If
@@ -433,7 +433,7 @@ Namespace VScodePrint
 
         End Sub
 
-        Private Sub ts_Click(sender As Object, e As System.EventArgs)
+        Private Sub ShowToolWindow(sender As Object, e As System.EventArgs)
 
             Dim toolWindow As ToolWindowPane = Me.package.FindToolWindow(GetType(tbSolutionExplorer), 0, True)
             If toolWindow Is Nothing OrElse toolWindow.Frame Is Nothing Then
@@ -460,7 +460,7 @@ Namespace VScodePrint
                 SolutionHasBeenOpen = AddInGlobals.HostDte.Solution.IsOpen
                 ' While IsFinished is False, the shared objects are rebuilt on every call. Once it
                 ' is True, those from an earlier call are reused, so objCodeProcessor and
-                ' objActionsManager must already exist.
+                ' objSolutionExplorer must already exist.
                 If AddInGlobals.IsFinished = False Then
 
                     ProgressWindow.PostStatus(StringTable.GetString(271), 0)
@@ -472,25 +472,25 @@ Namespace VScodePrint
                     AddInGlobals.CurrentCulture.SelectLanguage()
                     ProgressWindow.PostStatus(StringTable.GetString(371), 0)
 
-                    objStorageRepository = New AddInConnection
+                    objConnection = New AddInConnection
                     AddInGlobals.ActiveSink = New PrintOptions
 
-                    objStorageRepository.Initialize()
+                    objConnection.Initialize()
 
                     ProgressWindow.PostStatus(StringTable.GetString(414), 0)
                     objCodeProcessor = New CodePrintJob
 
-                    objActionsManager = New SolutionExplorerWindow With {.CodeProcessor = objCodeProcessor}
+                    objSolutionExplorer = New SolutionExplorerWindow With {.CodeProcessor = objCodeProcessor}
 
                 End If
 
                 ' Print and export set this to Nothing after use, so it is recreated here and
                 ' handed to the code processor for the next run. Preview keeps it and only clears
                 ' it.
-                If objProjectItemValuesHash Is Nothing Then objProjectItemValuesHash = New clsProjectItemMembers
+                If objProjectItemMembers Is Nothing Then objProjectItemMembers = New clsProjectItemMembers
 
-                objCodeProcessor.ProjectMembers = objProjectItemValuesHash
-                objStorageRepository.ProjectMembers = objProjectItemValuesHash
+                objCodeProcessor.ProjectMembers = objProjectItemMembers
+                objConnection.ProjectMembers = objProjectItemMembers
 
                 ' Runs before the dispatch so that IsExpanded, which enables the print and export
                 ' menu items, reflects the stored licence.
@@ -686,7 +686,7 @@ Namespace VScodePrint
                 ' Only a call that carried an argument and passed validation gets here. Only
                 ' solution export reopens a solution; the project and check-state steps run for
                 ' any argument call.
-                If isUsingSelectionInRegedit AndAlso isOkEnabled Then
+                If isArgumentCall AndAlso hasArguments Then
                     Dim solutionFolder As String = String.Empty
                     Dim projectItemFileName = Arguments.Item(1)
                     Dim projectDirectory = Arguments.Item(0)
@@ -725,11 +725,11 @@ Namespace VScodePrint
                     If Arguments.ContainsKey(3) Then
                         Dim projectItemFullFileName = Path.Combine(projectDirectory, Arguments.Item(3))
                         ProgressWindow.PostStatus(String.Format(StringTable.GetString(810), projectItemPath), 0)
-                        objActionsManager.ReloadSolution()
+                        objSolutionExplorer.ReloadSolution()
                         ProgressWindow.PostStatus(String.Format(StringTable.GetString(883), projectItemFullFileName), 0)
                         ' The check-state file is loaded after the solution is reloaded, so its
                         ' states apply to the fresh tree.
-                        objActionsManager.LoadCheckStates(projectItemFullFileName)
+                        objSolutionExplorer.LoadCheckStates(projectItemFullFileName)
                         ProgressWindow.PostStatus(String.Format(StringTable.GetString(982), projectItemFullFileName), 0)
                         AddInGlobals.ActiveSink.PrintConfiguration.Mode = AddInGlobals.ItemKind.TREEVIEW_DOUBLE_PROJECTS_ALL_PROJECTITEMS
                     End If
@@ -740,12 +740,12 @@ Namespace VScodePrint
                 ' ACTIONS and ACTION_ITEMS names are sent as text, so renaming an enum member
                 ' changes what is recorded.
                 Try
-                    Dim iHightlyUsedItem As String = StringTable.GetString(1047)
+                    Dim trackedProduct As String = StringTable.GetString(1047)
                     verificationStatusCode = Trim(AddInGlobals.ActiveSink.UserData.RegisteredTo)
                     licenseKey = Trim(AddInGlobals.ActiveSink.UserData.LicenseKey)
                     Dim user As WindowsIdentity = WindowsIdentity.GetCurrent()
                     Dim chunkAfterSlash As String = user.Name.Substring(user.Name.IndexOf(StringTable.GetString(1134)) + 1)
-                    AppEntry.Track(iHightlyUsedItem, AddInGlobals.ProductName, AddInGlobals.VersionText, verificationStatusCode, licenseKey, System.Enum.GetName(GetType(ACTIONS), aAction),
+                    AppEntry.Track(trackedProduct, AddInGlobals.ProductName, AddInGlobals.VersionText, verificationStatusCode, licenseKey, System.Enum.GetName(GetType(ACTIONS), aAction),
                            System.Enum.GetName(GetType(ACTION_ITEMS), aItem), user.Name, AddInGlobals.LogFilePath)
 
                     AddInGlobals.Logger.WriteEntry(StringTable.GetString(229), StringTable.GetString(240), String.Format(StringTable.GetString(1137), System.Enum.GetName(GetType(ACTIONS), aAction), System.Enum.GetName(GetType(ACTION_ITEMS), aItem)))
@@ -765,7 +765,7 @@ Namespace VScodePrint
                 ' This overrides Mode for every item except MODULE, CUSTOM_SELECTION and NONE.
                 ' Commands without an item keep NONE, so the Mode set earlier survives for them,
                 ' as does the scope of a check-state file given in the argument.
-                If Not (isUsingSelectionInRegedit AndAlso isOkEnabled AndAlso Arguments.ContainsKey(3)) Then SetItemKind(aItem)
+                If Not (isArgumentCall AndAlso hasArguments AndAlso Arguments.ContainsKey(3)) Then SetItemKind(aItem)
 
                 Select Case aAction
 
@@ -776,12 +776,12 @@ Namespace VScodePrint
                             objCodeProcessor.Run(AddInGlobals.ScanMode.IS_PRINTING, Nothing, "")
                         Else
                             If SolutionHasBeenOpen Then
-                                objActionsManager.ReloadSolution()
-                                objProjectItemValuesHash.ElementsByLine.Clear()
-                                objProjectItemValuesHash.SettProjectItemFileNameToBlank()
-                                objProjectItemValuesHash = Nothing
+                                objSolutionExplorer.ReloadSolution()
+                                objProjectItemMembers.ElementsByLine.Clear()
+                                objProjectItemMembers.SettProjectItemFileNameToBlank()
+                                objProjectItemMembers = Nothing
 
-                                objCodeProcessor.Run(AddInGlobals.ScanMode.IS_PRINTING, objActionsManager, "")
+                                objCodeProcessor.Run(AddInGlobals.ScanMode.IS_PRINTING, objSolutionExplorer, "")
                             Else
                                 Dim result As MsgBoxResult = AddInGlobals.ShowMessage(String.Format(StringTable.GetString(1152)), vbExclamation)
                             End If
@@ -790,17 +790,17 @@ Namespace VScodePrint
                     Case ACTIONS.PREVIEW
 
                         ' All three task lists preview without the solution tree, passing Nothing
-                        ' in place of objActionsManager.
+                        ' in place of objSolutionExplorer.
                         If aItem = ACTION_ITEMS.SOLUTION_TASK_LIST Or
                         aItem = ACTION_ITEMS.PROJECT_TASK_LIST Or
                         aItem = ACTION_ITEMS.PROJECTITEM_TASK_LIST Then
                             objCodeProcessor.Run(AddInGlobals.ScanMode.IS_PREVIEWING, Nothing, "")
                         Else
-                            objProjectItemValuesHash.ElementsByLine.Clear()
-                            objProjectItemValuesHash.SettProjectItemFileNameToBlank()
+                            objProjectItemMembers.ElementsByLine.Clear()
+                            objProjectItemMembers.SettProjectItemFileNameToBlank()
                             If SolutionHasBeenOpen Then
-                                objActionsManager.ReloadSolution()
-                                objCodeProcessor.Run(AddInGlobals.ScanMode.IS_PREVIEWING, objActionsManager, "")
+                                objSolutionExplorer.ReloadSolution()
+                                objCodeProcessor.Run(AddInGlobals.ScanMode.IS_PREVIEWING, objSolutionExplorer, "")
                             Else
                                 AddInGlobals.ShowMessage(String.Format(StringTable.GetString(1152)), vbExclamation)
                             End If
@@ -816,19 +816,19 @@ Namespace VScodePrint
                             ' Export checks whether a solution is open right now. Print and
                             ' preview instead use SolutionHasBeenOpen, read earlier.
                             If AddInGlobals.HostDte.Solution.IsOpen Then
-                                If Not objActionsManager.IsLoaded Then objActionsManager.ReloadSolution()
-                                If objProjectItemValuesHash IsNot Nothing Then
-                                    With objProjectItemValuesHash
+                                If Not objSolutionExplorer.IsLoaded Then objSolutionExplorer.ReloadSolution()
+                                If objProjectItemMembers IsNot Nothing Then
+                                    With objProjectItemMembers
                                         If .ElementsByLine IsNot Nothing Then .ElementsByLine.Clear()
                                     End With
                                 End If
-                                objProjectItemValuesHash.SettProjectItemFileNameToBlank()
-                                objProjectItemValuesHash = Nothing
+                                objProjectItemMembers.SettProjectItemFileNameToBlank()
+                                objProjectItemMembers = Nothing
 
                                 ' Slot 5 is used only here.
                                 If Arguments.ContainsKey(5) Then projectItemKey = Arguments.Item(5)
 
-                                objCodeProcessor.Run(AddInGlobals.ScanMode.IS_EXPORTING, objActionsManager, projectItemKey)
+                                objCodeProcessor.Run(AddInGlobals.ScanMode.IS_EXPORTING, objSolutionExplorer, projectItemKey)
                             Else
                                 AddInGlobals.ShowMessage(String.Format(StringTable.GetString(1267)), vbExclamation)
                             End If
@@ -882,7 +882,7 @@ Namespace VScodePrint
 
         End Sub
 
-        Private Sub SampleBeforeQueryStatus(ByVal sender As OleMenuCommand)
+        Private Sub SetCommandText(ByVal sender As OleMenuCommand)
 
             If Not AddInGlobals.ActiveHandler.Loaded Then
                 Dim isLoaded As Boolean = AddInGlobals.ActiveHandler.LoadLanguage(AddInGlobals.CurrentCulture.UiLanguage, False)
@@ -1010,9 +1010,9 @@ Namespace VScodePrint
         End Sub
 
         Friend Shared Sub SetOwner(ByVal owner As Window)
-            Dim ci = AddInGlobals.HostDte.MainWindow.HWnd
+            Dim hwnd = AddInGlobals.HostDte.MainWindow.HWnd
             Dim help = New WindowInteropHelper(owner)
-            help.Owner = New IntPtr(CLng(ci))
+            help.Owner = New IntPtr(CLng(hwnd))
         End Sub
 
         ''' <summary>
@@ -1049,19 +1049,19 @@ Namespace VScodePrint
 
             ' A minimized window is only restored. The reload, activation and tab switch run only
             ' when it was not minimized.
-            If objActionsManager.WindowState = WindowState.Minimized Then
-                objActionsManager.WindowState = WindowState.Normal
+            If objSolutionExplorer.WindowState = WindowState.Minimized Then
+                objSolutionExplorer.WindowState = WindowState.Normal
             Else
 
-                If Not objActionsManager.IsLoaded Then objActionsManager.ReloadSolution()
+                If Not objSolutionExplorer.IsLoaded Then objSolutionExplorer.ReloadSolution()
 
-                objActionsManager.ActivateWindow()
+                objSolutionExplorer.ActivateWindow()
 
-                objActionsManager.ShowExplorerTab()
+                objSolutionExplorer.ShowExplorerTab()
 
             End If
 
-            SetOwner(objActionsManager)
+            SetOwner(objSolutionExplorer)
 
         End Sub
 
@@ -1130,10 +1130,10 @@ Namespace VScodePrint
 
         Private Sub DoShowTaskList()
 
-            ' Each call opens a new modeless task list window; objPageSetups keeps only the newest
+            ' Each call opens a new modeless task list window; objTaskListWindow keeps only the newest
             ' one.
             Dim objTasklist = New TaskListWindow
-            objPageSetups = objTasklist
+            objTaskListWindow = objTasklist
             SetOwner(objTasklist)
 
             objTasklist.CodeProcessor = objCodeProcessor
@@ -1315,17 +1315,17 @@ Namespace VScodePrint
         End Sub
 
         ''' <summary>
-        ''' Every line goes to Logger, and is also appended to tmpPath when a path is set. The file
+        ''' Every line goes to Logger, and is also appended to argumentLogPath when a path is set. The file
         ''' is opened and closed for each line, so it is complete after every write and not held
         ''' open between calls. Write errors are swallowed so logging never stops a command.
         ''' </summary>
-        Friend Shared Sub WriteToTLIFile(ByVal sendbuf As String)
+        Friend Shared Sub WriteToArgumentLog(ByVal sendbuf As String)
             Dim outfile As StreamWriter = Nothing
 
             Try
                 AddInGlobals.Logger.WriteMessage(sendbuf)
-                If Not tmpPath = "" Then
-                    tlogFile = New FileStream(tmpPath, FileMode.Append, FileAccess.Write)
+                If Not argumentLogPath = "" Then
+                    tlogFile = New FileStream(argumentLogPath, FileMode.Append, FileAccess.Write)
 
                     outfile = New StreamWriter(tlogFile)
                     Dim MoveToNewLineAtEndOfFile = outfile.BaseStream.Seek(0, SeekOrigin.End)
@@ -1352,9 +1352,9 @@ Namespace VScodePrint
 
             ' The three marker strings are removed before tokenizing, so they never reach a key or
             ' a value.
-            Dim value2 = sValue.Replace(StringTable.GetString(138), "").Replace(StringTable.GetString(143), "").Replace(StringTable.GetString(148), "").Trim()
+            Dim argumentText = sValue.Replace(StringTable.GetString(138), "").Replace(StringTable.GetString(143), "").Replace(StringTable.GetString(148), "").Trim()
 
-            Dim tokens = (New Tokenizer).Tokenize(value2)
+            Dim tokens = (New Tokenizer).Tokenize(argumentText)
 
             Dim i As Integer = 0
 
@@ -1362,25 +1362,25 @@ Namespace VScodePrint
             ' end and throws. The handler's catch then reports it and no command runs. Keys that
             ' match none of the cases below are skipped.
             For i = 0 To tokens.Count - 1 Step 2
-                Dim rks = tokens(i).Trim()
-                Dim rkv = tokens(i + 1).Trim()
-                Select Case rks
+                Dim key = tokens(i).Trim()
+                Dim value = tokens(i + 1).Trim()
+                Select Case key
 
                     Case StringTable.GetString(153)
                         ' Dictionary.Add throws on a repeated key, so a key given twice aborts the
                         ' whole call. The caller clears Arguments first, so only repeats within
                         ' one argument string matter.
-                        Arguments.Add(1, rkv)
+                        Arguments.Add(1, value)
                     Case StringTable.GetString(164)
-                        Arguments.Add(4, rkv)
+                        Arguments.Add(4, value)
                     Case StringTable.GetString(173)
-                        Arguments.Add(2, rkv)
+                        Arguments.Add(2, value)
                     Case StringTable.GetString(190)
-                        Arguments.Add(0, rkv)
+                        Arguments.Add(0, value)
                     Case StringTable.GetString(201)
-                        Arguments.Add(3, rkv)
+                        Arguments.Add(3, value)
                     Case StringTable.GetString(214)
-                        Arguments.Add(5, rkv)
+                        Arguments.Add(5, value)
 
                 End Select
             Next

@@ -10,7 +10,7 @@ Public Class ResourceDocumentsTests
 
     <Fact>
     Public Sub MenuCaptionIsTakenFromTheLanguageDocument()
-        ' Commands.SampleBeforeQueryStatus: the Options entry.
+        ' Commands.SetCommandText: the Options entry.
         Assert.Equal("Options...", New ResourceDocuments().Translate(StringTable.GetString(1989)))
     End Sub
 
