@@ -7,7 +7,7 @@ Imports System.Collections
 Namespace VScodePrint
     Partial Public Class clsProjectItemMembers
         Implements IDisposable
-        Private Const vm As String = "clsProjectItemMembers"
+        Private Const CLASS_NAME As String = "clsProjectItemMembers"
         ''' <summary>
         ''' Members keyed by StartPointLine, which holds each element's start line, so the list runs
         ''' in line order. Each key holds one entry, and a repeated line is handled in AddMember.
@@ -145,15 +145,15 @@ Namespace VScodePrint
                                     ' Modules pass every member down unfiltered. Kinds without a
                                     ' case below are simply not recorded.
                                     Case vsCMElement.vsCMElementModule
-                                        Dim scp As CodeClass = DirectCast(e, CodeClass)
+                                        Dim lmod As CodeClass = DirectCast(e, CodeClass)
                                         lm = New App.AddInGlobals.CodeElementInfo
-                                        lm.ElementText = scp.Name
+                                        lm.ElementText = lmod.Name
                                         lm.StartPointLine = e.StartPoint.Line
                                         lm.EndPointLine = e.EndPoint.Line
-                                        lm.ElementKind = scp.Kind
-                                        lm.CodeElement = scp
+                                        lm.ElementKind = lmod.Kind
+                                        lm.CodeElement = lmod
                                         AddMember(lm)
-                                        li = scp.Members
+                                        li = lmod.Members
                                         For Each lc In li
                                             CollectCodeElement(lc, p)
                                         Next
@@ -201,26 +201,26 @@ Namespace VScodePrint
                                         Dim llLineStartName As Integer = -1
                                         Dim lcp As EditPoint = Nothing
                                         Dim lcpEnd As EditPoint = Nothing
-                                        Dim lp2 As CodeProperty = DirectCast(e, CodeProperty)
+                                        Dim lprop As CodeProperty = DirectCast(e, CodeProperty)
 
                                         lcp = e.StartPoint.CreateEditPoint()
                                         lcpEnd = e.EndPoint.CreateEditPoint()
                                         lm = New App.AddInGlobals.CodeElementInfo
-                                        lm.ElementText = lp2.Name
+                                        lm.ElementText = lprop.Name
                                         ' Properties never get a header or body line, so StartLine
                                         ' and EndLine are always -1.
                                         lm.StartLine = -1
                                         lm.StartPointLine = lcp.Line
                                         lm.EndPointLine = lcpEnd.Line
                                         lm.EndLine = llLineStartName
-                                        lm.ElementKind = lp2.Kind
+                                        lm.ElementKind = lprop.Kind
 
-                                        lp = App.AddInGlobals.GetContainingProject(lp2.ProjectItem)
+                                        lp = App.AddInGlobals.GetContainingProject(lprop.ProjectItem)
                                         If App.AddInGlobals.HasProperty(lp, App.StringTable.GetString(21840)) Then
                                             Dim lrs As String = lp.Properties.Item(App.StringTable.GetString(21840)).Value.ToString
                                         End If
 
-                                        lm.CodeElement = lp2
+                                        lm.CodeElement = lprop
                                         AddMember(lm)
 
                                 End Select
@@ -245,7 +245,7 @@ Namespace VScodePrint
         ''' </summary>
         Private Sub ResolveMemberLines(ByRef a As App.AddInGlobals.CodeElementInfo)
             App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12478), App.StringTable.GetString(21867), "")
-            Dim ls2 As String = ""
+            Dim lsLine As String = ""
             Dim llLineNumCtr As Integer
 
             Dim lcpName As EditPoint
@@ -265,9 +265,9 @@ Namespace VScodePrint
                                     lcpName = laCodeEle.StartPoint.CreateEditPoint
                                     For llLineNumCtr = 1 To laCodeEle.EndPoint.Line
                                         Dim lsKindName As String = App.AddInGlobals.StripText(System.Enum.GetName(GetType(vsCMElement), a.ElementKind), App.StringTable.GetString(21918))
-                                        ls2 = App.AddInGlobals.GetLineText(lcpName, llLineNumCtr, -1)
+                                        lsLine = App.AddInGlobals.GetLineText(lcpName, llLineNumCtr, -1)
 
-                                        If FindText(ls2, a.ElementText) > 0 And FindText(ls2, App.StringTable.GetString(2847) & lsKindName & App.StringTable.GetString(2847)) > 0 Then
+                                        If FindText(lsLine, a.ElementText) > 0 And FindText(lsLine, App.StringTable.GetString(2847) & lsKindName & App.StringTable.GetString(2847)) > 0 Then
                                             a.StartPointLine = llLineNumCtr
                                             lcpName.MoveToLineAndOffset(llLineNumCtr, 1)
 
@@ -301,11 +301,11 @@ Namespace VScodePrint
         ''' solution, or on an error. It also returns True when nothing was rebuilt because the file
         ''' is unchanged or has no code model.
         ''' </summary>
-        Friend Function LoadProjectItem(a As ProjectItem, rn As SolutionExplorerWindow) As Boolean
+        Friend Function LoadProjectItem(a As ProjectItem, explorer As SolutionExplorerWindow) As Boolean
             Dim lpi As ProjectItem = Nothing
             Dim lWin As EnvDTE.Window = Nothing
             Dim lsPrefix As String = ""
-            lvWindow = rn
+            lvWindow = explorer
             Try
                 App.AddInGlobals.Logger.WriteEntry(App.StringTable.GetString(12478), App.StringTable.GetString(21950), "")
                 Dim lbAlreadyOpen As Boolean = False
@@ -318,13 +318,13 @@ Namespace VScodePrint
                 ' Answering Yes repeats Save until it succeeds or the user answers No to the retry
                 ' prompt. Answering No continues without saving.
                 If Not lpi.Document.Saved Then
-                    Dim lm9 As MsgBoxResult = App.AddInGlobals.ShowMessage(String.Format(App.StringTable.GetString(21995), FullPathandFileName), MsgBoxStyle.YesNo)
-                    If lm9 = MsgBoxResult.Yes Then
-                        While Not lpi.Document.Saved And lm9 <> MsgBoxResult.No
+                    Dim lAnswer As MsgBoxResult = App.AddInGlobals.ShowMessage(String.Format(App.StringTable.GetString(21995), FullPathandFileName), MsgBoxStyle.YesNo)
+                    If lAnswer = MsgBoxResult.Yes Then
+                        While Not lpi.Document.Saved And lAnswer <> MsgBoxResult.No
                             Try
                                 lpi.Save()
                             Catch
-                                lm9 = App.AddInGlobals.ShowMessage(String.Format(App.StringTable.GetString(22147), FullPathandFileName), MsgBoxStyle.YesNo Or MsgBoxStyle.SystemModal)
+                                lAnswer = App.AddInGlobals.ShowMessage(String.Format(App.StringTable.GetString(22147), FullPathandFileName), MsgBoxStyle.YesNo Or MsgBoxStyle.SystemModal)
                             End Try
                         End While
                     End If
@@ -336,14 +336,14 @@ Namespace VScodePrint
                     ' stays unchanged, so the next call tries again.
                     lvMembers.Clear()
                     ' The instance found by full path replaces the one passed in.
-                    Dim lpi1 As ProjectItem = App.AddInGlobals.HostDte.Solution.FindProjectItem(FullPathandFileName)
+                    Dim lpiFound As ProjectItem = App.AddInGlobals.HostDte.Solution.FindProjectItem(FullPathandFileName)
                     lvWindow.SetStatusText(App.StringTable.GetString(22226))
-                    If Not Object.ReferenceEquals(lpi, lpi1) Then
-                        lpi = lpi1
+                    If Not Object.ReferenceEquals(lpi, lpiFound) Then
+                        lpi = lpiFound
                     End If
-                    If lpi1 Is Nothing Then
-                        Dim ls3 As String = String.Format(App.StringTable.GetString(22307), App.AddInGlobals.ActiveProject, FullPathandFileName)
-                        App.AddInGlobals.Logger.WriteMessage(ls3)
+                    If lpiFound Is Nothing Then
+                        Dim lsMessage As String = String.Format(App.StringTable.GetString(22307), App.AddInGlobals.ActiveProject, FullPathandFileName)
+                        App.AddInGlobals.Logger.WriteMessage(lsMessage)
                         Return False
                     End If
                     ' lbAlreadyOpen tells whether the window existed before, so only a window
