@@ -138,7 +138,7 @@ Namespace App
         ''' <summary>
         ''' Gives fileName when such a file or folder exists, else fallback.
         ''' </summary>
-        Friend Function FileAndDirExists2(ByVal fileName As String, ByVal fallback As String) As String
+        Friend Function ExistingPathOrFallback(ByVal fileName As String, ByVal fallback As String) As String
             If File.Exists(fileName) OrElse Directory.Exists(fileName) Then Return fileName
             Return fallback
         End Function

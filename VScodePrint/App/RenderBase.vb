@@ -116,7 +116,7 @@ Friend Class RenderBase
             Else
                 ' Skips one character past the last match and keeps the rest of the name.
                 SolutionFile = SolutionFile.Substring(FileIndex + 1)
-                SolutionFile = AddInGlobals.FileAndDirExists2(SolutionFile, StringTable.GetString(8035))
+                SolutionFile = AddInGlobals.ExistingPathOrFallback(SolutionFile, StringTable.GetString(8035))
             End If
 
             SolutionFileName = SolutionFile
