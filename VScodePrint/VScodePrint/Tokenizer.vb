@@ -26,7 +26,7 @@ Public Class Tokenizer
         Dim token As New System.Text.StringBuilder
         Dim chr As String
         Dim charArray() As Char
-        Dim startBracket As String = ""
+        Dim openQuote As String = ""
 
         linetext = linetext.Trim()
         If linetext <> String.Empty Then
@@ -39,14 +39,14 @@ Public Class Tokenizer
 
                         ' A quote opens only when none is open, so the other quote kind inside it
                         ' is kept as text.
-                        If startBracket = "" Then
-                            startBracket = chr
+                        If openQuote = "" Then
+                            openQuote = chr
                             inQuote = Not inQuote
                             Continue For
                         Else
-                            If startBracket = chr Then
+                            If openQuote = chr Then
                                 inQuote = Not inQuote
-                                startBracket = ""
+                                openQuote = ""
                                 ' An opening quote does not flush pending text, so text before a
                                 ' quote joins the quoted token.
                                 If token.Length > 0 Then
