@@ -10,7 +10,7 @@ Friend Class MainWindowOwner
     ''' </summary>
     Public ReadOnly Property Handle As IntPtr Implements System.Windows.Forms.IWin32Window.Handle
         Get
-            Return New IntPtr(CLng(CType(AddInGlobals.HostDte.MainWindow.HWnd, IntPtr)))
+            Return AddInGlobals.HostDte.MainWindow.HWnd
         End Get
     End Property
 

@@ -1012,7 +1012,7 @@ Namespace VScodePrint
         Friend Shared Sub SetOwner(ByVal owner As Window)
             Dim hwnd = AddInGlobals.HostDte.MainWindow.HWnd
             Dim help = New WindowInteropHelper(owner)
-            help.Owner = New IntPtr(CLng(hwnd))
+            help.Owner = hwnd
         End Sub
 
         ''' <summary>
