@@ -612,7 +612,7 @@ Namespace App
         End Class
 
         Friend Class FlagPair
-            Friend PreviewLanguage As PrintState.FontWeight = PrintState.FontWeight.Weight0
+            Friend PreviewLanguage As PrintState.FontWeight = PrintState.FontWeight.LANG_BASIC
         End Class
 
         Friend Class SingleText

@@ -6,10 +6,10 @@ Namespace VScodePrint
 Partial Friend Class PrintOptionsWindow
 
     Inherits System.Windows.Window
-    Friend Sub RefreshPreview(Optional bShowDuringCoding As Boolean = False, Optional eCodeToPreview As App.PrintState.FontWeight = CType(3, App.PrintState.FontWeight))
+    Friend Sub RefreshPreview(Optional bShowDuringCoding As Boolean = False, Optional eCodeToPreview As App.PrintState.FontWeight = App.PrintState.FontWeight.LANG_HTML)
         Dim sOptionName As String = ""
-        ' If no language item is selected, the value stays 0 and the 0 sample is previewed.
-        Dim eCodePreview As App.PrintState.FontWeight = CType(0, App.PrintState.FontWeight)
+        ' If no language item is selected, the value stays LANG_BASIC and that sample is previewed.
+        Dim eCodePreview As App.PrintState.FontWeight = App.PrintState.FontWeight.LANG_BASIC
         Dim oCodeToPreview As LanguageItem = Nothing
         Dim oPreviewDoc As New App.CodePrintJob
 
@@ -55,7 +55,7 @@ Partial Friend Class PrintOptionsWindow
                     ' Each branch adds the sample source lines in print order, and "" entries are
                     ' blank lines. Collection.Add takes no key here, so repeated lines such as
                     ' GetString(3140) are kept as separate entries.
-                    If eCodePreview = 0 Then
+                    If eCodePreview = App.PrintState.FontWeight.LANG_BASIC Then
                         With _sampleLines
                             .Add(App.StringTable.GetString(52623))
                             .Add(App.StringTable.GetString(52656))
@@ -80,7 +80,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add("")
                             .Add(App.StringTable.GetString(53544))
                         End With
-                    ElseIf eCodePreview = 8 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_JAVASCRIPT Then
                         With _sampleLines
                             .Add(App.StringTable.GetString(53571))
                             .Add(App.StringTable.GetString(3137))
@@ -101,7 +101,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(54412))
                             .Add(App.StringTable.GetString(3140))
                         End With
-                    ElseIf eCodePreview = 1 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_CSHARP Then
                         With _sampleLines
                             .Add(App.StringTable.GetString(54548))
                             .Add(App.StringTable.GetString(54575))
@@ -123,7 +123,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(55164))
                             .Add(App.StringTable.GetString(3140))
                         End With
-                    ElseIf eCodePreview = 5 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_CPP Then
                         With _sampleLines
                             .Add(App.StringTable.GetString(54548))
                             .Add(App.StringTable.GetString(54575))
@@ -145,7 +145,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(55164))
                             .Add(App.StringTable.GetString(3140))
                         End With
-                    ElseIf eCodePreview = 3 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_HTML Then
                         With _sampleLines
                             .Add(App.StringTable.GetString(55272))
                             .Add(App.StringTable.GetString(55468))
@@ -187,7 +187,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(56424))
                             .Add(App.StringTable.GetString(56443))
                         End With
-                    ElseIf eCodePreview = 2 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_CSS Then
                         With _sampleLines
                             .Add(App.StringTable.GetString(24414))
                             .Add(App.StringTable.GetString(56458))
@@ -236,7 +236,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(57673))
                             .Add(App.StringTable.GetString(3140))
                         End With
-                    ElseIf eCodePreview = 7 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_XAML Then
                         With _sampleLines
                             .Add(App.StringTable.GetString(57732))
                             .Add(App.StringTable.GetString(57751))
@@ -276,7 +276,7 @@ Partial Friend Class PrintOptionsWindow
                             .Add(App.StringTable.GetString(59670))
                             .Add(App.StringTable.GetString(59689))
                         End With
-                    ElseIf eCodePreview = 6 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_XML Then
                         With _sampleLines
                             .Add(App.StringTable.GetString(59704))
                             .Add(App.StringTable.GetString(59721))
@@ -316,13 +316,13 @@ Partial Friend Class PrintOptionsWindow
 
                     ' Only languages 0, 1, 5 and 8 get element infos. Every other language keeps
                     ' the empty list created at the top of this method.
-                    If eCodePreview = 0 Then
+                    If eCodePreview = App.PrintState.FontWeight.LANG_BASIC Then
                         AddElementInfos(17)
-                    ElseIf eCodePreview = 1 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_CSHARP Then
                         AddElementInfos(9, 15)
-                    ElseIf eCodePreview = 5 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_CPP Then
                         AddElementInfos(9, 15)
-                    ElseIf eCodePreview = 8 Then
+                    ElseIf eCodePreview = App.PrintState.FontWeight.LANG_JAVASCRIPT Then
                         AddElementInfos(1)
                     End If
 
